@@ -1,0 +1,97 @@
+Option Explicit On
+
+Imports Telbebex.Resources
+
+<System.ComponentModel.Description("Telbebex Print Preview Dialog"), System.Drawing.ToolboxBitmap(GetType(PrintPreviewDialog))> _
+Partial Public Class MIPrintPreviewDialog
+    Inherits PrintPreviewDialog
+
+#Region " Property "
+    Private WithEvents tlstrpPrint As ToolStripItem
+#End Region
+
+#Region " Public "
+
+    ''' <summary>
+    ''' Builds the standard preview dialog, picks up its print button, then applies the translated
+    ''' resources.
+    ''' </summary>
+    Public Sub New()
+        MyBase.New()
+
+        InitializeComponent()
+        InitializeMe()
+        Resources.Dictionary.ApplyResources(Me)
+    End Sub
+
+#End Region
+
+#Region " Private "
+
+    Private Sub InitializeMe()
+        ' Looks up the base dialog's toolbar and its print button by their internal names, so the
+        ' MouseDown handler below is attached to that button.
+        tlstrpPrint = CType(Controls("toolStrip1"), ToolStrip).Items("printToolStripButton")
+
+    End Sub
+
+    ''' <summary>
+    ''' Добавя собствени текстове за бутоните, расшифроващи иконките им,
+    ''' поставя custom икона на форма
+    ''' </summary>
+    ''' <param name="e"></param>
+    ''' <remarks></remarks>
+    Private Sub MIPrintPreviewDialog_Load(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load
+        ' Skipped in the designer, where the base dialog's internal toolbar is not set up for
+        ' translation.
+        If Not DesignMode Then
+            ' Reads the base class's non-public toolbar field through reflection. The public
+            ' Controls collection does not expose the toolbar's items here.
+            Dim strct As ToolStrip = CType(GetType(PrintPreviewDialog).GetField("toolStrip1", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.NonPublic).GetValue(Me), ToolStrip)
+            Dim i As Integer
+            'Добавяне на ToolTips към бутоните от toolbar-а
+            For i = 0 To strct.Items.Count - 1
+                If strct.Items(i).Name <> "" Then
+                    If strct.Items(i).Name.Substring(0, 9) <> "separator" Then
+                        ' The resource key uses the item's position in the toolbar. Separators are
+                        ' skipped but still count, so item 3 reads "strBtnToolBar3". Reordering
+                        ' the toolbar shifts every tooltip.
+                        strct.Items(i).ToolTipText = Resources.Dictionary.GetResource("strBtnToolBar" & i.ToString)
+                        If strct.Items(i).Name = "closeToolStripButton" Or strct.Items(i).Name = "pageToolStripLabel" Then
+                            ' The leading "&" makes the translated text a keyboard mnemonic for
+                            ' the close button and the page label.
+                            strct.Items(i).Text = "&" & Resources.Dictionary.GetResource("strBtnToolBar" & i.ToString)
+                        End If
+                        If strct.Items(i).Name = "zoomToolStripSplitButton" Then
+                            ' The first drop-down entry of the zoom button is its automatic-zoom
+                            ' choice.
+                            CType(strct.Items(i), ToolStripSplitButton).DropDownItems(0).Text = Resources.Dictionary.GetResource("strZoomAuto")
+                        End If
+
+                    End If
+
+                End If
+            Next i
+        End If
+        Common.CommonModule.SetHelpKeyword(Me, Resources.Dictionary.GetResource("strHelpPrintPreviewDialog"))
+        Me.Icon = New System.Drawing.Icon(Me.GetType().Assembly.GetManifestResourceStream("Printer.ico"))
+    End Sub
+
+    ''' <summary>
+    ''' Позволява избиране на принтер преди да се изпълни печатане
+    ''' </summary>
+    ''' <param name="sender"></param>
+    ''' <param name="e"></param>
+    ''' <remarks></remarks>
+    Private Sub OntlstrpPrintMouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles tlstrpPrint.MouseDown
+        ' Lets the user choose a printer. The document is printed only after OK; on cancel the
+        ' printer settings stay unchanged.
+        Dim frmPrinter As New ChoosePrinterForm
+        If frmPrinter.ShowDialog = Windows.Forms.DialogResult.OK Then
+            Me.PrintPreviewControl.Document.PrinterSettings.PrinterName = CStr(frmPrinter.SelectedPrinter)
+            Me.PrintPreviewControl.Document.Print()
+        End If
+    End Sub
+#End Region
+
+End Class

@@ -1,0 +1,2 @@
+Partial Class MITaskPane
+End Class

@@ -1,0 +1,2 @@
+Partial Class TaskFrame
+End Class
