@@ -27,6 +27,18 @@ Public Class ComboItem
         End Set
     End Property
 
+    ''' <summary>
+    ''' The item's value for bound lists (ValueMember "Value"): the same as ID.
+    ''' </summary>
+    Public Property Value() As Integer
+        Get
+            Return m_ID
+        End Get
+        Set(ByVal Value As Integer)
+            m_ID = Value
+        End Set
+    End Property
+
     Public Property Name() As String
         Get
             Return m_Name

@@ -1021,6 +1021,14 @@ Public Module CommonModule
   End Function
 
   ''' <summary>
+  ''' Serialize an object into a XML-formated string whose declaration names UTF-8, for sending
+  ''' as UTF-8 bytes.
+  ''' </summary>
+  Public Function XMLSerializeUTF8(Of T)(ByVal toSerialize As T) As String
+    Return XMLSerialize(toSerialize).Replace("encoding=""utf-16""", "encoding=""utf-8""")
+  End Function
+
+  ''' <summary>
   ''' Deserialize XML-formated string to object.
   ''' </summary>
   ''' <typeparam name="T">The type of returning object.</typeparam>
@@ -1088,10 +1096,10 @@ Public Module CommonModule
     Dim qualifiedString As String = filter
 
     ' Маскиране на специални символи с '['и на един символ ']'
-    qualifiedString = Text.RegularExpressions.Regex.Replace(filter, "([\*])|([\%])|([\[])", "[$1$2$3]")
+    qualifiedString = Regex.Replace(filter, "([\*])|([\%])|([\[])", "[$1$2$3]")
 
     ' Маскиране на единичната кавичка с втора единична кавичка
-    qualifiedString = Text.RegularExpressions.Regex.Replace(qualifiedString, "([\'])", "'$1")
+    qualifiedString = Regex.Replace(qualifiedString, "([\'])", "'$1")
 
     Return qualifiedString
   End Function

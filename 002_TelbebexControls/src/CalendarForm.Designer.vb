@@ -105,7 +105,7 @@
             Me.Controls.Add(Me.btnToday)
             Me.Controls.Add(Me.btnCancel)
             Me.Controls.Add(Me.btnOK)
-            Me.Culture = Telbebex.Resources.MILocalizableForm.SupportedCultures.bg
+            Me.Culture = Telbebex.Resources.MILocalizableForm.SupportedCultures.Bulgarian
             Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedSingle
             Me.Icon = CType(resources.GetObject("$this.Icon"), System.Drawing.Icon)
             Me.KeyPreview = True

@@ -199,7 +199,7 @@ Partial Class CustomizeButtonsForm
         Me.ClientSize = New System.Drawing.Size(515, 380)
         Me.Controls.Add(Me.btnClose)
         Me.Controls.Add(Me.tbcCustomize)
-        Me.Culture = Telbebex.Resources.MILocalizableForm.SupportedCultures.English_UnitedKingdom
+        Me.Culture = Telbebex.Resources.MILocalizableForm.SupportedCultures.English
         Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedDialog
         Me.MaximizeBox = False
         Me.MinimizeBox = False

@@ -157,7 +157,7 @@ Partial Class ErrorForm
         Me.Controls.Add(Me.lbErrorFormDescription)
         Me.Controls.Add(Me.lbTelbebex)
         Me.Controls.Add(Me.pnCaption)
-        Me.Culture = Telbebex.Resources.MILocalizableForm.SupportedCultures.BG_bg
+        Me.Culture = Telbebex.Resources.MILocalizableForm.SupportedCultures.Bulgarian
         Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedDialog
         Me.MaximizeBox = False
         Me.MinimizeBox = False

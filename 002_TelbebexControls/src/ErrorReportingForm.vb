@@ -182,8 +182,8 @@ Public Class ErrorReportingForm : Inherits MIForm
 
             Dim errComboItem As New ComboItem
 
-            errComboItem.Name = Dictionary.GetResource("str" + ErrorType.Proposal.ToString())
-            errComboItem.Value = ErrorType.Proposal
+            errComboItem.Name = Dictionary.GetResource("str" + web.telbebex.net.ErrorType.Proposal.ToString())
+            errComboItem.Value = web.telbebex.net.ErrorType.Proposal
 
             cbReportType.Items.Clear()
             cbReportType.Items.Add(errComboItem)
@@ -417,9 +417,9 @@ Public Class ErrorReportingForm : Inherits MIForm
 
         ' The default is the Proposal value, used as an index. A stored index beyond the item
         ' count falls back to 0.
-        reportTypeSelectedIndex = CType(m_statePersistency.ReadState("cbReportType", "SelectedIndex", ErrorReportingService.ErrorType.Proposal), Integer)
+        reportTypeSelectedIndex = CType(m_statePersistency.ReadState("cbReportType", "SelectedIndex", web.telbebex.net.ErrorType.Proposal), Integer)
         If cbReportType.Items.Count > reportTypeSelectedIndex Then
-            cbReportType.SelectedIndex = CType(m_statePersistency.ReadState("cbReportType", "SelectedIndex", ErrorReportingService.ErrorType.Proposal), Integer)
+            cbReportType.SelectedIndex = CType(m_statePersistency.ReadState("cbReportType", "SelectedIndex", web.telbebex.net.ErrorType.Proposal), Integer)
         Else
             cbReportType.SelectedIndex = 0
         End If

@@ -229,16 +229,16 @@ Partial Public Class MITouchButton
         Dim sa As StringAlignment = StringAlignment.Near
 
         Select Case Me.TextAlign
-            Case ContentAlignment.TopCenter, _
-                 ContentAlignment.MiddleCenter, _
-                 ContentAlignment.BottomCenter
+            Case System.Drawing.ContentAlignment.TopCenter, _
+                 System.Drawing.ContentAlignment.MiddleCenter, _
+                 System.Drawing.ContentAlignment.BottomCenter
 
                 sa = StringAlignment.Center
 
 
-            Case ContentAlignment.TopRight, _
-                 ContentAlignment.MiddleRight, _
-                 ContentAlignment.BottomRight
+            Case System.Drawing.ContentAlignment.TopRight, _
+                 System.Drawing.ContentAlignment.MiddleRight, _
+                 System.Drawing.ContentAlignment.BottomRight
 
                 sa = StringAlignment.Far
 
@@ -312,7 +312,7 @@ Partial Public Class MITouchButton
         DropDownButtonLeft = 7
     End Enum
     Private Shared ReadOnly className As String = "COMBOBOX"
-    Private Sub DrawDropDownSymbol(ByVal e As PaintEventArgs)
+    Protected Sub DrawDropDownSymbol(ByVal e As PaintEventArgs)
         If SkinManager.ApplySkin Then
             ' Skinned arrow is a strip 15 wide, at the left edge for right-to-left and 17 from the
             ' right otherwise, inset 2 top and bottom.
@@ -435,6 +435,24 @@ Partial Public Class MITouchButton
         Style = Style Or SkinManager.Style.Enabled
     End Sub
 
+
+    ''' <summary>
+    ''' Where a text field sits: horizontally near, centred or far, on the whole button
+    ''' (HCenter_*), centred vertically (*_GUTTER) or above the bottom margin (HReduced_*).
+    ''' NONE hides the field.
+    ''' </summary>
+    Public Enum TGravity
+        NONE
+        HCenter_VTop
+        HCenter_VCenter
+        HCenter_VBottom
+        HCenter_VTop_GUTTER
+        HCenter_VCenter_GUTTER
+        HCenter_VBottom_GUTTER
+        HReduced_VTop
+        HReduced_VCenter
+        HReduced_VBottom
+    End Enum
 
     ''' <summary>
     ''' Value type: every read of Field1 or Field2 yields a copy. Changes must go back through the

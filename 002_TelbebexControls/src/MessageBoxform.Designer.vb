@@ -186,7 +186,7 @@ Partial Class MessageBoxform
         Me.Controls.Add(Me.btnAbort)
         Me.Controls.Add(Me.chbMessage)
         Me.Controls.Add(Me.lblMessage)
-        Me.Culture = Telbebex.Resources.MILocalizableForm.SupportedCultures.bg_BG
+        Me.Culture = Telbebex.Resources.MILocalizableForm.SupportedCultures.Bulgarian
         Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedDialog
         Me.KeyPreview = True
         Me.MaximizeBox = False

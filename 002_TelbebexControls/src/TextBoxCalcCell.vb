@@ -34,10 +34,10 @@ Public Class TextBoxCalcCell
                 ' Reads the live editor text rather than formattedValue, so this needs an
                 ' active TextBox editing control. Rounding is to even: 2.5 gives 2 and 3.5
                 ' gives 4.
-                val = Math.Round(CalculatorHelper.CalcString(CType(DataGridView.EditingControl, TextBox).Text),  _
+                val = Math.Round(CommonModule.CalcString(CType(DataGridView.EditingControl, TextBox).Text),  _
                     MidpointRounding.ToEven)
             Else
-                val = CalculatorHelper.CalcString(CType(DataGridView.EditingControl, TextBox).Text)
+                val = CommonModule.CalcString(CType(DataGridView.EditingControl, TextBox).Text)
             End If
         Else
 

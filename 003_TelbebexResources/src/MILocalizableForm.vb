@@ -258,7 +258,7 @@ Class MICodeDomSerializer
     ''' {0} is the two-letter ISO language name. Every form in the solution therefore shares one
     ''' file per language, and two enum members with the same language share a file.
     ''' </summary>
-    Const resourcesFileName As String = "Dictionary.{0}.xml"
+    Friend Const resourcesFileName As String = "Dictionary.{0}.xml"
     Dim resourcesTable As Hashtable
 
     Public Overrides Function Deserialize(ByVal manager As IDesignerSerializationManager, _
@@ -318,7 +318,7 @@ Class MICodeDomSerializer
             Dim formToolTip As ToolTip
             formToolTip = GetToolTipComponent(frm)
 
-            ReadLocalizedControlCollection(formToolTip, frm)
+            ReadLocalizedControlCollection(resourcesTable, formToolTip, frm)
         End If
 
         Return statements
@@ -443,7 +443,9 @@ Class MICodeDomSerializer
     ''' Only the classic MainMenu component is handled; MenuStrip items are neither written nor
     ''' read.
     ''' </summary>
-    Private Function GetMainMenuComponent(ByRef frm As Form) As System.Windows.Forms.MainMenu
+    Private Shared Function GetMainMenuComponent(ByRef frm As Form) As System.Windows.Forms.MainMenu
+        ' At run time the form is not sited and its menu is the form's own.
+        If frm.Container Is Nothing Then Return frm.Menu
         For Each comp As Object In frm.Container.Components
             If TypeOf comp Is System.Windows.Forms.MainMenu Then
                 Return CType(comp, System.Windows.Forms.MainMenu)
@@ -523,7 +525,7 @@ Class MICodeDomSerializer
             End If
         Next
     End Sub
-    Private Sub ReadLocalizedControlCollection(ByVal formToolTip As ToolTip, ByVal parent As System.Windows.Forms.Control)
+    Friend Shared Sub ReadLocalizedControlCollection(ByVal resourcesTable As Hashtable, ByVal formToolTip As ToolTip, ByVal parent As System.Windows.Forms.Control)
         Dim child As System.Windows.Forms.Control
 
         If TypeOf parent Is Form Then
@@ -536,23 +538,23 @@ Class MICodeDomSerializer
 
             Dim mnuCmp As System.Windows.Forms.MainMenu = GetMainMenuComponent(frm)
             If Not (mnuCmp Is Nothing) Then
-                LocalizeMenuCollection(mnuCmp.MenuItems)
+                LocalizeMenuCollection(resourcesTable, mnuCmp.MenuItems)
             End If
         End If
 
         For Each child In parent.Controls
             If TypeOf child Is Panel Then
-                ReadLocalizedControlCollection(formToolTip, child)
+                ReadLocalizedControlCollection(resourcesTable, formToolTip, child)
             ElseIf TypeOf child Is GroupBox Then
-                ReadLocalizedControlCollection(formToolTip, child)
+                ReadLocalizedControlCollection(resourcesTable, formToolTip, child)
             ElseIf TypeOf child Is TabControl Then
-                ReadLocalizedControlCollection(formToolTip, child)
+                ReadLocalizedControlCollection(resourcesTable, formToolTip, child)
             ElseIf TypeOf child Is TabPage Then
-                ReadLocalizedControlCollection(formToolTip, child)
+                ReadLocalizedControlCollection(resourcesTable, formToolTip, child)
             ElseIf TypeOf child Is TableLayoutPanel Then
-                ReadLocalizedControlCollection(formToolTip, child)
+                ReadLocalizedControlCollection(resourcesTable, formToolTip, child)
             ElseIf TypeOf child Is SplitContainer Then
-                ReadLocalizedControlCollection(formToolTip, child)
+                ReadLocalizedControlCollection(resourcesTable, formToolTip, child)
             ElseIf TypeOf child Is TextBox Then
                 If resourcesTable.Contains(child.Name & ".Text") Then
                     child.Text = resourcesTable(child.Name & ".Text").ToString()
@@ -589,13 +591,13 @@ Class MICodeDomSerializer
             End If
         Next
     End Sub
-    Private Sub LocalizeMenuCollection(ByVal menus As System.Windows.Forms.Menu.MenuItemCollection)
+    Private Shared Sub LocalizeMenuCollection(ByVal resourcesTable As Hashtable, ByVal menus As System.Windows.Forms.Menu.MenuItemCollection)
         For Each menu As System.Windows.Forms.MenuItem In menus
             ' Unlike controls, menu items keep their caption when no key exists.
             If resourcesTable.Contains(menu.Name & ".Text") Then
                 menu.Text = resourcesTable(menu.Name & ".Text").ToString()
             End If
-            LocalizeMenuCollection(menu.MenuItems)
+            LocalizeMenuCollection(resourcesTable, menu.MenuItems)
         Next
     End Sub
     Private Sub WriteMenuItemsCollection(ByRef resWriter As XMLStore, ByVal menus As System.Windows.Forms.Menu.MenuItemCollection)
