@@ -1160,7 +1160,7 @@ Public Module CommonModule
         TmpPtr2 = SQL.Length
       End If
       If TmpPtr2 <> SQL.Length Then
-        Return ""
+        Exit For
       End If
     Next
 
