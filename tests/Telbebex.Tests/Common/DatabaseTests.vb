@@ -2,7 +2,7 @@ Imports Telbebex.Common
 
 Public Class DatabaseTests
 
-    Private Shared ReadOnly ConnectionString As String = If(Environment.GetEnvironmentVariable("TELBEBEX_DB"), "Server=127.0.0.1;Port=3306;User ID=root;Database=telbebex_test")
+    Private Shared ReadOnly ConnectionString As String = If(Environment.GetEnvironmentVariable("TELBEBEX_DB"), "Server=127.0.0.1;Port=3307;User ID=root;Database=telbebex_test")
 
     Public Sub New()
         Dim builder As New MySqlConnector.MySqlConnectionStringBuilder(ConnectionString)
