@@ -443,13 +443,13 @@ Public Class MIFileDialog
             End If
             'Any file with extension
             If File.Exists(enteredName & extension) Then
-                ' Overwrite goes ahead only when the box returns Yes. Any other answer keeps the
+                ' Overwrite goes ahead only when the box returns OK. Any other answer keeps the
                 ' dialog open with the name unchanged.
                 If MIMessageBox.Show(IO.Path.Combine(Directory.GetCurrentDirectory, enteredName) & GetResource("strFileExist1") & vbCrLf & GetResource("strFileExist2"), _
                                    GetResource("strWarning"), _
                                    MIMessageBox.MIMessageBoxButtons.OKCancel, _
                                    MIMessageBox.MIMessageBoxIcon.Warning, _
-                                   MIMessageBox.MessageBoxDefaultButtonEx.Button1) = Telbebex.Controls.MIMessageBox.DialogResult.Yes Then
+                                   MIMessageBox.MessageBoxDefaultButtonEx.Button1) = Telbebex.Controls.MIMessageBox.DialogResult.OK Then
                     DialogResult = DialogResult.OK
                 Else
                     Busy(False)
@@ -595,7 +595,7 @@ Public Class MIFileDialog
                     ' then inserts one indented item per path level right after it.
                     For i = 0 To cbSaveIn.Items.Count - 1
                         ' If current directory is on this driver
-                        If CType(cbSaveIn.Items(i), SaveInComboItem).Text.ToLowerInvariant = Directory.GetCurrentDirectory.Substring(0, 3).ToLowerInvariant Then
+                        If CType(cbSaveIn.Items(i), SaveInComboItem).Text.ToLowerInvariant = Path.GetPathRoot(Directory.GetCurrentDirectory).ToLowerInvariant Then
                             m = i + 1
                             ' Make an entry in the Save In combo box for each subfolder in current folder
                             For n = 1 To SplittedDirs(Directory.GetCurrentDirectory).GetUpperBound(0)
@@ -682,16 +682,18 @@ Public Class MIFileDialog
             Dim curDir As New DirectoryInfo(strCurDir)
             Dim files() As FileInfo
             For Each subDir As DirectoryInfo In curDir.GetDirectories("*.*", SearchOption.TopDirectoryOnly)
-                ' The image index is the list count before the folder's own shell icon is added on
-                ' the next line, so it points at that icon.
-                cListItem = New ListViewItem(subDir.Name, lvFiles.SmallImageList.Images.Count)
+                ' The image index is the list count before the folder's own shell icon is added
+                ' below, so it points at that icon. Without a shell icon the folder gets the
+                ' dialog's own folder image (index 1, as a new folder does).
+                Dim folderIcon As Bitmap = NativeMethods.GetShellIcon(subDir.FullName)
+                cListItem = New ListViewItem(subDir.Name, If(folderIcon Is Nothing, 1, lvFiles.SmallImageList.Images.Count))
                 cListItem.SubItems.Add("")
                 ' "File Folder" and "File" are type markers read by Sort, DeleteItem,
                 ' double-click, Enter and label edit. Those checks compare them verbatim.
                 cListItem.SubItems.Add("File Folder")
                 ' Folders show last access time; files show last write time.
                 cListItem.SubItems.Add(subDir.LastAccessTime.ToString(Common.CommonModule.SystemDTFI))
-                lvFiles.SmallImageList.Images.Add(NativeMethods.GetShellIcon(subDir.FullName))
+                If folderIcon IsNot Nothing Then lvFiles.SmallImageList.Images.Add(folderIcon)
                 lvFiles.Items.Add(cListItem)
             Next
 
@@ -883,7 +885,7 @@ Public Class MIFileDialog
         Else
             ' Count the backslashes in the full path of current folder
             For i = 0 To strCurDir.Length - 1
-                If strCurDir.Substring(i, 1) = "\" Then
+                If strCurDir(i) = "\"c OrElse strCurDir(i) = Path.DirectorySeparatorChar Then
                     n += 1
                 End If
             Next
@@ -944,7 +946,7 @@ Public Class MIFileDialog
                 If MIMessageBox.Show(GetResource("strDeleteFolder") & "'" & lvFiles.SelectedItems(0).SubItems(0).Text & "' ?", _
                        GetResource("strWarning"), _
                        MIMessageBox.MIMessageBoxButtons.OKCancel, _
-                       MIMessageBox.MIMessageBoxIcon.Warning) = MIMessageBox.DialogResult.Yes Then
+                       MIMessageBox.MIMessageBoxIcon.Warning) = MIMessageBox.DialogResult.OK Then
                     Try
 
                         ' Deletes only empty folders. A non-empty one throws, and that case is
@@ -966,7 +968,7 @@ Public Class MIFileDialog
                         If (MIMessageBox.Show(GetResource("strDelReadOnly"), _
                            GetResource("strWarning"), _
                            MIMessageBox.MIMessageBoxButtons.OKCancel, _
-                           MIMessageBox.MIMessageBoxIcon.Warning) = MIMessageBox.DialogResult.Yes) Then
+                           MIMessageBox.MIMessageBoxIcon.Warning) = MIMessageBox.DialogResult.OK) Then
 
                             ' The read-only attribute is cleared first, because File.Delete fails
                             ' on read-only files.
@@ -978,7 +980,7 @@ Public Class MIFileDialog
                         If (MIMessageBox.Show(GetResource("strDeleteFile") & "'" & lvFiles.SelectedItems(0).SubItems(0).Text & "' ?", _
                             GetResource("strWarning"), _
                             MIMessageBox.MIMessageBoxButtons.OKCancel, _
-                            MIMessageBox.MIMessageBoxIcon.Warning) = MIMessageBox.DialogResult.Yes) Then
+                            MIMessageBox.MIMessageBoxIcon.Warning) = MIMessageBox.DialogResult.OK) Then
                             File.Delete(Path.Combine(Directory.GetCurrentDirectory, lvFiles.SelectedItems(0).Text))
                             lvFiles.SelectedItems(0).Remove()
                         End If
@@ -1429,7 +1431,7 @@ Public Class MIFileDialog
     Private Function SplittedDirs(ByVal pth As String) As String()
         ' "C:\Data\Reports" gives {"C:","Data","Reports"}. A trailing "\" adds an empty last
         ' element, so "C:\" gives {"C:",""}.
-        Return pth.Split("\"c)
+        Return pth.Split("\"c, Path.DirectorySeparatorChar)
     End Function
 
     Public ReadOnly Property FileName() As String

@@ -319,7 +319,7 @@ Public Class MIMessageBox
             End If
         Next
         ' Set height
-        If MesCount >= 1 Then xLabel.Height = (CInt(Common.GraphicsHelper.MeasureString(Text(0), xLabel.Font).Height) - 1) * MesCount
+        If MesCount >= 1 Then xLabel.Height = CInt(Common.GraphicsHelper.MeasureString(Text(0), xLabel.Font).Height) * MesCount
     End Sub
     Private Shared Sub SetCheckBoxSize(ByVal xCheckBox As CheckBox, ByVal Text As String)
         xCheckBox.Width = 0 : xCheckBox.Height = 0

@@ -1,14 +1,18 @@
 /*
  * Stand-in for the Windows host libraries hid.dll, setupapi.dll and wtsapi32.dll, which
- * TelbebexHardware (004) calls through P/Invoke and which Linux lacks. It is built into
- * libwinapistub.so by TelbebexHardware.csproj, and TelbebexHardware.dll.config (beside it)
- * makes Mono load it in place of the three DLLs.
+ * TelbebexHardware (004) calls through P/Invoke, and user32.dll and shell32.dll, which
+ * TelbebexControls (002) calls; Linux lacks them all. WindowsApi.targets (beside it) builds it
+ * into libwinapistub.so for both projects, and TelbebexHardware.dll.config and
+ * TelbebexControls.dll.config make Mono load it in place of those DLLs.
  *
  * What it answers:
  *  - HID and SetupAPI: the HID interface class exists, but no HID device is present, so the
  *    device list that SetupDiGetClassDevs makes is always empty.
  *  - Terminal Services: the server has one session, the current one (numbered by the caller's
  *    Linux session id), and no process in any other session: WTSEnumerateProcesses lists none.
+ *  - user32 and shell32: there is no window manager to tell and no shell: SetWindowPos
+ *    succeeds (the form has set TopMost itself), SendMessage (the text box's cue banner) is
+ *    not handled and answers 0, and SHGetFileInfo finds no icon for any path.
  *
  * Only the entry points reached without a device are here. Errors are set in errno, which Mono
  * hands on as the last Win32 error. kernel32 (CreateFile, ReadFile, WriteFile) is reached only
@@ -17,6 +21,7 @@
 #include <errno.h>
 #include <stdint.h>
 #include <stdlib.h>
+#include <string.h>
 #include <unistd.h>
 
 #define WIN_FALSE 0
@@ -175,4 +180,45 @@ int32_t WTSEnumerateProcesses(void *server, uint32_t reserved, uint32_t version,
 void WTSFreeMemory(void *memory)
 {
     free(memory);
+}
+
+/* user32.dll */
+
+int32_t SetWindowPos(void *hwnd, void *hwnd_insert_after, int32_t x, int32_t y, int32_t cx,
+                     int32_t cy, uint32_t flags)
+{
+    (void)hwnd_insert_after;
+    (void)x;
+    (void)y;
+    (void)cx;
+    (void)cy;
+    (void)flags;
+    if (hwnd == NULL) {
+        errno = ERROR_INVALID_HANDLE;
+        return WIN_FALSE;
+    }
+    return WIN_TRUE;
+}
+
+intptr_t SendMessage(void *hwnd, uint32_t msg, intptr_t wparam, const char *lparam)
+{
+    (void)hwnd;
+    (void)msg;
+    (void)wparam;
+    (void)lparam;
+    return 0;
+}
+
+/* shell32.dll */
+
+uintptr_t SHGetFileInfo(const char *path, uint32_t file_attributes, void *file_info,
+                        uint32_t file_info_size, uint32_t flags)
+{
+    (void)path;
+    (void)file_attributes;
+    (void)flags;
+    /* No icon, no index, no names: the whole SHFILEINFO stays empty. */
+    if (file_info != NULL)
+        memset(file_info, 0, file_info_size);
+    return 0;
 }
