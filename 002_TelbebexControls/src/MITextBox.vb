@@ -202,8 +202,9 @@ Public Class MITextBox : Inherits TextBox
         ' box.
         bFlag = True
         Me.Focus()
-        ' SendWait delivers F4 to the focused window, which is why focus returns to the box first.
-        SendKeys.SendWait("{F4}")
+        ' The box gets F4 as if typed there: its KeyDown handlers run (SendKeys would deliver
+        ' F4 as the letter S under Mono).
+        Me.OnKeyDown(New KeyEventArgs(Keys.F4))
         bFlag = False
     End Sub
 

@@ -272,8 +272,8 @@ Public Class SkinManager
 
 #Region "Painting"
     ''' <summary>
-    ''' Draws the owner in the given state: a button, check box, radio button or combo-box arrow in
-    ''' the system look; other controls are left as they painted themselves.
+    ''' Draws the owner in the given state: a button, check box, radio button, combo-box arrow or
+    ''' tab control in the system look; other controls are left as they painted themselves.
     ''' </summary>
     Public Sub DrawControl(ByVal state As Style, ByVal g As Graphics, Optional ByVal isAcceptButton As Boolean = False)
         Dim ctrl As Control = TryCast(m_Owner, Control)
@@ -288,12 +288,36 @@ Public Class SkinManager
             ControlPaint.DrawRadioButton(g, 0, (ctrl.Height - 13) \ 2, 13, 13, GetButtonState(enabled, pressed, checked))
         ElseIf TypeOf ctrl Is CheckBox Then
             ControlPaint.DrawCheckBox(g, 0, (ctrl.Height - 13) \ 2, 13, 13, GetButtonState(enabled, pressed, checked))
+        ElseIf TypeOf ctrl Is TabControl Then
+            DrawTabs(CType(ctrl, TabControl), g)
         ElseIf TypeOf ctrl Is ButtonBase Then
             ControlPaint.DrawButton(g, ctrl.ClientRectangle, GetButtonState(enabled, pressed, False))
             If isAcceptButton OrElse hover Then
                 ControlPaint.DrawBorder(g, ctrl.ClientRectangle, SystemColors.Highlight, ButtonBorderStyle.Solid)
             End If
         End If
+    End Sub
+
+    ''' <summary>
+    ''' A user-painted tab control draws nothing of its own: a raised frame round the pages and
+    ''' each tab's caption in a raised frame, the selected tab last, open onto its page.
+    ''' </summary>
+    Private Shared Sub DrawTabs(ByVal tabs As TabControl, ByVal g As Graphics)
+        Dim pages As Rectangle = tabs.DisplayRectangle
+        pages.Inflate(2, 2)
+        ControlPaint.DrawBorder3D(g, pages, Border3DStyle.Raised)
+        For i As Integer = 0 To tabs.TabCount - 1
+            If i <> tabs.SelectedIndex Then DrawTab(tabs, i, g)
+        Next
+        If tabs.SelectedIndex >= 0 Then DrawTab(tabs, tabs.SelectedIndex, g)
+    End Sub
+
+    Private Shared Sub DrawTab(ByVal tabs As TabControl, ByVal index As Integer, ByVal g As Graphics)
+        Dim r As Rectangle = tabs.GetTabRect(index)
+        If index = tabs.SelectedIndex Then r.Height += 2
+        g.FillRectangle(SystemBrushes.Control, r)
+        ControlPaint.DrawBorder3D(g, r, Border3DStyle.Raised, Border3DSide.Left Or Border3DSide.Top Or Border3DSide.Right)
+        TextRenderer.DrawText(g, tabs.TabPages(index).Text, tabs.Font, r, tabs.ForeColor, TextFormatFlags.HorizontalCenter Or TextFormatFlags.VerticalCenter)
     End Sub
 
     Private Shared Function GetButtonState(ByVal enabled As Boolean, ByVal pressed As Boolean, ByVal checked As Boolean) As ButtonState
