@@ -6,7 +6,7 @@ Imports System.Security.Permissions
 ''' walking off the last cell of the last row can raise AddNewRow.
 ''' </summary>
 Public Class MIDataGridViewOperations
-    Inherits DataGridView
+    Inherits MIDataGridView
 
 #Region " Delegates and Events"
 

@@ -109,4 +109,27 @@ Public Class MITooltipEnabledChangedEventArgs
     End Property
 #End Region '#Region "Properties"
 End Class
+''' <summary>
+''' Carries the button under the pointer, or Nothing once the pointer has left the buttons.
+''' </summary>
+Public Class MIToolBarHoverEventArgs
+    Inherits EventArgs
+#Region "Declarations"
+    Private m_button As MIToolBarButton
+#End Region '#Region "Declarations"
+
+#Region "Constructors"
+    Public Sub New(ByVal btn As MIToolBarButton)
+        m_button = btn
+    End Sub
+#End Region
+
+#Region "Properties"
+    Public ReadOnly Property Button() As MIToolBarButton
+        Get
+            Return m_button
+        End Get
+    End Property
+#End Region
+End Class
 #End Region 'Additional Event Args

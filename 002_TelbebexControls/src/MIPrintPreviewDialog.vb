@@ -8,6 +8,9 @@ Partial Public Class MIPrintPreviewDialog
 
 #Region " Property "
     Private WithEvents tlstrpPrint As ToolStripItem
+    ' Under Mono the base dialog has a ToolBar, whose first button prints, in place of the tool
+    ' strip.
+    Private WithEvents tlbPrint As ToolBar
 #End Region
 
 #Region " Public "
@@ -31,7 +34,13 @@ Partial Public Class MIPrintPreviewDialog
     Private Sub InitializeMe()
         ' Looks up the base dialog's toolbar and its print button by their internal names, so the
         ' MouseDown handler below is attached to that button.
-        tlstrpPrint = CType(Controls("toolStrip1"), ToolStrip).Items("printToolStripButton")
+        If TypeOf Controls("toolStrip1") Is ToolStrip Then
+            tlstrpPrint = CType(Controls("toolStrip1"), ToolStrip).Items("printToolStripButton")
+        Else
+            For Each ctl As Control In Controls
+                If TypeOf ctl Is ToolBar Then tlbPrint = CType(ctl, ToolBar)
+            Next
+        End If
 
     End Sub
 
@@ -47,7 +56,19 @@ Partial Public Class MIPrintPreviewDialog
         If Not DesignMode Then
             ' Reads the base class's non-public toolbar field through reflection. The public
             ' Controls collection does not expose the toolbar's items here.
-            Dim strct As ToolStrip = CType(GetType(PrintPreviewDialog).GetField("toolStrip1", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.NonPublic).GetValue(Me), ToolStrip)
+            Dim fldStrip As Reflection.FieldInfo = GetType(PrintPreviewDialog).GetField("toolStrip1", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.NonPublic)
+            Dim strct As New ToolStrip
+            ' Under Mono there is no such field; its ToolBar's buttons stand in the same order up to
+            ' the second separator and get the same texts.
+            If fldStrip IsNot Nothing Then
+                strct = CType(fldStrip.GetValue(Me), ToolStrip)
+            ElseIf tlbPrint IsNot Nothing Then
+                For b As Integer = 0 To tlbPrint.Buttons.Count - 1
+                    If tlbPrint.Buttons(b).Style <> ToolBarButtonStyle.Separator Then
+                        tlbPrint.Buttons(b).ToolTipText = Resources.Dictionary.GetResource("strBtnToolBar" & b.ToString)
+                    End If
+                Next
+            End If
             Dim i As Integer
             'Добавяне на ToolTips към бутоните от toolbar-а
             For i = 0 To strct.Items.Count - 1
@@ -75,6 +96,10 @@ Partial Public Class MIPrintPreviewDialog
         End If
         Common.CommonModule.SetHelpKeyword(Me, Resources.Dictionary.GetResource("strHelpPrintPreviewDialog"))
         Me.Icon = New System.Drawing.Icon(Me.GetType().Assembly.GetManifestResourceStream("Printer.ico"))
+    End Sub
+
+    Private Sub OntlbPrintButtonClick(ByVal sender As Object, ByVal e As ToolBarButtonClickEventArgs) Handles tlbPrint.ButtonClick
+        If tlbPrint.Buttons.IndexOf(e.Button) = 0 Then OntlstrpPrintMouseDown(sender, Nothing)
     End Sub
 
     ''' <summary>

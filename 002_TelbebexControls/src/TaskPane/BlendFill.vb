@@ -63,13 +63,13 @@ Public Class BlendFill
         End If
       Case BlendStyle.Vertical
         Return 90
-      Case BlendStyle.DiagonalUp
+      Case BlendStyle.ForwardDiagonal
         If in_reverseForRTL Then
           Return 135
         Else
           Return 45
         End If
-      Case BlendStyle.DiagonalDown
+      Case BlendStyle.BackwardDiagonal
         If in_reverseForRTL Then
           Return 45
         Else

@@ -187,10 +187,11 @@ Public Class MainCaptionBar
   Protected Overrides Sub OnMouseClick(ByVal e As System.Windows.Forms.MouseEventArgs)
     If inXRegion(e.Location) Then
 
-      ' This collapses Panel2 only when the third ancestor is a SplitContainer. Otherwise the
-      ' click does nothing.
+      ' A pane in a SplitContainer's panel collapses Panel2; any other pane hides itself.
       If TypeOf (Me.Parent.Parent.Parent) Is SplitContainer Then
         CType(Me.Parent.Parent.Parent, SplitContainer).Panel2Collapsed = True
+      Else
+        m_TaskPane.Visible = False
       End If
     End If
     MyBase.OnMouseClick(e)

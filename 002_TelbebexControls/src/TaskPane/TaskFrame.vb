@@ -3,6 +3,7 @@ Imports System.Design
 Imports System.Windows.Forms.Design
 
 Namespace TaskPane
+<System.ComponentModel.Designer(GetType(Design.TaskFrameDesigner))> _
 Partial Public Class TaskFrame
     Inherits Panel
 

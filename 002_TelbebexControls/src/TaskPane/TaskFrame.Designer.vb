@@ -1,5 +1,6 @@
-Partial Class MITaskPane
-    Inherits System.ComponentModel.Component
+Namespace TaskPane
+Partial Class TaskFrame
+    Inherits System.Windows.Forms.Panel
 
     Public Sub New(ByVal Container As System.ComponentModel.IContainer)
         MyClass.New()
@@ -12,8 +13,8 @@ Partial Class MITaskPane
 
         'This call is required by the Component Designer.
         InitializeComponent()
-        'Add any initialization after the InitializeComponent() call
 
+        'Add any initialization after the InitializeComponent() call
 
     End Sub
 
@@ -31,11 +32,12 @@ Partial Class MITaskPane
     Private components As System.ComponentModel.IContainer
 
     ''NOTE: The following procedure is required by the Component Designer
-    ''It can be modified using the Component Designer.  Do not modify it
-    ''using the code editor.
+    ''It can be modified using the Component Designer.  
+    ''Do not modify it using the code editor.
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
         Me.components = New System.ComponentModel.Container()
     End Sub
 
 End Class
+End Namespace

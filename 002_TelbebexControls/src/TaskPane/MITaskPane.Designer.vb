@@ -1,5 +1,6 @@
-Partial Class TaskFrame
-    Inherits System.ComponentModel.Component
+Namespace TaskPane
+Partial Public Class MITaskPane
+    Inherits System.Windows.Forms.Panel
 
     Public Sub New(ByVal Container As System.ComponentModel.IContainer)
         MyClass.New()
@@ -12,8 +13,10 @@ Partial Class TaskFrame
 
         'This call is required by the Component Designer.
         InitializeComponent()
-
         'Add any initialization after the InitializeComponent() call
+        ' The caption bar makes itself the pane's first child.
+        m_captionBar = New MainCaptionBar(Me)
+
 
     End Sub
 
@@ -31,11 +34,12 @@ Partial Class TaskFrame
     Private components As System.ComponentModel.IContainer
 
     ''NOTE: The following procedure is required by the Component Designer
-    ''It can be modified using the Component Designer.  
-    ''Do not modify it using the code editor.
+    ''It can be modified using the Component Designer.  Do not modify it
+    ''using the code editor.
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
         Me.components = New System.ComponentModel.Container()
     End Sub
 
 End Class
+End Namespace

@@ -1,2 +1,0 @@
-Partial Class MITaskPane
-End Class

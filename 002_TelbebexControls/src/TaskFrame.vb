@@ -1,2 +1,0 @@
-Partial Class TaskFrame
-End Class
