@@ -24,6 +24,12 @@ Public Class MIDataGridView
     Private m_readerFirstRow As Integer = -1
 #End Region
 
+    Public Sub New()
+        MyBase.New()
+        ' The grids add rows only through their own code, never through the built-in new row.
+        Me.AllowUserToAddRows = False
+    End Sub
+
 #Region " Properties"
     <DefaultValue(GetType(DataGridViewType), "Editable")> _
     Public Property Type() As DataGridViewType

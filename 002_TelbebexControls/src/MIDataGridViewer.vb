@@ -190,6 +190,9 @@ Partial Public Class MIDataGridViewer
         If TaskPane.Visible Then
             ' With the designer sizes, 568 - 240 gives a 328-wide grid beside the pane.
             dgView.Width = Width - TaskPane.Width
+            ' Mono does not move an anchored control while it is hidden, so the pane is put
+            ' beside the grid here.
+            TaskPane.SetBounds(dgView.Width, dgView.Top, TaskPane.Width, dgView.Height)
         Else
             dgView.Width = Width
         End If
@@ -263,7 +266,12 @@ Partial Public Class MIDataGridViewer
 
             ' Freezing is refused for a column at or right of the last column on screen, because a
             ' frozen block that wide could not scroll.
-            Dim pinnedIndex As Integer = dgView.Columns.GetLastColumn(DataGridViewElementStates.Displayed, DataGridViewElementStates.None).DisplayIndex
+            ' Mono's GetLastColumn always gives Nothing, so the last displayed column is looked up
+            ' here.
+            Dim pinnedIndex As Integer = -1
+            For Each col As DataGridViewColumn In dgView.Columns
+                If col.Displayed AndAlso col.DisplayIndex > pinnedIndex Then pinnedIndex = col.DisplayIndex
+            Next
             ' This is captured before columns are unhidden: it holds the columns on screen plus
             ' the visible ones after the chosen column. Columns scrolled off to the left stay
             ' hidden while the freeze is active.
