@@ -157,7 +157,6 @@ Public Class MIPrintDataGridView
             headerFont = New Font(m_Datagrid.ColumnHeadersDefaultCellStyle.Font, FontStyle.Bold)
             printFont = System.Windows.Forms.Control.DefaultFont
 
-            PrintController = New StandardPrintController
             'Fix bug when Coulmn visible = False
             'Fix bug Bind n column after m (wrong order)
             columnsByDisplayIndex = New List(Of DataGridViewColumn)
@@ -177,8 +176,6 @@ Public Class MIPrintDataGridView
     End Sub
 
     Protected Overrides Sub OnPrintPage(ByVal ev As PrintPageEventArgs)
-        PrintController = New StandardPrintController
-
         MyBase.OnPrintPage(ev)
 
         If Not Cancel_print Then
