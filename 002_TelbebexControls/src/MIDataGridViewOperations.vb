@@ -233,13 +233,28 @@ Public Class MIDataGridViewOperations
                 Case Keys.PageDown
                     ' Jumps to the same column of the last row, but only if that one cell
                     ' qualifies. No search upward.
-                    ProcessNavigation(Me.Rows.GetRowCount(DataGridViewElementStates.None) - 1, Me.CurrentCell.ColumnIndex, enDirection.Downward, False)
+                    ProcessNavigation(Me.Rows.Count - 1, Me.CurrentCell.ColumnIndex, enDirection.Downward, False)
                     Me.m_allowNewRow = savedAllowNewRow
                     Return True
 
                 ' Swallowed: Home and End never move the current cell.
                 Case Keys.Home, Keys.End
                     Return True
+
+                ' Under Mono, Enter and Tab typed into a cell editor come here instead of through
+                ' ProcessDialogKey, so they take the same moves as ProcessDgvDialogKey. A Tab that
+                ' finds no cell goes on to the base.
+                Case Keys.Enter
+                    ProcessNavigation(Me.CurrentCell.RowIndex, Me.CurrentCell.ColumnIndex + 1, enDirection.Forward, Me.m_allowNewRow)
+                    Return True
+
+                Case Keys.Tab
+                    If e.Shift Then
+                        ProcessNavigation(Me.CurrentCell.RowIndex, Me.CurrentCell.ColumnIndex - 1, enDirection.Backward, Me.m_allowNewRow)
+                        Return True
+                    ElseIf ProcessNavigation(Me.CurrentCell.RowIndex, Me.CurrentCell.ColumnIndex + 1, enDirection.Forward, False) Then
+                        Return True
+                    End If
             End Select
         Catch
         End Try
@@ -249,6 +264,23 @@ Public Class MIDataGridViewOperations
         Return MyBase.ProcessDataGridViewKey(e)
 
     End Function
+
+    ''' <summary>
+    ''' Under Mono the cell editors keep Enter and Tab for themselves, so the grid takes them from
+    ''' the editor's KeyDown. Mono also hands the editor the keys the grid itself gets; those are
+    ''' left to the grid.
+    ''' </summary>
+    Protected Overrides Sub OnEditingControlShowing(ByVal e As DataGridViewEditingControlShowingEventArgs)
+        MyBase.OnEditingControlShowing(e)
+        RemoveHandler e.Control.KeyDown, AddressOf EditingControl_KeyDown
+        AddHandler e.Control.KeyDown, AddressOf EditingControl_KeyDown
+    End Sub
+
+    Private Sub EditingControl_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs)
+        If (e.KeyCode = Keys.Enter OrElse e.KeyCode = Keys.Tab) AndAlso CType(sender, Control).Focused Then
+            e.Handled = ProcessDataGridViewKey(e)
+        End If
+    End Sub
 
     Protected Overrides Sub Dispose(ByVal disposing As Boolean)
         ' Must run before the base dispose so the handler is detached while the grid is still
@@ -401,6 +433,7 @@ Public Class MIDataGridViewOperations
     End Sub
 
     ''' <summary>
+    ''' Rows.Count and Columns.Count stand for the counts with no filter, which Mono gives as 0.
     ''' Recursive, by column Index, not display order. Read-only or hidden cells are skipped,
     ''' and forward moves wrap to the next row. Results of inner recursive calls are not passed
     ''' up, so False comes back only when this call itself leaves the last column of the last
@@ -410,8 +443,8 @@ Public Class MIDataGridViewOperations
         Try
             Select Case direction
                 Case enDirection.Forward
-                    If currentColIndex > Me.Columns.GetColumnCount(DataGridViewElementStates.None) - 1 Then
-                        If currentRowIndex = Me.Rows.GetRowCount(DataGridViewElementStates.None) - 1 Then
+                    If currentColIndex > Me.Columns.Count - 1 Then
+                        If currentRowIndex = Me.Rows.Count - 1 Then
                             If allowAdd Then
                                 RaiseEvent AddNewRow(Me, EventArgs.Empty)
                                 ' Assumes the handler appended a row at currentRowIndex + 1.
@@ -446,7 +479,7 @@ Public Class MIDataGridViewOperations
                     Else
                         ' At row 0 the move stops without changing the current cell.
                         If currentRowIndex > 0 Then
-                            ProcessNavigation(currentRowIndex - 1, Me.Columns.GetColumnCount(DataGridViewElementStates.None) - 1, direction, allowAdd)
+                            ProcessNavigation(currentRowIndex - 1, Me.Columns.Count - 1, direction, allowAdd)
                         End If
                     End If
                     Exit Select
@@ -454,7 +487,7 @@ Public Class MIDataGridViewOperations
                 Case enDirection.Downward
                     ' One step only. AndAlso prevents indexing past the last row, and a target
                     ' that fails the check leaves the cursor in place.
-                    If currentRowIndex <= Me.Rows.GetRowCount(DataGridViewElementStates.None) - 1 AndAlso (Not Me.Rows(currentRowIndex).Cells(currentColIndex).ReadOnly OrElse Not Me.Rows(currentRowIndex).Cells(currentColIndex).Visible) Then
+                    If currentRowIndex <= Me.Rows.Count - 1 AndAlso (Not Me.Rows(currentRowIndex).Cells(currentColIndex).ReadOnly OrElse Not Me.Rows(currentRowIndex).Cells(currentColIndex).Visible) Then
                         Me.CurrentCell = Me.Rows(currentRowIndex).Cells(currentColIndex)
                     End If
                     Exit Select
