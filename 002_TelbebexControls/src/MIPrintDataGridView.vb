@@ -78,10 +78,7 @@ Public Class MIPrintDataGridView
     ''' </summary>
     Protected Overrides Sub Dispose(disposing As Boolean)
         If disposing Then
-            'Dispose any managed objects here.
-            If Not IsNothing(printFont) Then
-                printFont.Dispose()
-            End If
+            'Dispose any managed objects here. printFont is the shared Control.DefaultFont and stays.
             If Not IsNothing(headerFont) Then
                 headerFont.Dispose()
             End If

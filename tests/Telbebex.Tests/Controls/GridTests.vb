@@ -1,0 +1,264 @@
+Imports System.Drawing.Printing
+Imports System.Globalization
+Imports System.Threading
+Imports Telbebex.Controls
+
+''' <summary>
+''' The report grid viewer, its task pane, grid printing and preview, and the data-entry grids,
+''' each shown on a form under Xvfb.
+''' </summary>
+Public Class GridTests
+
+    Private Shared Function ReportTable() As DataTable
+        Dim t As New DataTable("Report")
+        t.Columns.Add("Name", GetType(String))
+        t.Columns.Add("Qty", GetType(Integer))
+        t.Columns.Add("IsTotal", GetType(Integer))
+        t.Rows.Add("Apples", 3, 0)
+        t.Rows.Add("Pears", 0, 0)
+        t.Rows.Add("Total", 3, 1)
+        Return t
+    End Function
+
+    Private Shared Function ShowViewer(ByVal f As Form) As MIDataGridViewer
+        Dim v As New MIDataGridViewer With {.Dock = DockStyle.Fill}
+        f.Size = New Size(700, 400)
+        f.Controls.Add(v)
+        v.Grid.DataSource = ReportTable()
+        f.Show()
+        Ui.Pump()
+        Return v
+    End Function
+
+    <Fact>
+    Public Sub ViewerShowsRowsTotalsAndFreezeAndRaisesItsToolBarRequests()
+        Using f As New Form
+            Dim v As MIDataGridViewer = ShowViewer(f)
+            v.HideZeroValues = True
+            Dim raised As New List(Of String)
+            AddHandler v.m_Close, Sub() raised.Add("Exit")
+            AddHandler v.Print, Sub(e) raised.Add("Print")
+            AddHandler v.Export_Click, Sub(t) raised.Add(t)
+            AddHandler v.m_MakeMDIChild, Sub() raised.Add("MDI")
+            Assert.Equal(3, v.Grid.Rows.Count)
+            Assert.Equal("", v.Grid.Rows(1).Cells("Qty").FormattedValue)
+            Using bmp As New Bitmap(v.Grid.Width, v.Grid.Height)
+                v.Grid.DrawToBitmap(bmp, New Rectangle(Point.Empty, bmp.Size))
+                Dim r As Rectangle = v.Grid.GetCellDisplayRectangle(0, 2, False)
+                Assert.Equal(Color.SlateGray.ToArgb, bmp.GetPixel(r.Right - 3, r.Top + 3).ToArgb)
+            End Using
+
+            Dim freeze As ToolStripMenuItem = CType(v.Grid.Columns(0).HeaderCell.ContextMenuStrip.Items("Freeze"), ToolStripMenuItem)
+            freeze.PerformClick()
+            Assert.True(v.Grid.Columns(0).Frozen)
+
+            Dim bar As ToolBar = v.ReportToolBar
+            For i As Integer = 0 To 4
+                Ui.CallProtected(bar, "OnButtonClick", New ToolBarButtonClickEventArgs(bar.Buttons(i)))
+            Next
+            Assert.Equal({"Exit", "Print", "Excel2003", "MDI"}, raised.ToArray)
+            Assert.True(v.TaskPane.Visible)
+            Assert.Equal(v.Width - v.TaskPane.Width, v.Grid.Width)
+            Assert.Equal(v.Grid.Width, v.TaskPane.Left)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub TaskPaneCrossHidesThePaneOrCollapsesItsSplitPanel()
+        Using f As New Form
+            Dim v As MIDataGridViewer = ShowViewer(f)
+            v.TaskPane.Visible = True
+            Ui.Pump()
+            Dim caption As Control = v.TaskPane.Controls(0)
+            Dim cross As New MouseEventArgs(MouseButtons.Left, 1, caption.Width - 7, caption.Height - 7, 0)
+            Ui.CallProtected(caption, "OnMouseClick", cross)
+            Assert.False(v.TaskPane.Visible)
+            Assert.Equal(v.Width, v.Grid.Width)
+            Assert.False(v.ReportToolBar.Buttons(4).Pushed)
+
+            Dim split As New SplitContainer With {.Dock = DockStyle.Fill}
+            Dim pane As New Telbebex.Controls.TaskPane.MITaskPane With {.Dock = DockStyle.Fill}
+            f.Controls.Add(split)
+            split.Panel2.Controls.Add(pane)
+            Ui.Pump()
+            caption = pane.Controls(0)
+            Ui.CallProtected(caption, "OnMouseClick", New MouseEventArgs(MouseButtons.Left, 1, caption.Width - 7, caption.Height - 7, 0))
+            Assert.True(split.Panel2Collapsed)
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Mono's preview controller refuses to start without an installed printer, so the pages
+    ''' are drawn as a preview does it: BeginPrint, then PrintPage onto a page bitmap while more
+    ''' pages follow.
+    ''' </summary>
+    <Fact>
+    Public Sub PrintedPagesHaveTitleHeaderRowsInDisplayOrderTotalsAndASecondColumnBlock()
+        Using f As New Form
+            Dim g As New DataGridView With {.Dock = DockStyle.Fill, .AutoGenerateColumns = False}
+            f.Controls.Add(g)
+            Dim widths() As Integer = {300, 200, 250, 150}
+            For Each name As String In {"B", "A", "C", "D"}
+                g.Columns.Add(New DataGridViewTextBoxColumn With {.Name = name, .DataPropertyName = name, .HeaderText = name, .Width = widths(g.Columns.Count)})
+            Next
+            g.Columns.Add(New DataGridViewTextBoxColumn With {.DataPropertyName = "IsTotal", .Visible = False})
+            Dim t As New DataTable("Report")
+            For Each name As String In {"A", "B", "C", "D"}
+                t.Columns.Add(name, GetType(String))
+            Next
+            t.Columns.Add("IsTotal", GetType(Integer))
+            t.Rows.Add("a", "b", "c", "d", 0)
+            t.Rows.Add("ta", "tb", "tc", "td", 1)
+            g.DataSource = t.DefaultView
+            f.Show()
+            Ui.Pump()
+
+            Dim pages As New List(Of Bitmap)
+            Using doc As New MIPrintDataGridView(g, Nothing, "Stock")
+                Ui.CallProtected(doc, "OnBeginPrint", New PrintEventArgs)
+                Dim more As Boolean = True
+                While more AndAlso pages.Count < 5
+                    Dim page As New Bitmap(850, 1100)
+                    Using gr As Graphics = Graphics.FromImage(page)
+                        gr.Clear(Color.White)
+                        Dim ev As New PrintPageEventArgs(gr, New Rectangle(50, 50, 750, 1000), New Rectangle(0, 0, 850, 1100), doc.DefaultPageSettings)
+                        Ui.CallProtected(doc, "OnPrintPage", ev)
+                        more = ev.HasMorePages
+                    End Using
+                    pages.Add(page)
+                End While
+            End Using
+
+            ' B (300) and A (200) fit from x 50 to 550; C would reach 800 and starts the second
+            ' block, with D after it.
+            Assert.Equal(2, pages.Count)
+            Dim headerY As Integer = -1
+            For y As Integer = 60 To 200
+                If pages(0).GetPixel(51, y).ToArgb = Color.Black.ToArgb Then headerY = y : Exit For
+            Next
+            Assert.True(headerY > 60, "no header under the title")
+            Assert.True(HasDark(pages(0), 50, 50, 600, 15), "no title")
+            Dim rowY As Integer = headerY + 5
+            Assert.Equal(Color.Black.ToArgb, pages(0).GetPixel(350, rowY).ToArgb)
+            Assert.Equal(Color.Black.ToArgb, pages(0).GetPixel(550, rowY).ToArgb)
+            Assert.NotEqual(Color.Black.ToArgb, pages(0).GetPixel(600, rowY).ToArgb)
+            Assert.Equal(Color.Black.ToArgb, pages(1).GetPixel(300, rowY).ToArgb)
+            Assert.Equal(Color.Black.ToArgb, pages(1).GetPixel(450, rowY).ToArgb)
+            For Each page As Bitmap In pages
+                Assert.True(HasColor(page, Color.Gainsboro), "no total row")
+            Next
+        End Using
+    End Sub
+
+    Private Shared Function HasDark(ByVal bmp As Bitmap, ByVal x As Integer, ByVal y As Integer, ByVal w As Integer, ByVal h As Integer) As Boolean
+        For i As Integer = x To x + w - 1
+            For j As Integer = y To y + h - 1
+                If bmp.GetPixel(i, j).GetBrightness < 0.5 Then Return True
+            Next
+        Next
+        Return False
+    End Function
+
+    Private Shared Function HasColor(ByVal bmp As Bitmap, ByVal c As Color) As Boolean
+        For i As Integer = 0 To bmp.Width - 1 Step 3
+            For j As Integer = 0 To 300
+                If bmp.GetPixel(i, j).ToArgb = c.ToArgb Then Return True
+            Next
+        Next
+        Return False
+    End Function
+
+    ''' <summary>
+    ''' Mono's preview cannot render without an installed printer and says so in a message box,
+    ''' which is closed here; its tool bar's print button must open the printer choice first.
+    ''' </summary>
+    <Fact>
+    Public Sub PreviewDialogPrintAsksForThePrinterFirst()
+        Thread.CurrentThread.CurrentUICulture = New CultureInfo("bg-BG")
+        Dim doc As New PrintDocument
+        Dim printerName As String = doc.PrinterSettings.PrinterName
+        Using dlg As New MIPrintPreviewDialog
+            dlg.Document = doc
+            Dim tooltip As String = Nothing
+            Dim chooserItems As Integer = -1
+            Dim chooser As New System.Windows.Forms.Timer With {.Interval = 300}
+            AddHandler chooser.Tick, Sub()
+                                         Dim cp As Form = Application.OpenForms("ChoosePrinterForm")
+                                         If cp Is Nothing Then Return
+                                         chooser.Stop()
+                                         chooserItems = CType(cp.Controls("cmbPrinters"), ComboBox).Items.Count
+                                         Assert.Equal(String.Empty, CType(cp, ChoosePrinterForm).SelectedPrinter)
+                                         CType(cp.Controls("btnCancel"), Button).PerformClick()
+                                     End Sub
+            Dim driver As New System.Windows.Forms.Timer With {.Interval = 300}
+            AddHandler driver.Tick, Sub()
+                                        driver.Stop()
+                                        For Each other As Form In New List(Of Form)(Application.OpenForms.Cast(Of Form))
+                                            If other.GetType.Name = "MessageBoxForm" OrElse other.GetType.Name = "PrintingDialog" Then other.Close()
+                                        Next
+                                        Dim bar As ToolBar = dlg.Controls.OfType(Of ToolBar).First
+                                        tooltip = bar.Buttons(0).ToolTipText
+                                        chooser.Start()
+                                        Ui.CallProtected(bar, "OnButtonClick", New ToolBarButtonClickEventArgs(bar.Buttons(0)))
+                                        dlg.Close()
+                                    End Sub
+            driver.Start()
+            dlg.ShowDialog()
+            Assert.Equal("Печат", tooltip)
+            Assert.Equal(PrinterSettings.InstalledPrinters.Count, chooserItems)
+            Assert.Equal(printerName, doc.PrinterSettings.PrinterName)
+        End Using
+    End Sub
+
+    Private Shared Function DataEntryGrid(ByVal f As Form) As MIDataGridViewOperations
+        Dim g As New MIDataGridViewOperations With {.Dock = DockStyle.Fill}
+        f.Controls.Add(g)
+        g.Columns.Add(New DataGridViewTextBoxColumn With {.Name = "Code"})
+        g.Columns.Add(New DataGridViewTextBoxColumn With {.Name = "Name", .ReadOnly = True})
+        g.Columns.Add(New MIDataGridViewTextBoxColumn(True) With {.Name = "Qty"})
+        g.Rows.Add("A", "x", 1)
+        g.Rows.Add("B", "y", 2)
+        f.Show()
+        g.CurrentCell = g.Rows(0).Cells(0)
+        Ui.Pump()
+        Return g
+    End Function
+
+    ''' <summary>
+    ''' A key typed into the cell editor, as it comes to the editor under Mono.
+    ''' </summary>
+    Private Shared Sub Press(ByVal g As DataGridView, ByVal key As Keys)
+        g.EditingControl.Focus()
+        Ui.CallProtected(g.EditingControl, "OnKeyDown", New KeyEventArgs(key))
+        Ui.Pump()
+    End Sub
+
+    <Fact>
+    Public Sub EnterAndTabMoveOverEditableCellsAndAddARowAtTheEnd()
+        Using f As New Form
+            Dim g As MIDataGridViewOperations = DataEntryGrid(f)
+            AddHandler g.AddNewRow, Sub(s, e) g.Rows.Add("", "", 0)
+            Press(g, Keys.Enter)
+            Assert.Equal(New Point(2, 0), g.CurrentCellAddress)
+            Press(g, Keys.Tab)
+            Assert.Equal(New Point(0, 1), g.CurrentCellAddress)
+            Press(g, Keys.Enter)
+            Press(g, Keys.Enter)
+            Assert.Equal(3, g.Rows.Count)
+            Assert.Equal(New Point(0, 2), g.CurrentCellAddress)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub CalculationColumnTurnsTheTypedExpressionIntoItsValue()
+        Using f As New Form
+            Dim g As MIDataGridViewOperations = DataEntryGrid(f)
+            g.CurrentCell = g.Rows(0).Cells(2)
+            Ui.Pump()
+            g.EditingControl.Text = "2*3+1"
+            Press(g, Keys.Enter)
+            Assert.Equal(7.0, g.Rows(0).Cells(2).Value)
+        End Using
+    End Sub
+
+End Class
