@@ -239,11 +239,11 @@ Public Class MIToolBar
 
     ''' <summary>
     ''' A button dropped from the customize dialog goes before the button under the pointer, or
-    ''' at the end. A button already on the bar is not added twice.
+    ''' at the end. A button already on the bar, or one of the same name, is not added twice.
     ''' </summary>
     Protected Overrides Sub OnDragDrop(ByVal drgevent As DragEventArgs)
         Dim btn As MIToolBarButton = TryCast(drgevent.Data.GetData(GetType(MIToolBarButton)), MIToolBarButton)
-        If btn IsNot Nothing AndAlso Not Buttons.Contains(btn) Then
+        If btn IsNot Nothing AndAlso Not Buttons.Contains(btn) AndAlso Not Buttons.ContainsKey(btn.Name) Then
             Dim target As ToolBarButton = ButtonAt(PointToClient(New Point(drgevent.X, drgevent.Y)))
             If target Is Nothing Then
                 Buttons.Add(btn)
