@@ -78,10 +78,7 @@ Public Class MIPrintDataGridView
     ''' </summary>
     Protected Overrides Sub Dispose(disposing As Boolean)
         If disposing Then
-            'Dispose any managed objects here.
-            If Not IsNothing(printFont) Then
-                printFont.Dispose()
-            End If
+            'Dispose any managed objects here. printFont is the shared Control.DefaultFont and stays.
             If Not IsNothing(headerFont) Then
                 headerFont.Dispose()
             End If
@@ -157,7 +154,6 @@ Public Class MIPrintDataGridView
             headerFont = New Font(m_Datagrid.ColumnHeadersDefaultCellStyle.Font, FontStyle.Bold)
             printFont = System.Windows.Forms.Control.DefaultFont
 
-            PrintController = New StandardPrintController
             'Fix bug when Coulmn visible = False
             'Fix bug Bind n column after m (wrong order)
             columnsByDisplayIndex = New List(Of DataGridViewColumn)
@@ -177,8 +173,6 @@ Public Class MIPrintDataGridView
     End Sub
 
     Protected Overrides Sub OnPrintPage(ByVal ev As PrintPageEventArgs)
-        PrintController = New StandardPrintController
-
         MyBase.OnPrintPage(ev)
 
         If Not Cancel_print Then
