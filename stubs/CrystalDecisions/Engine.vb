@@ -10,6 +10,7 @@ Namespace CrystalDecisions.CrystalReports.Engine
         Public Property Title As String = String.Empty
         Public ReadOnly Property Lines As New List(Of String)
 
+        ''' <summary>The title and the lines as UTF-8 text, whatever the format.</summary>
         Public Function ExportToStream(ByVal formatType As CrystalDecisions.Shared.ExportFormatType) As Stream
             Dim text As String = Title & vbCrLf & String.Join(vbCrLf, Lines)
             Return New MemoryStream(System.Text.Encoding.UTF8.GetBytes(text))
