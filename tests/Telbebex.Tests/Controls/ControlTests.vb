@@ -14,7 +14,7 @@ Public Class ControlTests
     Private Shared Sub Press(ByVal box As TextBox, ByVal text As String)
         For Each ch As Char In text
             Dim e As New KeyPressEventArgs(ch)
-            DialogTests.Raise(box, "OnKeyPress", e)
+            Raise(box, "OnKeyPress", e)
             If Not e.Handled Then box.SelectedText = e.KeyChar
         Next
     End Sub
@@ -27,11 +27,11 @@ Public Class ControlTests
             Press(box, "a-1.2.3-")
             Assert.Equal("-1.23", box.Text)
             box.Text = "-"
-            DialogTests.Raise(box, "OnValidating", New CancelEventArgs())
+            Raise(box, "OnValidating", New CancelEventArgs())
             Assert.Equal("0", box.Text)
             box.EnableEmpty = True
             box.Text = ""
-            DialogTests.Raise(box, "OnValidating", New CancelEventArgs())
+            Raise(box, "OnValidating", New CancelEventArgs())
             Assert.Equal("", box.Text)
         End Using
     End Sub

@@ -1,6 +1,5 @@
 Imports System.Globalization
 Imports System.Linq
-Imports System.Reflection
 Imports System.Threading
 Imports Telbebex.Controls
 Imports Telbebex.Resources
@@ -33,58 +32,8 @@ Public Class DialogTests
         Thread.CurrentThread.CurrentUICulture = m_UICulture
     End Sub
 
-    ''' <summary>
-    ''' Runs show with a timer that hands the form on top to the next step on each tick. A step
-    ''' runs after its tick has returned, as a step that opens a message box waits for it and a
-    ''' timer does not tick inside its own handler. A form still open after the last step, or
-    ''' whose step failed, is closed, so that a failing test ends; the failure is thrown then.
-    ''' </summary>
-    Friend Shared Function Drive(Of T)(ByVal show As Func(Of T), ByVal ParamArray steps() As Action(Of Form)) As T
-        Dim i As Integer
-        Dim failure As Exception = Nothing
-        Using tick As New System.Windows.Forms.Timer With {.Interval = 150}
-            AddHandler tick.Tick, Sub()
-                                      If Application.OpenForms.Count = 0 Then Return
-                                      Dim top As Form = Application.OpenForms(Application.OpenForms.Count - 1)
-                                      i += 1
-                                      If i > steps.Length OrElse failure IsNot Nothing Then top.Close() : Return
-                                      Dim current As Action(Of Form) = steps(i - 1)
-                                      top.BeginInvoke(Sub()
-                                                          Try
-                                                              current(top)
-                                                          Catch ex As Exception
-                                                              failure = ex
-                                                          End Try
-                                                      End Sub)
-                                  End Sub
-            tick.Start()
-            Drive = show()
-        End Using
-        If failure IsNot Nothing Then Throw New InvalidOperationException("A step failed", failure)
-    End Function
-
-    Friend Shared Function Find(ByVal parent As Control, ByVal name As String) As Control
-        Return parent.Controls.Find(name, True)(0)
-    End Function
-
-    Friend Shared Sub Click(ByVal parent As Control, ByVal name As String)
-        CType(Find(parent, name), Button).PerformClick()
-    End Sub
-
-    ''' <summary>
-    ''' Raises one of the control's own event methods (OnKeyDown, OnMouseDown, ...), as the
-    ''' window does when the user acts.
-    ''' </summary>
-    Friend Shared Sub Raise(ByVal target As Object, ByVal method As String, ByVal e As EventArgs)
-        target.GetType().GetMethod(method, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public, Nothing, New Type() {e.GetType()}, Nothing).Invoke(target, New Object() {e})
-    End Sub
-
-    ''' <summary>
-    ''' Notes what the message box on top says and presses its OK.
-    ''' </summary>
     Private Sub Answer(ByVal box As Form)
-        m_Messages.Add(Find(box, "lblMessage").Text)
-        Click(box, "btnOK")
+        m_Messages.Add(TakeMessage(box))
     End Sub
 
     Private Function Fill(ByVal box As String, ByVal text As String, ByVal button As String) As Action(Of Form)
@@ -179,10 +128,7 @@ Public Class DialogTests
             filter.DateRangeSelectedIndex = Telbebex.Common.CommonModule.DateFilterRange.Custom
             Assert.Equal(2, told)
             ' Custom opens the boxes; the browse button of a box picks its date in the calendar.
-            Drive(Function()
-                      filter.DateTo_Object.Browse_Button.PerformClick()
-                      Return 0
-                  End Function, Sub(calendar) Click(calendar, "btnToday"))
+            Drive(Sub() filter.DateTo_Object.Browse_Button.PerformClick(), Sub(calendar) Click(calendar, "btnToday"))
             Assert.Equal(3, told)
             Assert.Equal(Date.Today.ToString("yyyy-MM-dd"), filter.FormattedDateTo)
         End Using

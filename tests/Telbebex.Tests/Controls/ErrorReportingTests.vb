@@ -42,14 +42,13 @@ Public Class ErrorReportingTests
         Dim server As Process = StartServer(Path.Combine(folder, "reports"))
         Try
             Drive(Sub() ErrorReport.ShowError(failure, "Tests.Save", "caption"),
-                  Function(f)
-                      If Not TypeOf f Is ErrorReportingForm Then Return False
+                  Sub(f)
+                      Assert.IsType(Of ErrorReportingForm)(f)
                       f.Controls("tbName").Text = "Ivan Petrov"
                       f.Controls("tbEmail").Text = "ivan@example.com"
                       Assert.True(CType(f.Controls("chbAttachErrorLog"), CheckBox).Checked)
-                      ClickLater(f, "btnSend")
-                      Return True
-                  End Function)
+                      Click(f, "btnSend")
+                  End Sub)
         Finally
             server.Kill()
         End Try

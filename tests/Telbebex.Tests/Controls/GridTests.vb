@@ -26,7 +26,7 @@ Public Class GridTests
         f.Controls.Add(v)
         v.Grid.DataSource = ReportTable()
         f.Show()
-        Ui.Pump()
+        Pump()
         Return v
     End Function
 
@@ -54,7 +54,7 @@ Public Class GridTests
 
             Dim bar As ToolBar = v.ReportToolBar
             For i As Integer = 0 To 4
-                Ui.CallProtected(bar, "OnButtonClick", New ToolBarButtonClickEventArgs(bar.Buttons(i)))
+                Raise(bar, "OnButtonClick", New ToolBarButtonClickEventArgs(bar.Buttons(i)))
             Next
             Assert.Equal({"Exit", "Print", "Excel2003", "MDI"}, raised.ToArray)
             Assert.True(v.TaskPane.Visible)
@@ -68,10 +68,10 @@ Public Class GridTests
         Using f As New Form
             Dim v As MIDataGridViewer = ShowViewer(f)
             v.TaskPane.Visible = True
-            Ui.Pump()
+            Pump()
             Dim caption As Control = v.TaskPane.Controls(0)
             Dim cross As New MouseEventArgs(MouseButtons.Left, 1, caption.Width - 7, caption.Height - 7, 0)
-            Ui.CallProtected(caption, "OnMouseClick", cross)
+            Raise(caption, "OnMouseClick", cross)
             Assert.False(v.TaskPane.Visible)
             Assert.Equal(v.Width, v.Grid.Width)
             Assert.False(v.ReportToolBar.Buttons(4).Pushed)
@@ -80,9 +80,9 @@ Public Class GridTests
             Dim pane As New Telbebex.Controls.TaskPane.MITaskPane With {.Dock = DockStyle.Fill}
             f.Controls.Add(split)
             split.Panel2.Controls.Add(pane)
-            Ui.Pump()
+            Pump()
             caption = pane.Controls(0)
-            Ui.CallProtected(caption, "OnMouseClick", New MouseEventArgs(MouseButtons.Left, 1, caption.Width - 7, caption.Height - 7, 0))
+            Raise(caption, "OnMouseClick", New MouseEventArgs(MouseButtons.Left, 1, caption.Width - 7, caption.Height - 7, 0))
             Assert.True(split.Panel2Collapsed)
         End Using
     End Sub
@@ -111,18 +111,18 @@ Public Class GridTests
             t.Rows.Add("ta", "tb", "tc", "td", 1)
             g.DataSource = t.DefaultView
             f.Show()
-            Ui.Pump()
+            Pump()
 
             Dim pages As New List(Of Bitmap)
             Using doc As New MIPrintDataGridView(g, Nothing, "Stock")
-                Ui.CallProtected(doc, "OnBeginPrint", New PrintEventArgs)
+                Raise(doc, "OnBeginPrint", New PrintEventArgs)
                 Dim more As Boolean = True
                 While more AndAlso pages.Count < 5
                     Dim page As New Bitmap(850, 1100)
                     Using gr As Graphics = Graphics.FromImage(page)
                         gr.Clear(Color.White)
                         Dim ev As New PrintPageEventArgs(gr, New Rectangle(50, 50, 750, 1000), New Rectangle(0, 0, 850, 1100), doc.DefaultPageSettings)
-                        Ui.CallProtected(doc, "OnPrintPage", ev)
+                        Raise(doc, "OnPrintPage", ev)
                         more = ev.HasMorePages
                     End Using
                     pages.Add(page)
@@ -181,29 +181,21 @@ Public Class GridTests
             dlg.Document = doc
             Dim tooltip As String = Nothing
             Dim chooserItems As Integer = -1
-            Dim chooser As New System.Windows.Forms.Timer With {.Interval = 300}
-            AddHandler chooser.Tick, Sub()
-                                         Dim cp As Form = Application.OpenForms("ChoosePrinterForm")
-                                         If cp Is Nothing Then Return
-                                         chooser.Stop()
-                                         chooserItems = CType(cp.Controls("cmbPrinters"), ComboBox).Items.Count
-                                         Assert.Equal(String.Empty, CType(cp, ChoosePrinterForm).SelectedPrinter)
-                                         CType(cp.Controls("btnCancel"), Button).PerformClick()
-                                     End Sub
-            Dim driver As New System.Windows.Forms.Timer With {.Interval = 300}
-            AddHandler driver.Tick, Sub()
-                                        driver.Stop()
-                                        For Each other As Form In New List(Of Form)(Application.OpenForms.Cast(Of Form))
-                                            If other.GetType.Name = "MessageBoxForm" OrElse other.GetType.Name = "PrintingDialog" Then other.Close()
-                                        Next
-                                        Dim bar As ToolBar = dlg.Controls.OfType(Of ToolBar).First
-                                        tooltip = bar.Buttons(0).ToolTipText
-                                        chooser.Start()
-                                        Ui.CallProtected(bar, "OnButtonClick", New ToolBarButtonClickEventArgs(bar.Buttons(0)))
-                                        dlg.Close()
-                                    End Sub
-            driver.Start()
-            dlg.ShowDialog()
+            Drive(Function() dlg.ShowDialog(),
+                  Sub(top)
+                      For Each other As Form In New List(Of Form)(Application.OpenForms.Cast(Of Form))
+                          If other.GetType.Name = "MessageBoxForm" OrElse other.GetType.Name = "PrintingDialog" Then other.Close()
+                      Next
+                      Dim bar As ToolBar = dlg.Controls.OfType(Of ToolBar).First
+                      tooltip = bar.Buttons(0).ToolTipText
+                      Raise(bar, "OnButtonClick", New ToolBarButtonClickEventArgs(bar.Buttons(0)))
+                      dlg.Close()
+                  End Sub,
+                  Sub(cp)
+                      chooserItems = CType(Find(cp, "cmbPrinters"), ComboBox).Items.Count
+                      Assert.Equal(String.Empty, CType(cp, ChoosePrinterForm).SelectedPrinter)
+                      Click(cp, "btnCancel")
+                  End Sub)
             Assert.Equal("Печат", tooltip)
             Assert.Equal(PrinterSettings.InstalledPrinters.Count, chooserItems)
             Assert.Equal(printerName, doc.PrinterSettings.PrinterName)
@@ -220,7 +212,7 @@ Public Class GridTests
         g.Rows.Add("B", "y", 2)
         f.Show()
         g.CurrentCell = g.Rows(0).Cells(0)
-        Ui.Pump()
+        Pump()
         Return g
     End Function
 
@@ -229,8 +221,7 @@ Public Class GridTests
     ''' </summary>
     Private Shared Sub Press(ByVal g As DataGridView, ByVal key As Keys)
         g.EditingControl.Focus()
-        Ui.CallProtected(g.EditingControl, "OnKeyDown", New KeyEventArgs(key))
-        Ui.Pump()
+        Raise(g.EditingControl, "OnKeyDown", New KeyEventArgs(key))
     End Sub
 
     <Fact>
@@ -254,7 +245,7 @@ Public Class GridTests
         Using f As New Form
             Dim g As MIDataGridViewOperations = DataEntryGrid(f)
             g.CurrentCell = g.Rows(0).Cells(2)
-            Ui.Pump()
+            Pump()
             g.EditingControl.Text = "2*3+1"
             Press(g, Keys.Enter)
             Assert.Equal(7.0, g.Rows(0).Cells(2).Value)

@@ -1,45 +1,10 @@
 Imports System.Net.Mail
-Imports System.Reflection
 Imports System.Text
 Imports CrystalDecisions.CrystalReports.Engine
 Imports CrystalDecisions.Shared
 Imports Telbebex.Common
 Imports Telbebex.Controls
 Imports Telbebex.Resources
-
-''' <summary>Drives the modal dialogs that a call opens, one step per dialog, from a timer.</summary>
-Friend Module ReportDialogs
-
-    ''' <summary>Runs body; meanwhile each step in turn is offered the newest open form until it takes one.</summary>
-    Friend Sub Drive(ByVal body As Action, ByVal ParamArray steps As Func(Of Form, Boolean)())
-        Dim taken As Integer = 0
-        Dim last As Form = Nothing
-        Using t As New Timer With {.Interval = 100}
-            AddHandler t.Tick, Sub()
-                                   If taken = steps.Length OrElse Application.OpenForms.Count = 0 Then Return
-                                   Dim f As Form = Application.OpenForms(Application.OpenForms.Count - 1)
-                                   If f IsNot last AndAlso f.Visible AndAlso steps(taken)(f) Then last = f : taken += 1
-                               End Sub
-            t.Start()
-            body()
-        End Using
-        Assert.Equal(steps.Length, taken)
-    End Sub
-
-    ''' <summary>Clicks a button once the dialog's own handler has returned, so that a dialog it opens does not block the timer.</summary>
-    Friend Sub ClickLater(ByVal f As Form, ByVal button As String)
-        f.BeginInvoke(New Action(Sub() CType(f.Controls(button), Button).PerformClick()))
-    End Sub
-
-    ''' <summary>Takes an MIMessageBox: hands its text on and closes it with OK.</summary>
-    Friend Function TakeMessage(ByVal f As Form, ByVal text As Action(Of String)) As Boolean
-        If Not TypeOf f Is MessageBoxform Then Return False
-        text(f.Controls("lblMessage").Text)
-        ClickLater(f, "btnOK")
-        Return True
-    End Function
-
-End Module
 
 Public Class ReportTests
 
@@ -71,16 +36,14 @@ Public Class ReportTests
         CommonModule.EmailProperties.AttachmentFileName = "Sales.pdf"
         Using host As New Form
             Dim bar As ToolBar = CType(Viewer(host).Controls("ViewerToolbar"), ToolBar)
-            Dim onClick As MethodInfo = GetType(ToolBar).GetMethod("OnButtonClick", BindingFlags.NonPublic Or BindingFlags.Instance)
-            Drive(Sub() onClick.Invoke(bar, New Object() {New ToolBarButtonClickEventArgs(bar.Buttons(7))}),
-                  Function(f)
-                      If Not TypeOf f Is EmailBox Then Return False
+            Drive(Sub() Raise(bar, "OnButtonClick", New ToolBarButtonClickEventArgs(bar.Buttons(7))),
+                  Sub(f)
+                      Assert.IsType(Of EmailBox)(f)
                       f.Controls("tbEmail").Text = "client@example.com"
                       CType(f.Controls("cbFileFormat"), ComboBox).SelectedIndex = 1
-                      ClickLater(f, "btnOK")
-                      Return True
-                  End Function,
-                  Function(f) TakeMessage(f, Sub(t) shown = t))
+                      Click(f, "btnOK")
+                  End Sub,
+                  Sub(f) shown = TakeMessage(f))
         End Using
         Assert.Equal("client@example.com", sent.To)
         Assert.Equal("Sales.xls", sent.Attachments(0).FileName)
@@ -96,15 +59,14 @@ Public Class ReportTests
         Using host As New Form
             Dim zoomMenu As ContextMenu = CType(Viewer(host).Controls("ViewerToolbar"), ToolBar).Buttons(8).DropDownMenu
             Drive(Sub() zoomMenu.MenuItems(8).PerformClick(),
-                  Function(f)
-                      If f.GetType() IsNot GetType(MIForm) Then Return False
+                  Sub(f)
+                      Assert.IsType(Of MIForm)(f)
                       For Each c As Control In f.Controls
                           If TypeOf c Is MITextBox Then c.Text = "500"
                       Next
-                      f.BeginInvoke(New Action(Sub() CType(f.AcceptButton, Button).PerformClick()))
-                      Return True
-                  End Function,
-                  Function(f) TakeMessage(f, Sub(t) shown = t))
+                      CType(f.AcceptButton, Button).PerformClick()
+                  End Sub,
+                  Sub(f) shown = TakeMessage(f))
         End Using
         Assert.Equal("'500'" & Dictionary.GetResource("strInvalidZoomValue"), shown)
     End Sub
@@ -148,7 +110,7 @@ Public Class ReportTests
         mail.AttachmentStream.Position = 5
         CommonModule.EmailQueue.Clear()
         CommonModule.EmailQueue.Enqueue(mail)
-        Drive(Sub() Email.SendMailTask(), Function(f) TakeMessage(f, Sub(t) shown = t))
+        Drive(Sub() Email.SendMailTask(), Sub(f) shown = TakeMessage(f))
         Assert.Same(mail, sent)
         Assert.Equal("offer", attached)
         Assert.Equal(Dictionary.GetResource("strEmailSuccess"), shown)

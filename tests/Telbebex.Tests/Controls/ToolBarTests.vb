@@ -1,27 +1,6 @@
 Imports System.Globalization
-Imports System.Reflection
 Imports System.Threading
 Imports Telbebex.Controls
-
-''' <summary>
-''' Helpers of the control tests: pumping the message queue, and raising the protected event
-''' methods that stand for a mouse or key the test cannot make.
-''' </summary>
-Friend Module Ui
-    Public Sub Pump()
-        For i As Integer = 1 To 5
-            Application.DoEvents()
-            Thread.Sleep(20)
-        Next
-    End Sub
-
-    Public Sub CallProtected(ByVal target As Object, ByVal name As String, ByVal arg As Object)
-        Dim m As MethodInfo = target.GetType.GetMethod(name, BindingFlags.Instance Or BindingFlags.NonPublic, Nothing, {arg.GetType}, Nothing)
-        If m Is Nothing Then m = target.GetType.GetMethod(name, BindingFlags.Instance Or BindingFlags.NonPublic)
-        m.Invoke(target, {arg})
-        Pump()
-    End Sub
-End Module
 
 ''' <summary>
 ''' The dockable tool bar in a form: clicks, docking by dragging, and the customize dialog.
@@ -43,7 +22,7 @@ Public Class ToolBarTests
         bar.AddButton("btn2")
         f.Show()
         bar.Location = New Point(200, 150)
-        Ui.Pump()
+        Pump()
         Return bar
     End Function
 
@@ -53,14 +32,14 @@ Public Class ToolBarTests
     Private Shared Sub Drag(ByVal bar As Control, ByVal x As Integer, ByVal y As Integer, ByVal dx As Integer, ByVal dy As Integer)
         Dim start As Point = bar.PointToScreen(New Point(x, y))
         Cursor.Position = start
-        Ui.CallProtected(bar, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, x, y, 0))
+        Raise(bar, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, x, y, 0))
         For i As Integer = 1 To 10
             Cursor.Position = New Point(start.X + dx * i \ 10, start.Y + dy * i \ 10)
             Dim p As Point = bar.PointToClient(Cursor.Position)
-            Ui.CallProtected(bar, "OnMouseMove", New MouseEventArgs(MouseButtons.Left, 0, p.X, p.Y, 0))
+            Raise(bar, "OnMouseMove", New MouseEventArgs(MouseButtons.Left, 0, p.X, p.Y, 0))
         Next
         Dim q As Point = bar.PointToClient(Cursor.Position)
-        Ui.CallProtected(bar, "OnMouseUp", New MouseEventArgs(MouseButtons.Left, 1, q.X, q.Y, 0))
+        Raise(bar, "OnMouseUp", New MouseEventArgs(MouseButtons.Left, 1, q.X, q.Y, 0))
     End Sub
 
     <Fact>
@@ -71,8 +50,8 @@ Public Class ToolBarTests
             AddHandler bar.ButtonClick, Sub(s, e) clicked.Add(e.Button.Name)
             Dim tb As ToolBar = bar.ToolBar
             Dim r As Rectangle = tb.Buttons(1).Rectangle
-            Ui.CallProtected(tb, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, r.X + 5, r.Y + 5, 0))
-            Ui.CallProtected(tb, "OnMouseUp", New MouseEventArgs(MouseButtons.Left, 1, r.X + 5, r.Y + 5, 0))
+            Raise(tb, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, r.X + 5, r.Y + 5, 0))
+            Raise(tb, "OnMouseUp", New MouseEventArgs(MouseButtons.Left, 1, r.X + 5, r.Y + 5, 0))
             Assert.Equal({"btn2"}, clicked.ToArray)
 
             Drag(bar, 60, 8, 0, -150)
@@ -92,25 +71,24 @@ Public Class ToolBarTests
             Dim resets As Integer
             AddHandler bar.ToolBarReset, Sub(s, e) resets += 1
             bar.ShowCustomizeForm()
-            Ui.Pump()
+            Pump()
             Dim dlg As Form = Application.OpenForms("CustomizeButtonsForm")
-            Dim find As Func(Of String, Control) = Function(name) dlg.Controls.Find(name, True)(0)
 
-            CType(find("cmbDock"), ComboBox).SelectedIndex = 1
+            CType(Find(dlg, "cmbDock"), ComboBox).SelectedIndex = 1
             Assert.Equal(DockStyle.Bottom, bar.Dock)
-            CType(find("chbSmallIcons"), CheckBox).Checked = True
+            CType(Find(dlg, "chbSmallIcons"), CheckBox).Checked = True
             Assert.Equal(New Size(16, 16), bar.ToolBar.ImageSize)
             Assert.Equal(24, bar.Height)
-            CType(find("chbShowTooltips"), CheckBox).Checked = False
+            CType(Find(dlg, "chbShowTooltips"), CheckBox).Checked = False
             Assert.False(bar.ToolBar.ShowToolTips)
-            CType(find("chbShowToolBar"), CheckBox).Checked = False
+            CType(Find(dlg, "chbShowToolBar"), CheckBox).Checked = False
             Assert.False(bar.Visible)
 
-            CType(find("btnReset"), Button).PerformClick()
+            Click(dlg, "btnReset")
             Assert.Equal(1, resets)
             Assert.Equal({"btn0", "btn1"}, bar.ToolBar.Buttons.Cast(Of ToolBarButton).Select(Function(b) b.Name).ToArray)
-            CType(find("btnClose"), Button).PerformClick()
-            Ui.Pump()
+            Click(dlg, "btnClose")
+            Pump()
             Assert.Null(Application.OpenForms("CustomizeButtonsForm"))
         End Using
     End Sub
@@ -128,17 +106,17 @@ Public Class ToolBarTests
             AddHandler bar.ToolBarReset, Sub(s, e) resets += 1
             Dim tb As ToolBar = bar.ToolBar
             bar.ShowCustomizeForm()
-            Ui.Pump()
+            Pump()
             Dim dropped As MIToolBarButton = bar.AllButtons(1)
             Dim target As Point = tb.PointToScreen(New Point(tb.Buttons(1).Rectangle.X + 3, 5))
             For i As Integer = 1 To 2
-                Ui.CallProtected(tb, "OnDragDrop", New DragEventArgs(New DataObject(dropped), 0, target.X, target.Y, DragDropEffects.Move, DragDropEffects.Move))
+                Raise(tb, "OnDragDrop", New DragEventArgs(New DataObject(dropped), 0, target.X, target.Y, DragDropEffects.Move, DragDropEffects.Move))
             Next
             Assert.Equal({"btn0", "btn1", "btn2"}, tb.Buttons.Cast(Of ToolBarButton).Select(Function(b) b.Name).ToArray)
 
             Dim r As Rectangle = tb.Buttons(0).Rectangle
-            Ui.CallProtected(tb, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, r.X + 3, r.Y + 3, 0))
-            Ui.CallProtected(tb, "OnMouseUp", New MouseEventArgs(MouseButtons.Left, 1, r.X + 3, tb.Height + 40, 0))
+            Raise(tb, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, r.X + 3, r.Y + 3, 0))
+            Raise(tb, "OnMouseUp", New MouseEventArgs(MouseButtons.Left, 1, r.X + 3, tb.Height + 40, 0))
             Assert.Equal({"btn1", "btn2"}, tb.Buttons.Cast(Of ToolBarButton).Select(Function(b) b.Name).ToArray)
             Assert.Equal(1, resets)
             Application.OpenForms("CustomizeButtonsForm").Close()
