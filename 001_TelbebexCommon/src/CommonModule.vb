@@ -2196,7 +2196,7 @@ out:
       If dbConnection.DatabaseType = Data.Database.DatabaseTypes.MySQL Then
         Dim reader As IDataReader = dbConnection.ExecuteReader("SHOW variables LIKE 'auto_increment_increment'")
         If reader.Read() Then
-          offset = reader.GetInt32(1)
+          offset = CInt(reader.GetValue(1))
         End If
         reader.Close()
       End If

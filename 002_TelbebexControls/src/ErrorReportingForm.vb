@@ -351,7 +351,7 @@ Public Class ErrorReportingForm : Inherits MIForm
     ''' </summary>
     Private Sub AttachErrorLog()
 
-        Dim logPath As String = Path.Combine(CommonModule.GetApplicationDataPath(), "Error.log")
+        Dim logPath As String = Path.Combine(CommonModule.GetApplicationDataPath(), "Error.Log")
 
         ' Read failures are ignored; the report is then sent without a log.
         Try

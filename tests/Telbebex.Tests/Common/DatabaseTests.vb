@@ -27,7 +27,13 @@ Public Class DatabaseTests
 
     <Fact>
     Public Sub AutoIncrementOffsetIsTheServersIncrement()
-        Assert.Equal(1, CommonModule.GetAutoIncrementOffset(New Data.Database(ConnectionString)))
+        Dim db As New Data.Database(ConnectionString)
+        db.ExecuteScalar("SET GLOBAL auto_increment_increment = 3")
+        Try
+            Assert.Equal(3, CommonModule.GetAutoIncrementOffset(db))
+        Finally
+            db.ExecuteScalar("SET GLOBAL auto_increment_increment = 1")
+        End Try
     End Sub
 
 End Class

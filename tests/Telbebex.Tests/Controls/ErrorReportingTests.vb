@@ -31,8 +31,8 @@ Public Class ErrorReportingTests
         Dim folder As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
         Directory.CreateDirectory(folder)
         ErrorReport.AppPath = folder
-        ' The log that the form attaches, where the main program's ShowError writes it.
-        File.WriteAllText(Path.Combine(CommonModule.GetApplicationDataPath(), "Error.log"), "earlier errors")
+        ' The log that the form attaches, under the name and in the folder where the main program's ShowError writes it.
+        File.WriteAllText(Path.Combine(CommonModule.GetApplicationDataPath(), "Error.Log"), "earlier errors")
         Dim failure As Exception = Nothing
         Try
             Throw New InvalidOperationException("disk full")
