@@ -303,6 +303,9 @@ Friend Class CollapsedListBox
                     Return True
                 Case Keys.Enter
                     Try
+                        ' Under Mono a sent Tab moves no focus, so the next control in tab order
+                        ' is selected as the Tab would.
+                        If NativeMethods.OnMono Then FindForm().SelectNextControl(Me, True, True, True, True) : Return True
                         sendKeysStopper = True
                         SendKeys.SendWait("{TAB}")
                         sendKeysStopper = False

@@ -78,4 +78,18 @@ Public Class MIDataGridView
         MyBase.OnMouseUp(e)
     End Sub
 #End Region
+
+    ''' <summary>
+    ''' Mono opens no header cell's menu and sorts on a click of any button: there a right click
+    ''' on a column header shows that header's menu instead.
+    ''' </summary>
+    Protected Overrides Sub OnColumnHeaderMouseClick(ByVal e As DataGridViewCellMouseEventArgs)
+        Dim menu As ContextMenuStrip = Me.Columns(e.ColumnIndex).HeaderCell.ContextMenuStrip
+        If NativeMethods.OnMono AndAlso e.Button = MouseButtons.Right AndAlso menu IsNot Nothing Then
+            Dim cell As Rectangle = Me.GetCellDisplayRectangle(e.ColumnIndex, -1, False)
+            menu.Show(Me, cell.X + e.X, cell.Y + e.Y)
+        Else
+            MyBase.OnColumnHeaderMouseClick(e)
+        End If
+    End Sub
 End Class

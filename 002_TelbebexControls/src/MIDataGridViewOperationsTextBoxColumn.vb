@@ -63,9 +63,15 @@ Public Class TextBoxCell
     End Property
 
     Public Overrides Sub InitializeEditingControl(ByVal rowIndex As Integer, ByVal initialFormattedValue As Object, ByVal dataGridViewCellStyle As DataGridViewCellStyle)
-        MyBase.InitializeEditingControl(rowIndex, initialFormattedValue, dataGridViewCellStyle)
+        ' Mono's base puts its own text editor in place of the grid's MITextBox, so there the
+        ' editor is joined to the grid here.
+        If Not NativeMethods.OnMono Then MyBase.InitializeEditingControl(rowIndex, initialFormattedValue, dataGridViewCellStyle)
         ' The editing control must be an MITextBox, otherwise DirectCast throws.
         Dim ctl As MITextBox = DirectCast(DataGridView.EditingControl, MITextBox)
+        If NativeMethods.OnMono Then
+            DirectCast(ctl, IDataGridViewEditingControl).EditingControlDataGridView = DataGridView
+            ctl.MaxLength = MaxInputLength
+        End If
         If IsDBNull(Value) Then
             ' Writes "" into the cell's value, so a DBNull cell becomes an empty string once
             ' edited.
@@ -83,11 +89,12 @@ Public Class TextBoxCell
     End Sub
 
     Public Overrides Sub DetachEditingControl()
-        MyBase.DetachEditingControl()
         ' The grid reuses one editing control across cells. Clearing the autocomplete list
-        ' stops it carrying over to the next cell.
+        ' stops it carrying over to the next cell. It is cleared first, as Mono's base removes
+        ' the grid's editing control.
         DirectCast(DataGridView.EditingControl, TextBox).AutoCompleteCustomSource = Nothing
         DirectCast(DataGridView.EditingControl, TextBox).AutoCompleteMode = AutoCompleteMode.None
+        MyBase.DetachEditingControl()
     End Sub
 End Class
 

@@ -114,7 +114,13 @@ Partial Public Class MIPrintPreviewDialog
         Dim frmPrinter As New ChoosePrinterForm
         If frmPrinter.ShowDialog = Windows.Forms.DialogResult.OK Then
             Me.PrintPreviewControl.Document.PrinterSettings.PrinterName = CStr(frmPrinter.SelectedPrinter)
+            ' Mono's preview leaves its preview controller on the document, which would only draw
+            ' the preview again: the document then prints through a standard controller and gets
+            ' its own back afterwards.
+            Dim controller As Printing.PrintController = Me.PrintPreviewControl.Document.PrintController
+            If NativeMethods.OnMono Then Me.PrintPreviewControl.Document.PrintController = New Printing.StandardPrintController
             Me.PrintPreviewControl.Document.Print()
+            Me.PrintPreviewControl.Document.PrintController = controller
         End If
     End Sub
 #End Region

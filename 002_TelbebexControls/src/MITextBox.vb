@@ -243,6 +243,9 @@ Public Class MITextBox : Inherits TextBox
                     Me.SelectionStart = Text.Length : Me.SelectionLength = 0 : Return True
                 ' Enter is turned into a Tab so that focus moves to the next control.
                 Case Keys.Enter
+                    ' Under Mono a sent Tab moves no focus, so the next control in tab order is
+                    ' selected as the Tab would.
+                    If Telbebex.Controls.NativeMethods.OnMono Then FindForm().SelectNextControl(Me, True, True, True, True) : Return True
                     sendKeysStopper = True
                     SendKeys.SendWait("{TAB}") : sendKeysStopper = False : Return True 'Handles Case for Tab for SelectionTextBox
                 ' The Shift and Ctrl key-data values below are consumed and reach neither the edit

@@ -10,6 +10,11 @@ Friend NotInheritable Class NativeMethods
 
     Friend Shared ReadOnly HWND_TOPMOST As New IntPtr(-1)
 
+    ''' <summary>
+    ''' True under Mono, whose Windows Forms differs from .NET's where the controls adapt to it.
+    ''' </summary>
+    Friend Shared ReadOnly OnMono As Boolean = Type.GetType("Mono.Runtime") IsNot Nothing
+
     Private Const SHGFI_ICON As UInteger = &H100UI
     Private Const SHGFI_SMALLICON As UInteger = &H1UI
 

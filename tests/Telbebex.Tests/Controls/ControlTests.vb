@@ -76,6 +76,19 @@ Public Class ControlTests
     End Sub
 
     <Fact>
+    Public Sub EnterInTheOperationalBoxMovesTheFocusToTheNextBox()
+        Using f As New Form, box As New MITextBox With {.IsOperational = True}, nextBox As New TextBox With {.Top = 30}
+            f.Controls.AddRange({box, nextBox})
+            f.Show()
+            box.Focus()
+            ' Enter as the window hands it to the focused box.
+            Dim enter As Message = Message.Create(box.Handle, &H100, New IntPtr(Keys.Enter), IntPtr.Zero)
+            Assert.True(box.PreProcessMessage(enter))
+            Assert.Same(nextBox, f.ActiveControl)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub StatusBarShowsTheStatusAndTheProgress()
         Using f As New Form, bar As New MIStatusBar
             f.Controls.Add(bar)

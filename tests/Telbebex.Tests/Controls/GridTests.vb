@@ -20,18 +20,18 @@ Public Class GridTests
         Return t
     End Function
 
-    Private Shared Function ShowViewer(ByVal f As Form) As MIDataGridViewer
+    Private Shared Function ShowViewer(ByVal f As Form, Optional ByVal source As Object = Nothing) As MIDataGridViewer
         Dim v As New MIDataGridViewer With {.Dock = DockStyle.Fill}
         f.Size = New Size(700, 400)
         f.Controls.Add(v)
-        v.Grid.DataSource = ReportTable()
+        v.Grid.DataSource = If(source, ReportTable())
         f.Show()
         Pump()
         Return v
     End Function
 
     <Fact>
-    Public Sub ViewerShowsRowsTotalsAndFreezeAndRaisesItsToolBarRequests()
+    Public Sub ViewerShowsRowsAndTotalsAndRaisesItsToolBarRequests()
         Using f As New Form
             Dim v As MIDataGridViewer = ShowViewer(f)
             v.HideZeroValues = True
@@ -48,10 +48,6 @@ Public Class GridTests
                 Assert.Equal(Color.SlateGray.ToArgb, bmp.GetPixel(r.Right - 3, r.Top + 3).ToArgb)
             End Using
 
-            Dim freeze As ToolStripMenuItem = CType(v.Grid.Columns(0).HeaderCell.ContextMenuStrip.Items("Freeze"), ToolStripMenuItem)
-            freeze.PerformClick()
-            Assert.True(v.Grid.Columns(0).Frozen)
-
             Dim bar As ToolBar = v.ReportToolBar
             For i As Integer = 0 To 4
                 Raise(bar, "OnButtonClick", New ToolBarButtonClickEventArgs(bar.Buttons(i)))
@@ -60,6 +56,39 @@ Public Class GridTests
             Assert.True(v.TaskPane.Visible)
             Assert.Equal(v.Width - v.TaskPane.Width, v.Grid.Width)
             Assert.Equal(v.Grid.Width, v.TaskPane.Left)
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Right-clicks the column's header, as the user does, and chooses Freeze in the menu it opens.
+    ''' </summary>
+    Private Shared Function FreezeFromHeader(ByVal g As DataGridView, ByVal column As Integer) As ToolStripMenuItem
+        Dim header As Rectangle = g.GetCellDisplayRectangle(column, -1, False)
+        Raise(g, "OnMouseClick", New MouseEventArgs(MouseButtons.Right, 1, header.X + 5, header.Y + 5, 0))
+        Dim menu As ContextMenuStrip = g.Columns(column).HeaderCell.ContextMenuStrip
+        Assert.True(menu.Visible)
+        FreezeFromHeader = CType(menu.Items("Freeze"), ToolStripMenuItem)
+        FreezeFromHeader.PerformClick()
+        menu.Close()
+    End Function
+
+    <Fact>
+    Public Sub HeaderMenuFreezesTheColumnsUpToItButNotTheLastOnScreen()
+        Dim t As DataTable = ReportTable()
+        For i As Integer = 1 To 10
+            t.Columns.Add("Extra" & i, GetType(Integer))
+        Next
+        Using f As New Form
+            Dim g As DataGridView = ShowViewer(f, t).Grid
+            Assert.True(FreezeFromHeader(g, 1).Checked)
+            Assert.Null(g.SortedColumn)
+            Assert.True(g.Columns(1).Frozen)
+            Assert.False(g.Columns(2).Frozen)
+            Assert.Equal(10, g.Columns(1).DividerWidth)
+
+            Dim lastOnScreen As Integer = g.Columns.Cast(Of DataGridViewColumn).Last(Function(c) c.Displayed).Index
+            Assert.False(FreezeFromHeader(g, lastOnScreen).Checked)
+            Assert.False(g.Columns(lastOnScreen).Frozen)
         End Using
     End Sub
 
@@ -169,37 +198,44 @@ Public Class GridTests
     End Function
 
     ''' <summary>
-    ''' Mono's preview cannot render without an installed printer and says so in a message box,
-    ''' which is closed here; its tool bar's print button must open the printer choice first.
+    ''' The preview shows the grid's pages; its tool bar's print button asks for the printer first
+    ''' and then prints the pages there. CUPS's PDF printer (set up by .ci/run) keeps them as a
+    ''' file in the PDF folder of the user's home.
     ''' </summary>
     <Fact>
-    Public Sub PreviewDialogPrintAsksForThePrinterFirst()
+    Public Sub PreviewShowsTheGridAndPrintsItToTheChosenPrinter()
         Thread.CurrentThread.CurrentUICulture = New CultureInfo("bg-BG")
-        Dim doc As New PrintDocument
-        Dim printerName As String = doc.PrinterSettings.PrinterName
-        Using dlg As New MIPrintPreviewDialog
+        Dim pdfFolder As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.UserProfile), "PDF")
+        Dim started As Date = Date.Now.AddSeconds(-1)
+        Using f As New Form, dlg As New MIPrintPreviewDialog
+            Dim doc As New MIPrintDataGridView(ShowViewer(f, ReportTable().DefaultView).Grid, Nothing, "Stock")
+            Dim printed As Integer
+            AddHandler doc.PrintPage, Sub() printed += 1
             dlg.Document = doc
             Dim tooltip As String = Nothing
-            Dim chooserItems As Integer = -1
+            Dim chosen As String = Nothing
             Drive(Function() dlg.ShowDialog(),
                   Sub(top)
-                      For Each other As Form In New List(Of Form)(Application.OpenForms.Cast(Of Form))
-                          If other.GetType.Name = "MessageBoxForm" OrElse other.GetType.Name = "PrintingDialog" Then other.Close()
-                      Next
+                      Assert.Equal(1, printed)
                       Dim bar As ToolBar = dlg.Controls.OfType(Of ToolBar).First
                       tooltip = bar.Buttons(0).ToolTipText
                       Raise(bar, "OnButtonClick", New ToolBarButtonClickEventArgs(bar.Buttons(0)))
                       dlg.Close()
                   End Sub,
                   Sub(cp)
-                      chooserItems = CType(Find(cp, "cmbPrinters"), ComboBox).Items.Count
-                      Assert.Equal(String.Empty, CType(cp, ChoosePrinterForm).SelectedPrinter)
-                      Click(cp, "btnCancel")
+                      chosen = CType(cp, ChoosePrinterForm).SelectedPrinter
+                      Click(cp, "btnOK")
                   End Sub)
             Assert.Equal("Печат", tooltip)
-            Assert.Equal(PrinterSettings.InstalledPrinters.Count, chooserItems)
-            Assert.Equal(printerName, doc.PrinterSettings.PrinterName)
+            Assert.Equal(New PrinterSettings().PrinterName, chosen)
+            Assert.Equal(chosen, doc.PrinterSettings.PrinterName)
+            Assert.Equal(2, printed)
         End Using
+        For i As Integer = 1 To 100
+            If Directory.Exists(pdfFolder) AndAlso Directory.GetFiles(pdfFolder, "*.pdf").Any(Function(p) File.GetLastWriteTime(p) >= started) Then Return
+            Thread.Sleep(200)
+        Next
+        Assert.Fail("no PDF in " & pdfFolder)
     End Sub
 
     Private Shared Function DataEntryGrid(ByVal f As Form) As MIDataGridViewOperations
@@ -237,6 +273,23 @@ Public Class GridTests
             Press(g, Keys.Enter)
             Assert.Equal(3, g.Rows.Count)
             Assert.Equal(New Point(0, 2), g.CurrentCellAddress)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub TextColumnEditsThroughTheBrowseBoxAndKeepsTheText()
+        Using f As New Form
+            Dim g As MIDataGridViewOperations = DataEntryGrid(f)
+            g.Columns.Add(New MIDataGridViewOperationsTextBoxColumn(10) With {.Name = "Note"})
+            g.CurrentCell = g.Rows(0).Cells("Note")
+            Pump()
+            Dim box As MITextBox = Assert.IsAssignableFrom(Of MITextBox)(g.EditingControl)
+            Assert.True(box.Controls.Contains(box.Browse_Button))
+            Assert.Equal(10, box.MaxLength)
+            box.Text = "note 42"
+            Press(g, Keys.Enter)
+            Assert.Equal(New Point(0, 1), g.CurrentCellAddress)
+            Assert.Equal("note 42", g.Rows(0).Cells("Note").Value)
         End Using
     End Sub
 
