@@ -128,12 +128,14 @@ Partial Public Class MICrystalViewer
                     DocumentControl)
                 baseTab.Enabled = False
 
-                Export(activeDocument)
+                Try
+                    Export(activeDocument)
+                Finally
+                    baseTab.Enabled = True
 
-                baseTab.Enabled = True
-
-                Me.Cursor = Cursors.Default
-                crViewer.Cursor = Cursors.Default
+                    Me.Cursor = Cursors.Default
+                    crViewer.Cursor = Cursors.Default
+                End Try
             End If
         Catch ex As Exception
             report.ExportReport()

@@ -516,6 +516,8 @@ Public Class MIDataGridViewOperations
 
                 Me.GridColor = SkinManager.DataGridHeaderBackColor
 
+                Me.DefaultCellStyle.SelectionBackColor = SkinManager.DataGridSelectionBackColor
+                Me.DefaultCellStyle.SelectionForeColor = SkinManager.DataGridSelectionForeColor
             Else
                 Me.AlternatingRowsDefaultCellStyle.BackColor = Color.FromArgb(235, 235, 235)
 

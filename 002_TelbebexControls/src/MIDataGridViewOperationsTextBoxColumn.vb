@@ -18,7 +18,7 @@ Public Class MIDataGridViewOperationsTextBoxColumn
             Return MyBase.CellTemplate
         End Get
         Set(ByVal value As DataGridViewCell)
-            If value IsNot Nothing AndAlso Not value.GetType().IsAssignableFrom(GetType(TextBoxCell)) Then
+            If value IsNot Nothing AndAlso Not GetType(TextBoxCell).IsAssignableFrom(value.GetType()) Then
                 Throw New InvalidCastException("Must be a TextBoxCell")
             End If
             MyBase.CellTemplate = value

@@ -25,7 +25,7 @@ Partial Public Class MIDockingControl
     ''' </summary>
     Private mode As DockingMode
     Private rmode As ResizeMode
-    Private currentCursor As Cursor
+    Private currentCursor As Cursor = Cursors.Default
 
     Private mouseDownLocation As Point
 
@@ -807,18 +807,11 @@ Partial Public Class MIDockingControl
     End Function
 
     ''' <summary>
-    ''' The screen pointer position is turned into parent-relative coordinates by removing the
-    ''' parent's Left/Top and half of its non-client size on each axis. For example, Left 100 with
-    ''' Width 816 and ClientSize.Width 800 subtracts 100 + 8.
+    ''' The screen pointer position is turned into the parent's client coordinates, whatever its
+    ''' title bar and however deep the parent is nested.
     ''' </summary>
     Private Function GetClientMouseCoordinates() As Point
-        Dim point As Point = Control.MousePosition
-
-        point.X -= Parent.Left
-        point.X -= (Parent.Width - Parent.ClientSize.Width) \ 2
-
-        point.Y -= Parent.Top
-        point.Y -= (Parent.Height - Parent.ClientSize.Height) \ 2
+        Dim point As Point = Parent.PointToClient(Control.MousePosition)
 
         Return point
     End Function

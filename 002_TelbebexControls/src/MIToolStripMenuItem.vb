@@ -124,7 +124,7 @@ Public Class MIToolStripMenuItem
         ' item-local coordinates.
         If Not String.IsNullOrEmpty(Me.Text) Then
             If Not (m_menuIcon Is Nothing) Then
-                e.Graphics.DrawImage(m_menuIcon, 2, 2)
+                e.Graphics.DrawImage(m_menuIcon, 2, delta_y + 2)
                 If Me.Checked Then
                     Using g = New Pen(If(Me.Enabled, SkinManager.ControlDisabledColor, Color.DarkGray))
                         e.Graphics.DrawRectangle(g, 1, delta_y, 20, 20)
@@ -146,7 +146,7 @@ Public Class MIToolStripMenuItem
                 End Using
 
                 If Not (m_menuIcon Is Nothing) Then
-                    e.Graphics.DrawImage(m_menuIcon, 2, 3)
+                    e.Graphics.DrawImage(m_menuIcon, 2, delta_y + 3)
                 End If
             Else
                 ' Net shift is one pixel left and one wider. With Width 200 the fill covers x -1
@@ -241,7 +241,9 @@ Public Class MIToolStripMenuItem
         If Not String.IsNullOrEmpty(Me.Text) Then
             ' Paints at once onto the parent's Graphics, clipped to ContentRectangle, instead of
             ' invalidating. Separators never get a hover paint.
-            Me.OnPaint(New PaintEventArgs(Me.Parent.CreateGraphics, Me.ContentRectangle))
+            Using g As Graphics = Me.Parent.CreateGraphics
+                Me.OnPaint(New PaintEventArgs(g, Me.ContentRectangle))
+            End Using
         End If
     End Sub
 

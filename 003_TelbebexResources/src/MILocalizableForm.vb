@@ -33,7 +33,7 @@ Public Class MILocalizableForm
         Russian = &H19 'ru-RU
         Serbian = &H81A 'sr-CS
         Turkish = &H1F 'tr-TR
-        EnglishUS = &H435
+        EnglishUS = &H409
         Armenian = 43 '0x2B-Armenian
         Georgian = 55
         Spanish = 10 'es(10)
@@ -475,7 +475,7 @@ Class MICodeDomSerializer
         ' controls, on this form or on any other form using the same language file, share one
         ' entry, and the last write wins. Tooltip keys carry the form name.
         For Each child In parent.Controls
-            If TypeOf child Is Panel Then
+            If TypeOf child Is Panel AndAlso Not TypeOf child Is TabPage Then
                 WriteLocalizedControlCollection(formToolTip, child, resWriter)
             ElseIf TypeOf child Is GroupBox Then
                 WriteLocalizedControlCollection(formToolTip, child, resWriter)

@@ -63,6 +63,23 @@ Public Class ToolBarTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' A bar in a panel of a form away from the screen's corner docks at the panel's top.
+    ''' </summary>
+    <Fact>
+    Public Sub BarInAPanelDocksAtThePanelsEdge()
+        Using f As New Form With {.StartPosition = FormStartPosition.Manual, .Location = New Point(150, 120)}
+            Dim bar As MIDockableToolBar = ShowBar(f)
+            Dim panel As New Panel With {.Bounds = New Rectangle(20, 20, 540, 320)}
+            f.Controls.Add(panel)
+            panel.Controls.Add(bar)
+            bar.Location = New Point(200, 150)
+            Pump()
+            Drag(bar, 60, 8, 0, -150)
+            Assert.Equal(DockStyle.Top, bar.Dock)
+        End Using
+    End Sub
+
     <Fact>
     Public Sub CustomizeDialogChangesDockSizeVisibilityTooltipsAndResetsTheButtons()
         Using f As New Form
