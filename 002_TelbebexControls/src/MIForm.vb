@@ -182,9 +182,10 @@ Public Class MIForm
 
     Private Sub InitializeBrush()
         ' The previous brush is disposed before it is replaced so repeated skin changes do not
-        ' pile up GDI handles.
+        ' pile up GDI handles; a skin without a background image leaves no brush.
         If Not (brush Is Nothing) Then
             brush.Dispose()
+            brush = Nothing
         End If
         If Not SkinManager.ControlBackgroundImage Is Nothing Then
             brush = New TextureBrush(SkinManager.ControlBackgroundImage)
@@ -201,7 +202,7 @@ Public Class MIForm
     <System.Diagnostics.DebuggerStepThrough()> _
     Protected Overrides Sub OnPaint(ByVal e As System.Windows.Forms.PaintEventArgs)
         If SkinManager.ApplySkin Then
-            If Me.RightToLeftLayout AndAlso Me.RightToLeft = System.Windows.Forms.RightToLeft.Yes Then
+            If Me.RightToLeftLayout AndAlso Me.RightToLeft = System.Windows.Forms.RightToLeft.Yes AndAlso brush IsNot Nothing Then
                 ' Fills the whole client area with the tiled image before base painting, so
                 ' controls draw over it.
                 e.Graphics.FillRectangle(brush, ClientRectangle)
