@@ -51,6 +51,7 @@ Public Class MIFlowLayoutPanel
     Protected Overrides Sub OnPaint(ByVal e As System.Windows.Forms.PaintEventArgs)
         If SkinManager.ApplySkin Then
             mySkinManager.DrawControl(Style, e.Graphics)
+            MyBase.OnPaint(e)
         Else
             ' BackColor invalidates only when its value changes, so repeated paints do not loop.
             Me.BackColor = SystemColors.Control

@@ -32,6 +32,7 @@ Public Class MISplitContainer
     Protected Overrides Sub OnPaint(ByVal e As System.Windows.Forms.PaintEventArgs)
         If SkinManager.ApplySkin Then
             mySkinManager.DrawControl(style, e.Graphics)
+            MyBase.OnPaint(e)
         Else
             BackColor = SystemColors.Control
             MyBase.OnPaint(e)

@@ -32,6 +32,7 @@ Public Class MITableLayoutPanel
     Protected Overrides Sub OnPaint(ByVal e As System.Windows.Forms.PaintEventArgs)
         If SkinManager.ApplySkin Then
             mySkinManager.DrawControl(Style, e.Graphics)
+            MyBase.OnPaint(e)
         Else
             ' The unskinned path resets the background to the system control colour before the
             ' base paint.
