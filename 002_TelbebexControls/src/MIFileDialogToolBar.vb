@@ -111,7 +111,7 @@ Public Class MIFileDialogToolBar
       SetStyle(ControlStyles.SupportsTransparentBackColor, True)
       BackColor = Color.FromArgb(0, BackColor)
     End If
-
+    MyBase.OnParentChanged(e)
   End Sub
 
   Protected Overrides Sub OnPaint(ByVal e As PaintEventArgs)

@@ -83,6 +83,7 @@ Public Class MIFlowLayoutPanel
                 End If
             Next
         End If
+        MyBase.OnParentChanged(e)
     End Sub
 
 End Class

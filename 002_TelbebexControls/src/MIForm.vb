@@ -212,6 +212,7 @@ Public Class MIForm
     End Sub
 
     Protected Overrides Sub OnMove(ByVal e As System.EventArgs)
+        MyBase.OnMove(e)
         If SkinManager.ApplySkin Then
             If Me.RightToLeftLayout AndAlso Me.RightToLeft = System.Windows.Forms.RightToLeft.Yes Then
                 If (Not Me.MdiParent Is Nothing) Then

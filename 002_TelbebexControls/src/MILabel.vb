@@ -44,6 +44,7 @@ Public Class MILabel
                 mySkinManager.SetLabelForeColor()
             End If
         End If
+        MyBase.OnParentChanged(e)
     End Sub
 
 End Class

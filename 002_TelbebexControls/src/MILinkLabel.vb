@@ -51,11 +51,11 @@ Public Class MILinkLabel
     Protected Overrides Sub OnParentChanged(ByVal e As System.EventArgs)
         If SkinManager.ApplySkin Then
             Me.FlatStyle = FlatStyle.Standard
-            ' Relies on mySkinManager being set, which holds from construction until Dispose.
-            mySkinManager.SetLabelForeColor()
+            ' mySkinManager is Nothing after Dispose, which takes the label from its parent.
+            If mySkinManager IsNot Nothing Then mySkinManager.SetLabelForeColor()
         Else
             Me.LinkColor = Color.Blue
         End If
-
+        MyBase.OnParentChanged(e)
     End Sub
 End Class

@@ -58,6 +58,7 @@ Public Class MIPictureBox
                 End If
             Next
         End If
+        MyBase.OnParentChanged(e)
     End Sub
 
 End Class

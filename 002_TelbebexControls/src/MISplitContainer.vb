@@ -59,6 +59,7 @@ Public Class MISplitContainer
                 End If
             Next
         End If
+        MyBase.OnParentChanged(e)
     End Sub
 
 End Class

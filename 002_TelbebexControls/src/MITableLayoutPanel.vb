@@ -62,6 +62,7 @@ Public Class MITableLayoutPanel
                 End If
             Next
         End If
+        MyBase.OnParentChanged(e)
     End Sub
 
 End Class

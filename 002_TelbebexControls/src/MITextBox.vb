@@ -99,9 +99,13 @@ Public Class MITextBox : Inherits TextBox
             SelectAllText = False
         Else : SelectAllText = True
         End If
+        MyBase.OnMouseEnter(e)
     End Sub
 
     Protected Overrides Sub OnMouseDown(ByVal e As System.Windows.Forms.MouseEventArgs)
+        ' The base comes first: under Mono its MouseDown handling places the caret, which would
+        ' undo the selection.
+        MyBase.OnMouseDown(e)
         If SelectAllText = True Then
             Me.SelectAll()
             SelectAllText = False

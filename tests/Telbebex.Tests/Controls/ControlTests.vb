@@ -157,4 +157,32 @@ Public Class ControlTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub SkinnedControlsRaiseTheirEventsToTheHost()
+        Using f As New MIForm, box As New MITextBox
+            Dim raised As New List(Of String)
+            Dim children As Control() = {New MILabel, New MILinkLabel, New MIPanel, New MIFlowLayoutPanel, New MITableLayoutPanel,
+                                         New MISplitContainer, New MIPictureBox, New MIFileDialogToolBar}
+            For Each child As Control In children
+                AddHandler child.ParentChanged, Sub(sender, e) raised.Add(sender.GetType().Name)
+            Next
+            f.Show()
+            f.Controls.AddRange(children)
+            f.Controls.Add(box)
+            Assert.Equal(children.Select(Function(c) c.GetType().Name), raised)
+            AddHandler f.Move, Sub() raised.Add("Move")
+            AddHandler box.MouseEnter, Sub() raised.Add("MouseEnter")
+            AddHandler box.MouseDown, Sub() raised.Add("MouseDown")
+            f.Location = New Point(f.Left + 20, f.Top + 20)
+            ' A click into the unfocused box still selects all its text.
+            box.Text = "ябълки"
+            Raise(box, "OnMouseEnter", EventArgs.Empty)
+            Raise(box, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, 2, 2, 0))
+            Assert.Equal(6, box.SelectionLength)
+            Assert.Contains("Move", raised)
+            Assert.Contains("MouseEnter", raised)
+            Assert.Contains("MouseDown", raised)
+        End Using
+    End Sub
+
 End Class
