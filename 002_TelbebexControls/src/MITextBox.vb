@@ -310,7 +310,8 @@ Public Class MITextBox : Inherits TextBox
                 End If
             End If
             MyBase.WndProc(m)
-        Catch
+        Catch ex As Exception
+            ErrorReport.ShowError(ex, "MITextBox.WndProc", "")
         End Try
     End Sub
 

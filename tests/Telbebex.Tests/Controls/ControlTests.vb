@@ -185,4 +185,19 @@ Public Class ControlTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub AnErrorInTheTextBoxWindowIsLogged()
+        Dim folder As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
+        Directory.CreateDirectory(folder)
+        ErrorReport.AppPath = folder
+        Using f As New Form, box As New MITextBox
+            f.Controls.Add(box)
+            f.Show()
+            AddHandler box.KeyPress, Sub() Throw New InvalidOperationException("disk full")
+            Dim key As Message = Message.Create(box.Handle, &H102, New IntPtr(AscW("1"c)), IntPtr.Zero)
+            box.GetType().GetMethod("WndProc", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(box, {key})
+        End Using
+        Assert.Contains("Method name: MITextBox.WndProc", File.ReadAllText(Directory.GetFiles(folder, "*.Log")(0)))
+    End Sub
+
 End Class
