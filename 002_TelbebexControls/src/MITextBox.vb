@@ -99,9 +99,13 @@ Public Class MITextBox : Inherits TextBox
             SelectAllText = False
         Else : SelectAllText = True
         End If
+        MyBase.OnMouseEnter(e)
     End Sub
 
     Protected Overrides Sub OnMouseDown(ByVal e As System.Windows.Forms.MouseEventArgs)
+        ' The base comes first: under Mono its MouseDown handling places the caret, which would
+        ' undo the selection.
+        MyBase.OnMouseDown(e)
         If SelectAllText = True Then
             Me.SelectAll()
             SelectAllText = False
@@ -306,7 +310,8 @@ Public Class MITextBox : Inherits TextBox
                 End If
             End If
             MyBase.WndProc(m)
-        Catch
+        Catch ex As Exception
+            ErrorReport.ShowError(ex, "MITextBox.WndProc", "")
         End Try
     End Sub
 

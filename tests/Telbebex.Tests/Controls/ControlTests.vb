@@ -157,4 +157,47 @@ Public Class ControlTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub SkinnedControlsRaiseTheirEventsToTheHost()
+        Using f As New MIForm, box As New MITextBox
+            Dim raised As New List(Of String)
+            Dim children As Control() = {New MILabel, New MILinkLabel, New MIPanel, New MIFlowLayoutPanel, New MITableLayoutPanel,
+                                         New MISplitContainer, New MIPictureBox, New MIFileDialogToolBar}
+            For Each child As Control In children
+                AddHandler child.ParentChanged, Sub(sender, e) raised.Add(sender.GetType().Name)
+            Next
+            f.Show()
+            f.Controls.AddRange(children)
+            f.Controls.Add(box)
+            Assert.Equal(children.Select(Function(c) c.GetType().Name), raised)
+            AddHandler f.Move, Sub() raised.Add("Move")
+            AddHandler box.MouseEnter, Sub() raised.Add("MouseEnter")
+            AddHandler box.MouseDown, Sub() raised.Add("MouseDown")
+            f.Location = New Point(f.Left + 20, f.Top + 20)
+            ' A click into the unfocused box still selects all its text.
+            box.Text = "ябълки"
+            Raise(box, "OnMouseEnter", EventArgs.Empty)
+            Raise(box, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, 2, 2, 0))
+            Assert.Equal(6, box.SelectionLength)
+            Assert.Contains("Move", raised)
+            Assert.Contains("MouseEnter", raised)
+            Assert.Contains("MouseDown", raised)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AnErrorInTheTextBoxWindowIsLogged()
+        Dim folder As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
+        Directory.CreateDirectory(folder)
+        ErrorReport.AppPath = folder
+        Using f As New Form, box As New MITextBox
+            f.Controls.Add(box)
+            f.Show()
+            AddHandler box.KeyPress, Sub() Throw New InvalidOperationException("disk full")
+            Dim key As Message = Message.Create(box.Handle, &H102, New IntPtr(AscW("1"c)), IntPtr.Zero)
+            box.GetType().GetMethod("WndProc", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(box, {key})
+        End Using
+        Assert.Contains("Method name: MITextBox.WndProc", File.ReadAllText(Directory.GetFiles(folder, "*.Log")(0)))
+    End Sub
+
 End Class
