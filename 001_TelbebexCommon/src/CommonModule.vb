@@ -369,7 +369,7 @@ Public Module CommonModule
     Dim sckSend As System.Net.Sockets.Socket = Nothing
     Dim remoteHostEntry As System.Net.IPHostEntry = New System.Net.IPHostEntry
     Try
-      remoteHostEntry = System.Net.Dns.GetHostEntry("smtp.mailhost.example")
+      remoteHostEntry = System.Net.Dns.GetHostEntry(My.Settings.PublicMailServer)
       For Each address As System.Net.IPAddress In remoteHostEntry.AddressList
         Dim remoteEP As System.Net.IPEndPoint = New System.Net.IPEndPoint(address, 587)
         Dim candidateSocket As System.Net.Sockets.Socket = New System.Net.Sockets.Socket(remoteEP.AddressFamily, System.Net.Sockets.SocketType.Stream, System.Net.Sockets.ProtocolType.Tcp)
@@ -403,14 +403,14 @@ Public Module CommonModule
       event1 = ""
       result = System.Text.Encoding.ASCII.GetString(receiveBuf)
       ' ***** AUTH LOGIN command first Proper Username 
-      command = Base64Encode("mailer@mailhost.example") + vbCrLf
+      command = Base64Encode(My.Settings.PublicMailUser) + vbCrLf
       sendBuf = Encoding.ASCII.GetBytes(command)
       sckSend.Send(sendBuf)
       returnValue = sckSend.Receive(receiveBuf)
       event1 = ""
       result = System.Text.Encoding.ASCII.GetString(receiveBuf)
       ' ***** AUTH LOGIN command second Proper Password 
-      command = Base64Encode("<SMTP_PASSWORD>") + vbCrLf
+      command = Base64Encode(My.Settings.PublicMailPassword) + vbCrLf
       sendBuf = Encoding.ASCII.GetBytes(command)
       sckSend.Send(sendBuf)
       returnValue = sckSend.Receive(receiveBuf)
@@ -463,9 +463,9 @@ Public Module CommonModule
     Dim pass As String = String.Empty
 
     If String.IsNullOrEmpty(server) Then
-      server = "smtp.mailhost.example"
-      user = "mailer@mailhost.example"
-      pass = "<SMTP_PASSWORD>"
+      server = My.Settings.PublicMailServer
+      user = My.Settings.PublicMailUser
+      pass = My.Settings.PublicMailPassword
     End If
 
     Try

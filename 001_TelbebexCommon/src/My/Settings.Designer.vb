@@ -26,6 +26,39 @@ Namespace My
                 Return CType(Me("ClubTelbebexUrl"), String)
             End Get
         End Property
+
+        ''' <summary>
+        ''' The public mail server that SendMailViaPublicServer and SendMail (with no server) use.
+        ''' </summary>
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(), _
+         Global.System.Configuration.DefaultSettingValueAttribute("smtp.mailhost.example")> _
+        Public ReadOnly Property PublicMailServer() As String
+            Get
+                Return CType(Me("PublicMailServer"), String)
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' The account name on the public mail server.
+        ''' </summary>
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(), _
+         Global.System.Configuration.DefaultSettingValueAttribute("mailer@mailhost.example")> _
+        Public ReadOnly Property PublicMailUser() As String
+            Get
+                Return CType(Me("PublicMailUser"), String)
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' The account's password on the public mail server.
+        ''' </summary>
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(), _
+         Global.System.Configuration.DefaultSettingValueAttribute("<SMTP_PASSWORD>")> _
+        Public ReadOnly Property PublicMailPassword() As String
+            Get
+                Return CType(Me("PublicMailPassword"), String)
+            End Get
+        End Property
     End Class
 
     <Global.Microsoft.VisualBasic.HideModuleNameAttribute(), _
