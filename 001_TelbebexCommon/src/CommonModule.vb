@@ -783,7 +783,7 @@ Public Module CommonModule
       Next
       destTableNew.PrimaryKey = Nothing
     Catch ex As Exception
-
+      Throw
     End Try
     Return destTableNew
   End Function
@@ -1541,7 +1541,7 @@ Public Module CommonModule
   Public Sub DataGridViewControlOnFocusPush(ByRef currentCell As DataGridViewCell)
     Try
       If m_ControlOnFocus.Count > 0 Then
-        If m_ControlOnFocus.Peek.GetType Is GetType(DataGridViewCell) Then
+        If TypeOf m_ControlOnFocus.Peek Is DataGridViewCell Then
           If currentCell.GetHashCode <> CType(m_ControlOnFocus.Peek, DataGridViewCell).GetHashCode Then
             m_ControlOnFocus.Push(currentCell)
           End If
@@ -1767,6 +1767,7 @@ Public Module CommonModule
     If InStr(expr, "(") Then
       bracket2 = 1
       While InStr(expr, "(")
+        If bracket2 > Len(expr) Then GoTo out
         temp = Mid(expr, bracket2, 1)
         If temp = "(" Then
           bracket1 = bracket2
@@ -3101,7 +3102,7 @@ out:
     Try
       file = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), file)
 
-      If System.IO.File.Exists(file) Then
+      If System.IO.Directory.Exists(file) Then
         Dim dirInfo As DirectoryInfo = New DirectoryInfo(file)
         Dim dirAcl As DirectorySecurity = dirInfo.GetAccessControl()
         dirAcl.AddAccessRule(New FileSystemAccessRule(New SecurityIdentifier(WellKnownSidType.WorldSid, Nothing), _
@@ -3118,7 +3119,7 @@ out:
   Public Sub RegisterFile(ByVal filePath As String)
     Dim regsvr32 As New Process
     regsvr32.StartInfo.FileName = "regsvr32.exe"
-    regsvr32.StartInfo.UseShellExecute = False
+    regsvr32.StartInfo.UseShellExecute = True
     regsvr32.StartInfo.Verb = "runas"
     Try
       regsvr32.StartInfo.Arguments = " /s " & Chr(34) & filePath & Chr(34)

@@ -22,6 +22,9 @@ Public Class CommonModuleTests
         Assert.Equal(14.0, CommonModule.CalcString("2+3*4"))
         Assert.Equal(8.0, CommonModule.CalcString("2^3"))
         Assert.Equal(20.0, CommonModule.CalcString("(2+3)*4"))
+        Dim unclosed = Tasks.Task.Run(Function() CommonModule.CalcString("(2+3"))
+        Assert.True(unclosed.Wait(5000))
+        Assert.Equal(0.0, unclosed.Result)
     End Sub
 
     <Fact>
@@ -30,6 +33,28 @@ Public Class CommonModuleTests
         Assert.Equal("a[*]b''c", CommonModule.QualifyRowFilter("a*b'c"))
         Assert.Equal("SELECT a FROM t WHERE b = 2 ORDER BY a", CommonModule.ReplaceSQL("select a from t where b = 1 order by a", "WHERE", "b = 2"))
         Assert.Equal("", CommonModule.ReplaceSQL("", "WHERE", "b = 2"))
+    End Sub
+
+    <Fact>
+    Public Sub GroupedTableSumsEachGroupOrFails()
+        Dim tbl As New DataTable
+        tbl.Columns.Add("Item", GetType(String))
+        tbl.Columns.Add("Qty", GetType(Integer))
+        tbl.Rows.Add("a", 1) : tbl.Rows.Add("b", 5) : tbl.Rows.Add("a", 2)
+        Dim grouped As DataTable = CommonModule.GetGroupedTable(tbl, {"Item"}, tbl.Columns("Qty"))
+        Assert.Equal({3, 5}, grouped.Rows.Cast(Of DataRow).Select(Function(r) CInt(r("Qty"))))
+        tbl.Rows.Add("a", DBNull.Value)
+        Assert.ThrowsAny(Of Exception)(Function() CommonModule.GetGroupedTable(tbl, {"Item"}, tbl.Columns("Qty")))
+    End Sub
+
+    <Fact>
+    Public Sub FocusStackTakesEachNewGridCell()
+        CommonModule.ControlOnFocus = New Stack(Of Object)
+        Dim first As New DataGridViewTextBoxCell, second As New DataGridViewTextBoxCell
+        CommonModule.DataGridViewControlOnFocusPush(first)
+        CommonModule.DataGridViewControlOnFocusPush(first)
+        CommonModule.DataGridViewControlOnFocusPush(second)
+        Assert.Equal(New Object() {second, first}, CommonModule.ControlOnFocus.ToArray())
     End Sub
 
     <Fact>
