@@ -161,8 +161,8 @@ Public Class Serialization
                 intInt = intInt + 1
                 If objTmp.DataSource IsNot Nothing Then
                     clsArr.arrInt(intInt) = CType(objTmp.BindingContext(objTmp.DataSource), CurrencyManager).Position
-                    intInt = intInt + 1
                 End If
+                intInt = intInt + 1
             ElseIf TypeOf objTmp Is Splitter Then
                 clsArr.arrInt(intInt) = CType(objTmp, Splitter).SplitPosition
                 intInt = intInt + 1
@@ -329,6 +329,7 @@ Public Class Serialization
             End If
         Catch ex As Exception
             WriteError(ex, "CommonClasses.Serialization.Restore")
+            Exit Sub
         End Try
 
         For Each objTmp In objArr
@@ -353,14 +354,13 @@ Public Class Serialization
                         bolLct = False
                     Else
                         objTmp.Size = clsArr.arrSze(intSze)
-                        intSze = intSze + 1
                     End If
+                    intSze = intSze + 1
                     intInt = intInt + 1
                 End If
 
                 If bolLct Then
                     objTmp.Location = clsArr.arrLct(intLct)
-                    intLct = intLct + 1
 
                     ' проверка за това дали не е извън Windows
                     scrMainScreen = Screen.PrimaryScreen
@@ -380,6 +380,7 @@ Public Class Serialization
                         objTmp.Location = New Point(objTmp.Location.X, scrMainScreen.Bounds.Height - objTmp.Height)
                     End If
                 End If
+                intLct = intLct + 1
 
             ElseIf TypeOf objTmp Is CheckBox Then
                 objTmp.Checked = clsArr.arrBln(intBln)
@@ -626,9 +627,14 @@ Public Class Serialization
     Public Shared Function Delete(ByVal UserID As Integer, ByVal searchPattern As String) As Boolean
         Try
             Dim strFolder As String = SerializationFolder()
+            Dim strDBName As String = DatabaseName()
             Dim strSerIndex As String = SerializationIndex().ToString()
 
-            Dim strRoot As String = Path.Combine(strFolder, strSerIndex)
+            Dim strRoot As String = strFolder
+            If Not String.IsNullOrEmpty(strDBName) Then
+                strRoot = Path.Combine(strFolder, strDBName)
+            End If
+            strRoot = Path.Combine(strRoot, strSerIndex)
 
             If Directory.Exists(strRoot) Then
                 Dim strFiles() As String = Directory.GetFiles(strRoot, searchPattern)
