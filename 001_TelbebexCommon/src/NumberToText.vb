@@ -36,6 +36,7 @@ Public Class NumberToText
     Private Shared ruGreateUnitsInWords() As String = {"минус", "нуль", "тысяч", "миллион", "миллиард", "триллион"}
     Private Shared enGreateUnitsInWords() As String = {"minus", "zero", "thousand", "million", "billion", "trillion"}
     Private Shared ukGreateUnitsInWords() As String = {"мінус", "нуль", "тисяч", "мільйон", "мільярд", "трильйон"}
+    Private Shared lvGreateUnitsInWords() As String = {"mīnus", "nulle", "tūksto", "miljon", "miljard", "triljon"}
 
     ''' <summary>
     ''' These flags are Shared even though they are exposed as instance properties. Setting one
@@ -259,7 +260,7 @@ Public Class NumberToText
                     m_Language = Conv_Language.English
                     retVal = Dig2Word(value, Conv_Currency.BHD, CommonModule.TCountry.Bahrain)
                 Else
-                    Dim c As New NumberToWordArabic(CType(value, Decimal), currencies(3))
+                    Dim c As New NumberToWordArabic(CType(value, Decimal), currencies(5))
                     retVal = c.ConvertToArabic()
                 End If
             Case CommonModule.TCountry.Nigeria
@@ -272,18 +273,20 @@ Public Class NumberToText
         Return retVal
     End Function
     ''' <summary>
-    ''' Define Arabic Currencies for Syria,UAE,Saudi Arabia and Kuwait
+    ''' Define Arabic Currencies for Syria,UAE,Saudi Arabia,Kuwait and Bahrain
     ''' </summary>
     ''' <remarks></remarks>
     Private Shared Sub ArabicLanguage()
         ' This guard stops repeated calls from adding duplicates. Convert reads currencies(2)
-        ' and currencies(3) by position, so the order of the Add calls below must not change.
-        If currencies.Count >= 5 Then Exit Sub
+        ' currencies(3) and currencies(5) by position, so the order of the Add calls below must
+        ' not change.
+        If currencies.Count >= 6 Then Exit Sub
         currencies.Add(New CurrencyInfoArabic(CurrencyInfoArabic.Currencies.Syria))
         currencies.Add(New CurrencyInfoArabic(CurrencyInfoArabic.Currencies.UAE))
         currencies.Add(New CurrencyInfoArabic(CurrencyInfoArabic.Currencies.SaudiArabia))
         currencies.Add(New CurrencyInfoArabic(CurrencyInfoArabic.Currencies.Kuwaiti))
         currencies.Add(New CurrencyInfoArabic(CurrencyInfoArabic.Currencies.Gold))
+        currencies.Add(New CurrencyInfoArabic(CurrencyInfoArabic.Currencies.Bahraini))
     End Sub
     Private Shared aseuli As String() = New String(10) {"", "", "ორ", "სამ", _
         "ოთხ", "ხუთ", "ექვს", "შვიდ", "რვა", "ცხრა", "ათ"}
@@ -311,8 +314,13 @@ Public Class NumberToText
         ' to complete the word.
         str += If(curValue = 0, "ნულ", "")
         If curValue >= 1000000 Then
-            str += "მილიონი"
-        ElseIf curValue >= 1000 Then
+            ' Millions are counted like thousands. With no remainder, under1000(0) below adds
+            ' the ending "ი".
+            str = str & under1000(curValue \ 1000000) & " მილიონ"
+            curValue = curValue Mod 1000000
+            If curValue > 0 Then str += " "
+        End If
+        If curValue >= 1000 Then
             Dim intpart As Long = curValue \ 1000
             If intpart > 0 Then
                 str = str & (under1000(intpart)) & " "
@@ -418,6 +426,8 @@ Public Class NumberToText
                 Return enGreateUnitsInWords(index)
             Case Conv_Language.Ukrainian
                 Return ukGreateUnitsInWords(index)
+            Case Conv_Language.Latvain
+                Return lvGreateUnitsInWords(index)
             Case Else
                 Return ""
         End Select
@@ -766,7 +776,8 @@ Public Class NumberToText
         Dim TmpStr As String
         Dim ModStr As Integer = 0
         Dim TmpCents As Double = 0
-        gend = TGender.Male
+        ' The hryvnia is feminine; the other currencies are counted in the masculine.
+        gend = IIf(currency = Conv_Currency.UAH, TGender.Female, TGender.Male)
 
         ' Each currency entry needs at least three comma-separated forms: one, two to four,
         ' and many. The cents entry needs a fourth field, which is used alone when there are
@@ -819,9 +830,9 @@ Public Class NumberToText
             ModStr = ExtractLastDigit(intcents)
             ModStr = IIf(ModStr = 1, ModStr, IIf(ModStr > 1 And ModStr < 5, 2, 3))
             If m_OddMoneyInWords Then
-                ' Rouble cents are spelled with the feminine forms. They are lowercased
-                ' because Russian_num2str capitalises its first letter.
-                TmpStr = TmpStr & " " & LCase(Russian_num2str(intcents, CInt(IIf(currency = Conv_Currency.RUB, TGender.Female, TGender.Male)))) & " " & CentsSuffix(ModStr - 1)
+                ' Rouble and hryvnia cents are spelled with the feminine forms. They are
+                ' lowercased because Russian_num2str capitalises its first letter.
+                TmpStr = TmpStr & " " & LCase(Russian_num2str(intcents, CInt(IIf(currency = Conv_Currency.RUB Or currency = Conv_Currency.UAH, TGender.Female, TGender.Male)))) & " " & CentsSuffix(ModStr - 1)
             Else
                 TmpStr = TmpStr & " " & Trim(intcents) & " " & CentsSuffix(ModStr - 1)
             End If
@@ -886,13 +897,13 @@ Public Class NumberToText
                         Case 1
                             t_f = t_f & "а"
                         Case 2, 3, 4
-                            t_f = t_f & "и"
+                            t_f = t_f & IIf(m_Language = Conv_Language.Ukrainian, "і", "и")
                     End Select
                 Case Conv_Language.Latvain
                     Select Case ExtractLastDigit(i)
                         Case 1
-                            t_f = t_f & "ts"
-                        Case 2 To 4 ' 2, 3, 4
+                            t_f = t_f & "tis"
+                        Case Else
                             t_f = t_f & "ši"
                     End Select
             End Select
@@ -902,16 +913,16 @@ Public Class NumberToText
         If d <> 0 Then
             ' Мужской род для миллионов
             t_m = int2str3(d, TGender.Male) & " " & GreateUnitsInWords(m_Language, 3)
-            ' Millions take no ending after a final 1, -а after 2 to 4 and -ов otherwise.
-            ' English has no case here and keeps the bare word.
+            ' Millions take no ending after a final 1, -а after 2 to 4 and -ов otherwise (in
+            ' Ukrainian -и and -ів). English has no case here and keeps the bare word.
             Select Case m_Language
                 Case Conv_Language.Russian, Conv_Language.Ukrainian
                     Select Case ExtractLastDigit(d)
                         Case 1
                         Case 2, 3, 4 ' 2 To 4
-                            t_m = t_m & "а"
+                            t_m = t_m & IIf(m_Language = Conv_Language.Ukrainian, "и", "а")
                         Case Else
-                            t_m = t_m & "ов"
+                            t_m = t_m & IIf(m_Language = Conv_Language.Ukrainian, "ів", "ов")
                     End Select
                 Case Conv_Language.Latvain
                     Select Case ExtractLastDigit(d)
@@ -935,9 +946,9 @@ Public Class NumberToText
                     Select Case ExtractLastDigit(h)
                         Case 1
                         Case 2, 3, 4 ' 2 To 4
-                            s_t = s_t & "а"
+                            s_t = s_t & IIf(m_Language = Conv_Language.Ukrainian, "и", "а")
                         Case Else
-                            s_t = s_t & "ов"
+                            s_t = s_t & IIf(m_Language = Conv_Language.Ukrainian, "ів", "ов")
                     End Select
                 Case Conv_Language.Latvain
                     Select Case ExtractLastDigit(h)
@@ -1000,14 +1011,14 @@ Public Class NumberToText
             Case Conv_Language.Ukrainian
                 Select Case gender
                     Case TGender.Male
-                        ruUnitsInWords(0) = "одна"
-                        ruUnitsInWords(1) = "дві"
+                        ukUnitsInWords(0) = "один"
+                        ukUnitsInWords(1) = "два"
                     Case TGender.Female
-                        ruUnitsInWords(0) = "одна"
-                        ruUnitsInWords(1) = "дві"
+                        ukUnitsInWords(0) = "одна"
+                        ukUnitsInWords(1) = "дві"
                     Case TGender.Nomale
-                        ruUnitsInWords(0) = "одна"
-                        ruUnitsInWords(1) = "дві"
+                        ukUnitsInWords(0) = "одне"
+                        ukUnitsInWords(1) = "два"
                 End Select
             Case Conv_Language.Latvain
                 Select Case gender
@@ -1403,7 +1414,6 @@ Public Class NumberToText
                     sufcntr = sufcntr
                 End If
 
-                r = ""
                 r = r + Trim(curr & sufcurr & cntr & sufcntr)
                 r = UCase(Mid(r, 1, 1)) & Mid(r, 2)
                 ToTextBG = r

@@ -10,6 +10,7 @@ Public Class CurrencyInfoArabic
         SaudiArabia
         Kuwaiti
         Gold
+        Bahraini
     End Enum
 
     Public ReadOnly Property UnitNames As String()
@@ -34,6 +35,10 @@ Public Class CurrencyInfoArabic
                 SubUnitIsFeminine = True
             Case Currencies.Kuwaiti
                 UnitNames = {"دينار كويتي", "ديناران كويتيان", "دنانير كويتية", "ديناراً كويتياً"}
+                SubUnitNames = {"فلس", "فلسان", "فلوس", "فلساً"}
+                SubUnitsPerUnit = 1000
+            Case Currencies.Bahraini
+                UnitNames = {"دينار بحريني", "ديناران بحرينيان", "دنانير بحرينية", "ديناراً بحرينياً"}
                 SubUnitNames = {"فلس", "فلسان", "فلوس", "فلساً"}
                 SubUnitsPerUnit = 1000
             Case Currencies.Gold

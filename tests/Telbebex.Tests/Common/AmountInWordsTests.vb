@@ -28,9 +28,26 @@ Public Class AmountInWordsTests
     End Sub
 
     <Fact>
+    Public Sub OtherLanguagesWriteScalesGenderAndSign()
+        Assert.StartsWith("Два мільйони двадцять одна тисяча дві гривні ", NumberToText.Convert(2021002, TLanguage.Ukrainian, TCountry.Ukraine))
+        Assert.StartsWith("П'ять мільйонів одинадцять тисяч одна гривня ", NumberToText.Convert(5011001, TLanguage.Ukrainian, TCountry.Ukraine))
+        Assert.Equal("Divi miljoni divdesmit viens tūkstotis viens eiro 00 centi", NumberToText.Convert(2021001, TLanguage.Latvian, TCountry.Latvia))
+        Assert.Equal("Nulle eiro 00 centi", NumberToText.Convert(0, TLanguage.Latvian, TCountry.Latvia))
+        Assert.Equal("ორი მილიონ ხუთასი ათასი ლარი და  00 თეთრი", NumberToText.Convert(2500000, TLanguage.Georgian, TCountry.Georgia))
+        Assert.Equal("Minus doisprezece lei 34 bani", NumberToText.Convert(-12.34, TLanguage.Romanian, TCountry.Romania))
+    End Sub
+
+    <Fact>
     Public Sub ArabicUsesDualAndPluralForms()
         Assert.Equal("ريالان سعوديان اثنان", NumberToText.Convert(2, TLanguage.Arabic, TCountry.SaudiArabia))
         Assert.Equal("مائة وخمسة عشر ريالاً سعودياً", NumberToText.Convert(115, TLanguage.Arabic, TCountry.SaudiArabia))
+        Dim language As DelegateGetLanguage = CommonModule.GetLanguage
+        CommonModule.GetLanguage = Function() CStr(CInt(TLanguage.Arabic))
+        Try
+            Assert.Equal("مائة وخمسة عشر ديناراً بحرينياً", NumberToText.Convert(115, TLanguage.Arabic, TCountry.Bahrain))
+        Finally
+            CommonModule.GetLanguage = language
+        End Try
     End Sub
 
 End Class
