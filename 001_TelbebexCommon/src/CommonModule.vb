@@ -369,7 +369,7 @@ Public Module CommonModule
     Dim sckSend As System.Net.Sockets.Socket = Nothing
     Dim remoteHostEntry As System.Net.IPHostEntry = New System.Net.IPHostEntry
     Try
-      remoteHostEntry = System.Net.Dns.GetHostEntry("smtp.mailhost.example")
+      remoteHostEntry = System.Net.Dns.GetHostEntry(My.Settings.PublicMailServer)
       For Each address As System.Net.IPAddress In remoteHostEntry.AddressList
         Dim remoteEP As System.Net.IPEndPoint = New System.Net.IPEndPoint(address, 587)
         Dim candidateSocket As System.Net.Sockets.Socket = New System.Net.Sockets.Socket(remoteEP.AddressFamily, System.Net.Sockets.SocketType.Stream, System.Net.Sockets.ProtocolType.Tcp)
@@ -403,14 +403,14 @@ Public Module CommonModule
       event1 = ""
       result = System.Text.Encoding.ASCII.GetString(receiveBuf)
       ' ***** AUTH LOGIN command first Proper Username 
-      command = Base64Encode("mailer@mailhost.example") + vbCrLf
+      command = Base64Encode(My.Settings.PublicMailUser) + vbCrLf
       sendBuf = Encoding.ASCII.GetBytes(command)
       sckSend.Send(sendBuf)
       returnValue = sckSend.Receive(receiveBuf)
       event1 = ""
       result = System.Text.Encoding.ASCII.GetString(receiveBuf)
       ' ***** AUTH LOGIN command second Proper Password 
-      command = Base64Encode("<SMTP_PASSWORD>") + vbCrLf
+      command = Base64Encode(My.Settings.PublicMailPassword) + vbCrLf
       sendBuf = Encoding.ASCII.GetBytes(command)
       sckSend.Send(sendBuf)
       returnValue = sckSend.Receive(receiveBuf)
@@ -463,9 +463,9 @@ Public Module CommonModule
     Dim pass As String = String.Empty
 
     If String.IsNullOrEmpty(server) Then
-      server = "smtp.mailhost.example"
-      user = "mailer@mailhost.example"
-      pass = "<SMTP_PASSWORD>"
+      server = My.Settings.PublicMailServer
+      user = My.Settings.PublicMailUser
+      pass = My.Settings.PublicMailPassword
     End If
 
     Try
@@ -783,7 +783,7 @@ Public Module CommonModule
       Next
       destTableNew.PrimaryKey = Nothing
     Catch ex As Exception
-
+      Throw
     End Try
     Return destTableNew
   End Function
@@ -1541,7 +1541,7 @@ Public Module CommonModule
   Public Sub DataGridViewControlOnFocusPush(ByRef currentCell As DataGridViewCell)
     Try
       If m_ControlOnFocus.Count > 0 Then
-        If m_ControlOnFocus.Peek.GetType Is GetType(DataGridViewCell) Then
+        If TypeOf m_ControlOnFocus.Peek Is DataGridViewCell Then
           If currentCell.GetHashCode <> CType(m_ControlOnFocus.Peek, DataGridViewCell).GetHashCode Then
             m_ControlOnFocus.Push(currentCell)
           End If
@@ -1767,6 +1767,7 @@ Public Module CommonModule
     If InStr(expr, "(") Then
       bracket2 = 1
       While InStr(expr, "(")
+        If bracket2 > Len(expr) Then GoTo out
         temp = Mid(expr, bracket2, 1)
         If temp = "(" Then
           bracket1 = bracket2
@@ -3101,7 +3102,7 @@ out:
     Try
       file = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), file)
 
-      If System.IO.File.Exists(file) Then
+      If System.IO.Directory.Exists(file) Then
         Dim dirInfo As DirectoryInfo = New DirectoryInfo(file)
         Dim dirAcl As DirectorySecurity = dirInfo.GetAccessControl()
         dirAcl.AddAccessRule(New FileSystemAccessRule(New SecurityIdentifier(WellKnownSidType.WorldSid, Nothing), _
@@ -3118,7 +3119,7 @@ out:
   Public Sub RegisterFile(ByVal filePath As String)
     Dim regsvr32 As New Process
     regsvr32.StartInfo.FileName = "regsvr32.exe"
-    regsvr32.StartInfo.UseShellExecute = False
+    regsvr32.StartInfo.UseShellExecute = True
     regsvr32.StartInfo.Verb = "runas"
     Try
       regsvr32.StartInfo.Arguments = " /s " & Chr(34) & filePath & Chr(34)
