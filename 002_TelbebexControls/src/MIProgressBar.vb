@@ -65,10 +65,7 @@ Public Class MIProgressBar
         Set(ByVal value As Integer)
             If value < m_Minimum Then
                 m_Value = m_Minimum
-            Else
-                m_Value = value
-            End If
-            If value > m_Maximum Then
+            ElseIf value > m_Maximum Then
                 m_Value = m_Maximum
             Else
                 m_Value = value
@@ -178,10 +175,9 @@ Public Class MIProgressBar
     ''' </summary>
     ''' <remarks></remarks>
     Public Sub PerformStep()
-        ' The step is added only while the value is below Maximum. Once it has reached Maximum,
-        ' the value is set back to Maximum.
+        ' The step is added only while the value is below Maximum, and the value stops at Maximum.
         If m_Value < m_Maximum Then
-            m_Value += m_Step
+            m_Value = Math.Min(m_Value + m_Step, m_Maximum)
         Else
             m_Value = m_Maximum
         End If
@@ -192,10 +188,10 @@ Public Class MIProgressBar
     ''' </summary>
     ''' <remarks></remarks>
     Public Sub PerformStepBack()
-        ' The step is subtracted only while the value is above Minimum. Otherwise the value is set
-        ' to Minimum.
+        ' The step is subtracted only while the value is above Minimum, and the value stops at
+        ' Minimum.
         If m_Value > m_Minimum Then
-            m_Value -= m_Step
+            m_Value = Math.Max(m_Value - m_Step, m_Minimum)
         Else
             m_Value = m_Minimum
         End If
@@ -208,7 +204,7 @@ Public Class MIProgressBar
     ''' <remarks></remarks>
     Public Sub Increment(ByVal Value As Integer)
         If m_Value < m_Maximum Then
-            m_Value += Value
+            m_Value = Math.Min(m_Value + Value, m_Maximum)
         Else
             m_Value = m_Maximum
         End If
@@ -221,7 +217,7 @@ Public Class MIProgressBar
     ''' <remarks></remarks>
     Public Sub Decrement(ByVal Value As Integer)
         If m_Value > m_Minimum Then
-            m_Value -= Value
+            m_Value = Math.Max(m_Value - Value, m_Minimum)
         Else
             m_Value = m_Minimum
         End If
@@ -257,8 +253,8 @@ Public Class MIProgressBar
             If m_Maximum = m_Minimum Or m_Value = 0 Then
             Else
                 ' Fill width in pixels. For example, Width 150, Value 40 and range 0..100 give 150
-                ' * 40 / 100 = 60.
-                Dim iWidth As Integer = CInt(Width * m_Value / (m_Maximum - m_Minimum))
+                ' * 40 / 100 = 60; range 20..120 gives 150 * 20 / 100 = 30.
+                Dim iWidth As Integer = CInt(Width * (m_Value - m_Minimum) / (m_Maximum - m_Minimum))
                 If iWidth = 0 Then
 
                 Else
@@ -300,7 +296,7 @@ Public Class MIProgressBar
                 DrawBorder(e.Graphics)
                 Exit Sub
             End If
-            Dim iWidth As Integer = CInt(Width * m_Value / (m_Maximum - m_Minimum))
+            Dim iWidth As Integer = CInt(Width * (m_Value - m_Minimum) / (m_Maximum - m_Minimum))
             If iWidth = 0 Then
                 DrawBorder(e.Graphics)
                 Exit Sub
