@@ -82,14 +82,12 @@ Public Class MIRichTextBox
         Dim s As String = Text
         Dim strHtml As String = "<html><head></head><body>"
         currentFont = Me.SelectionFont
-        ' line counts characters of earlier lines without their breaks, matching s once line feeds
-        ' are removed.
-        s = s.Replace(vbLf, String.Empty)
+        ' line counts characters of earlier lines with their breaks, so it is both the index into s
+        ' and the selection start of the line's first character.
         For Each _line As String In Lines
             strHtml += "<div>"
             ' An empty line still gets a span and a <br> so its div keeps a height.
             If _line.Length = 0 Then
-                line += 1
                 Me.SelectionStart = line
                 Me.SelectionLength = 1
                 currentFont = Me.SelectionFont
@@ -116,14 +114,14 @@ Public Class MIRichTextBox
                         End If
                         currentFont = Me.SelectionFont
                         currentColor = Me.SelectionColor
-                        strHtml += vbCrLf + SetFont(currentFont, currentColor) + SetFontDecoration(currentFont, False) + s(i)
+                        strHtml += vbCrLf + SetFont(currentFont, currentColor) + SetFontDecoration(currentFont, False) + Net.WebUtility.HtmlEncode(s(i))
                     Else
                         If (i = line) AndAlso (i > 0) Then
                             currentFont = Me.SelectionFont
                             currentColor = Me.SelectionColor
                             strHtml += vbCrLf + SetFont(currentFont, currentColor) + SetFontDecoration(currentFont, False)
                         End If
-                        strHtml += s(i)
+                        strHtml += Net.WebUtility.HtmlEncode(s(i))
                     End If
                 Else
                     If (i = line) AndAlso (i > 0) Then
@@ -131,12 +129,12 @@ Public Class MIRichTextBox
                         currentColor = Me.SelectionColor
                         strHtml += vbCrLf + SetFont(currentFont, currentColor) + SetFontDecoration(currentFont, False)
                     End If
-                    strHtml += s(i)
+                    strHtml += Net.WebUtility.HtmlEncode(s(i))
                 End If
             Next
             ' Closes the span and tags left open by the last run of the line.
             strHtml += SetFontDecoration(currentFont, True) + "</span></div>"
-            line += _line.Length
+            line += _line.Length + 1
         Next _line
         strHtml += "</body></html>"
         Return strHtml
@@ -156,12 +154,12 @@ Public Class MIRichTextBox
         Dim lastFont As Font = SelectionFont
         Dim lastColor As Color = SelectionColor
 
+        ' ColorTranslator.ToHtml gives a colour name or a #RRGGBB value.
+        TmpStr.Append("<span style=""color:" + ColorTranslator.ToHtml(lastColor) + "; font-family: " + lastFont.FontFamily.Name + "; font-size: " + CStr(lastFont.SizeInPoints) + "pt;"">")
+
         If lastFont.Bold = True Then TmpStr.Append("<b>")
         If lastFont.Italic = True Then TmpStr.Append("<em>")
         If lastFont.Underline = True Then TmpStr.Append("<u>")
-
-        ' ColorTranslator.ToHtml gives a colour name or a #RRGGBB value.
-        TmpStr.Append("<span style=""color:" + ColorTranslator.ToHtml(lastColor) + "; font-family: " + lastFont.FontFamily.Name + "; font-size: " + CStr(lastFont.SizeInPoints) + "pt;"">")
 
         Do While index < Me.TextLength
 
@@ -175,9 +173,9 @@ Public Class MIRichTextBox
 
                 If currentFont.Equals(lastFont) = False OrElse currentColor.Equals(lastColor) = False Then
 
-                    If lastFont.Bold = True Then TmpStr.Append("</b>")
-                    If lastFont.Italic = True Then TmpStr.Append("</em>")
                     If lastFont.Underline = True Then TmpStr.Append("</u>")
+                    If lastFont.Italic = True Then TmpStr.Append("</em>")
+                    If lastFont.Bold = True Then TmpStr.Append("</b>")
 
                     TmpStr.Append("</span>")
 
@@ -192,7 +190,7 @@ Public Class MIRichTextBox
 
                 End If
 
-                TmpStr.Append(Text(index))
+                TmpStr.Append(Net.WebUtility.HtmlEncode(Text(index)))
 
             Else
                 TmpStr.AppendLine("<br />")
@@ -202,7 +200,7 @@ Public Class MIRichTextBox
 
         Loop
 
-        TmpStr.Append("</span>") ' end last span
+        TmpStr.Append(SetFontDecoration(lastFont, True) + "</span>") ' end last span
         TmpStr.AppendLine("</div></body></html>")
 
         ' Leaves the caret at the start with nothing selected.
