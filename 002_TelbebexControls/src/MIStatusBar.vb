@@ -199,11 +199,10 @@ Imports Telbebex.Common
                 Dim sbBrush As New System.Drawing.SolidBrush(m_color)
                 sbdevent.Graphics.DrawString(m_TempStatus, Font, sbBrush, New RectangleF(sbdevent.Bounds.X, sbdevent.Bounds.Y, sbdevent.Bounds.Width, sbdevent.Bounds.Height), myStringFormat)
                 sbBrush.Dispose()
-                ' The timers start once the message has been drawn. The saved event args give the
-                ' fade tick the panel bounds outside a paint event.
+                ' The hold timer starts once the message has been drawn; the fade follows it. The
+                ' saved event args give the fade tick the panel bounds outside a paint event.
                 SBTimer.Enabled = True
                 m_sbdevent = sbdevent
-                m_AlphaTimer.Enabled = True
         End Select
     End Sub
 
@@ -212,7 +211,8 @@ Imports Telbebex.Common
             ' Static, so the count survives between ticks. Each tick is one SBTimer second.
             Static cnt As Int32
             cnt += 1
-            ' When time runs out, the permanent status comes back if there is one.
+            ' When time runs out, the message starts to fade; the permanent status, if there is
+            ' one, comes back with the next paint, at the latest when the fade ends.
             If cnt >= m_StatusTime Then
                 SBTimer.Enabled = False
                 If m_Status <> "" Then
@@ -220,7 +220,7 @@ Imports Telbebex.Common
                 Else
                     m_Action = Actions.None
                 End If
-                Me.Refresh()
+                m_AlphaTimer.Enabled = True
                 cnt = Nothing
             End If
         Catch ex As Exception
@@ -269,8 +269,8 @@ Imports Telbebex.Common
             End If
             Dim myBrush As New SolidBrush(myColor)
             m_StatusBlend += 1
-            ' The 255th tick ends the fade. It clears both the temporary and the permanent text
-            ' and resets the offsets.
+            ' The 255th tick ends the fade. It clears the temporary text, resets the offsets and
+            ' repaints the panel with what the hold timer left to show.
             If m_StatusBlend < 255 Then
                 If SkinManager.ApplySkin Then
                     ' Same position as in OnPaint (x = 5, vertically centered), so the faded text
@@ -287,9 +287,7 @@ Imports Telbebex.Common
             Else
                 m_StatusBlend = 0
                 m_AlphaTimer.Enabled = False
-                m_Action = Actions.None
                 m_TempStatus = ""
-                m_Status = ""
                 ' Nothing assigned to an Int32 gives 0.
                 m_BlendRed = Nothing
                 m_BlendGreen = Nothing
@@ -487,9 +485,8 @@ Imports Telbebex.Common
                                       New RectangleF(5, (Me.Height - mySize.Height) / 2, mySize.Width, mySize.Height), _
                                       New StringFormat())
                 mySBbrush.Dispose()
-                ' Each skinned paint with a temporary message active starts both timers again.
+                ' Each skinned paint with a temporary message active starts the hold timer again.
                 SBTimer.Enabled = True
-                m_AlphaTimer.Enabled = True
         End Select
     End Sub
 
