@@ -626,69 +626,67 @@ Category("Calendar")> Public Property DayNameFontSize As Integer
         vDF = m_BeforeDaysCount ' default vDF = updated with the last value
         If cellRow = 2 Then
             vD = New Date(Me.Date.Year, Me.Date.Month, 1)
-            If ShowOtherMonthsDays Then
-                ' vDF becomes the number of previous-month cells before day 1 in the first
-                ' date row. Example: day 1 on a Wednesday (3) with Monday (1) first gives 2;
-                ' day 1 on a Sunday (0, read as 7) with Monday first gives 6; day 1 on a
-                ' Monday with Sunday (7) first gives 7 + 1 - 7 = 1.
-                vDF = lenCal.GetDayOfWeek(vD) ' get first day index 
+            ' vDF becomes the number of previous-month cells before day 1 in the first
+            ' date row. Example: day 1 on a Wednesday (3) with Monday (1) first gives 2;
+            ' day 1 on a Sunday (0, read as 7) with Monday first gives 6; day 1 on a
+            ' Monday with Sunday (7) first gives 7 + 1 - 7 = 1.
+            vDF = lenCal.GetDayOfWeek(vD) ' get first day index 
 
-                If vDF = 0 Then vDF = 7 ' then Sunday's index = 7 no 0
-                If vDF - FirstDayOfWeek < 0 Then
-                    vDF = 7 + vDF - FirstDayOfWeek 'we need to add 7 becourse we draw only 7 cells not 8
-                Else
-                    vDF = vDF - FirstDayOfWeek
-                End If
-
-                If Not m_BackImage Is Nothing Then
-                    CalendarGraphics.DrawImage(m_BackImage, GetCellRectangle(cellCol - 1, cellRow - 1), GetImageRectangle(cellCol - 1, cellRow - 1), GraphicsUnit.Pixel)
-                    ' TodayCell records 1-based column and row so the TodayColor and
-                    ' FrameColor setters can invalidate just that cell.
-                    If (CalculateDay(cellCol, cellRow, vDF) = System.DateTime.Now.Day And Me.Date.Month = System.DateTime.Now.Month And Me.Date.Year = System.DateTime.Now.Year) Then
-                        TodayCell(0) = cellCol
-                        TodayCell(1) = cellRow
-                        ' Alpha 158 of 255 tints today's cell while the image slice still
-                        ' shows through.
-                        b2.Color = Color.FromArgb(158, m_TodayColor)
-                        CalendarGraphics.FillRectangle(b2, GetCellRectangle(cellCol - 1, cellRow - 1))
-                    End If
-                Else
-                    ' Without a background image, the selected day's cell is filled with
-                    ' TodayColor. Today's cell gets only an outline, below.
-                    If (CalculateDay(cellCol, cellRow, vDF) = Me.Date.Day) Then
-                        b2.Color = m_TodayColor
-                        CalendarGraphics.FillRectangle(b2, GetCellRectangle(cellCol - 1, cellRow - 1))
-                    Else
-                        CalendarGraphics.FillRectangle(b2, GetCellRectangle(cellCol - 1, cellRow - 1))
-
-                    End If
-                    If (CalculateDay(cellCol, cellRow, vDF) = System.DateTime.Now.Day And Me.Date.Month = System.DateTime.Now.Month And Me.Date.Year = System.DateTime.Now.Year) Then
-                        TodayCell(0) = cellCol
-                        TodayCell(1) = cellRow
-                        DrawCellRectangle(GetCellRectangle(cellCol - 1, cellRow - 1))
-                    End If
-                End If
-
-                If (cellCol <= vDF) Then
-                    vD = (New Date(Me.Date.Year, Me.Date.Month, Me.Date.Day)).AddMonths(-1) ' decrease to last month
-                    ' A leading cell shows the previous month's length minus its distance from
-                    ' day 1. Example: vDF = 2 with a 31-day previous month shows 30 in column
-                    ' 1 and 31 in column 2.
-                    CalendarGraphics.DrawString(CStr(System.DateTime.DaysInMonth(vD.Year, vD.Month) - (vDF - cellCol)), New Font(FontFamily.GenericSansSerif, 10, FontStyle.Regular), b1, GetCellRectangle(cellCol - 1, cellRow - 1), sf)
-                    vD = New Date(Me.Date.Year, Me.Date.Month, 1)
-                Else
-                    ' b is created per call, so the weekend color affects only this cell.
-                    If Me.IsWeekend(cellCol) Then
-                        b.Color = Me.m_WeekendNameColor
-                    End If
-                    vD = New Date(Me.Date.Year, Me.Date.Month, cellCol - vDF)
-                    CalendarGraphics.DrawString(vD.Day.ToString(), New Font(FontFamily.GenericSansSerif, 10, FontStyle.Regular), b, GetCellRectangle(cellCol - 1, cellRow - 1), sf)
-                End If
-
-                ' Saved for the rows drawn next and for the mouse and double-click handlers,
-                ' which map cells back to days with it.
-                m_BeforeDaysCount = vDF
+            If vDF = 0 Then vDF = 7 ' then Sunday's index = 7 no 0
+            If vDF - FirstDayOfWeek < 0 Then
+                vDF = 7 + vDF - FirstDayOfWeek 'we need to add 7 becourse we draw only 7 cells not 8
+            Else
+                vDF = vDF - FirstDayOfWeek
             End If
+
+            If Not m_BackImage Is Nothing Then
+                CalendarGraphics.DrawImage(m_BackImage, GetCellRectangle(cellCol - 1, cellRow - 1), GetImageRectangle(cellCol - 1, cellRow - 1), GraphicsUnit.Pixel)
+                ' TodayCell records 1-based column and row so the TodayColor and
+                ' FrameColor setters can invalidate just that cell.
+                If (CalculateDay(cellCol, cellRow, vDF) = System.DateTime.Now.Day And Me.Date.Month = System.DateTime.Now.Month And Me.Date.Year = System.DateTime.Now.Year) Then
+                    TodayCell(0) = cellCol
+                    TodayCell(1) = cellRow
+                    ' Alpha 158 of 255 tints today's cell while the image slice still
+                    ' shows through.
+                    b2.Color = Color.FromArgb(158, m_TodayColor)
+                    CalendarGraphics.FillRectangle(b2, GetCellRectangle(cellCol - 1, cellRow - 1))
+                End If
+            Else
+                ' Without a background image, the selected day's cell is filled with
+                ' TodayColor. Today's cell gets only an outline, below.
+                If (CalculateDay(cellCol, cellRow, vDF) = Me.Date.Day) Then
+                    b2.Color = m_TodayColor
+                    CalendarGraphics.FillRectangle(b2, GetCellRectangle(cellCol - 1, cellRow - 1))
+                Else
+                    CalendarGraphics.FillRectangle(b2, GetCellRectangle(cellCol - 1, cellRow - 1))
+
+                End If
+                If (CalculateDay(cellCol, cellRow, vDF) = System.DateTime.Now.Day And Me.Date.Month = System.DateTime.Now.Month And Me.Date.Year = System.DateTime.Now.Year) Then
+                    TodayCell(0) = cellCol
+                    TodayCell(1) = cellRow
+                    DrawCellRectangle(GetCellRectangle(cellCol - 1, cellRow - 1))
+                End If
+            End If
+
+            If (cellCol <= vDF) Then
+                vD = (New Date(Me.Date.Year, Me.Date.Month, Me.Date.Day)).AddMonths(-1) ' decrease to last month
+                ' A leading cell shows the previous month's length minus its distance from
+                ' day 1. Example: vDF = 2 with a 31-day previous month shows 30 in column
+                ' 1 and 31 in column 2. With ShowOtherMonthsDays off the cell stays empty.
+                If ShowOtherMonthsDays Then CalendarGraphics.DrawString(CStr(System.DateTime.DaysInMonth(vD.Year, vD.Month) - (vDF - cellCol)), New Font(FontFamily.GenericSansSerif, 10, FontStyle.Regular), b1, GetCellRectangle(cellCol - 1, cellRow - 1), sf)
+                vD = New Date(Me.Date.Year, Me.Date.Month, 1)
+            Else
+                ' b is created per call, so the weekend color affects only this cell.
+                If Me.IsWeekend(cellCol) Then
+                    b.Color = Me.m_WeekendNameColor
+                End If
+                vD = New Date(Me.Date.Year, Me.Date.Month, cellCol - vDF)
+                CalendarGraphics.DrawString(vD.Day.ToString(), New Font(FontFamily.GenericSansSerif, 10, FontStyle.Regular), b, GetCellRectangle(cellCol - 1, cellRow - 1), sf)
+            End If
+
+            ' Saved for the rows drawn next and for the mouse and double-click handlers,
+            ' which map cells back to days with it.
+            m_BeforeDaysCount = vDF
         Else
             ' In rows 3 to 7, vDF still holds the count saved by the first-row draw while the
             ' today checks below run. This only holds because DrawGrid draws row 2 before the
@@ -865,7 +863,8 @@ Category("Calendar")> Public Property DayNameFontSize As Integer
         End If
         tmp = CType(sender, MenuItem).Index
 
-        Me.Date = New System.DateTime(Me.Date.Year, CType(sender, MenuItem).Index + 1, Me.Date.Day)
+        ' A day past the end of the chosen month becomes its last day, as 31 May gives 30 June.
+        Me.Date = New System.DateTime(Me.Date.Year, CType(sender, MenuItem).Index + 1, Math.Min(Me.Date.Day, DateTime.DaysInMonth(Me.Date.Year, CType(sender, MenuItem).Index + 1)))
         MonthsContext.MenuItems(CType(sender, MenuItem).Index).Checked = True
 
     End Sub
@@ -1027,9 +1026,10 @@ Category("Calendar")> Public Property DayNameFontSize As Integer
                 End If
             End If
             Invalidate()
-            ' Invalidate only schedules a repaint. This redraws the clicked cell at once,
-            ' converting to the 1-based indexes DrawCell expects.
-            DrawCellRectangle(GetCellRectangle(CurrentCell.X, CurrentCell.Y), CurrentCell.X + 1, CurrentCell.Y + 1, False)
+            ' Invalidate only schedules a repaint. This redraws the clicked date cell at once;
+            ' DrawCellRectangle converts to the 1-based indexes DrawCell expects. A click on the
+            ' header or the footer has no cell to redraw.
+            If (CurrentCell.Y >= 1) And (CurrentCell.Y <= 6) Then DrawCellRectangle(GetCellRectangle(CurrentCell.X, CurrentCell.Y), CurrentCell.X, CurrentCell.Y, False)
         End If
     End Sub
     Private Sub SetChosenDate(ByVal x As Integer, ByVal y As Integer)
@@ -1175,8 +1175,10 @@ Category("Calendar")> Public Property DayNameFontSize As Integer
                             If (t(1) = "0") Then searchString = searchString.Substring(0, searchString.Length - 2) & "200" & CStr(t(2))
                             If (t(1) = "9") Then searchString = searchString.Substring(0, searchString.Length - 2) & "19" & CStr(t(1)) & CStr(t(2))
                             If CInt(searchString.Substring(6, 4)) < 1900 Then searchString = searchString.Substring(0, 6) & "1900"
-                            ' Convert.ToDateTime parses with the current culture's date rules.
-                            Me.Date = Convert.ToDateTime(searchString)
+                            ' As below, 29 February in a non-leap year becomes the 28th, and the
+                            ' text is read day first, as it is typed, whatever the culture.
+                            If Not DateTime.IsLeapYear(searchString.Substring(6, 4)) AndAlso CInt(searchString.Substring(3, 2)) = 2 AndAlso Convert.ToInt16(searchString.Substring(0, 2)) > 28 Then searchString = "28." & searchString.Substring(3, 7)
+                            Me.Date = New DateTime(CInt(searchString.Substring(6, 4)), CInt(searchString.Substring(3, 2)), CInt(searchString.Substring(0, 2)))
                         End If
                     End If
                 Case Is > 9
@@ -1193,7 +1195,7 @@ Category("Calendar")> Public Property DayNameFontSize As Integer
                         ' 29 February in a non-leap year becomes the 28th. Substring(3, 7)
                         ' keeps "mm.yyyy".
                         If Not DateTime.IsLeapYear(searchString.Substring(6, 4)) AndAlso CInt(searchString.Substring(3, 2)) = 2 AndAlso Convert.ToInt16(searchString.Substring(0, 2)) > 28 Then searchString = "28." & searchString.Substring(3, 7)
-                        Me.Date = Convert.ToDateTime(searchString)
+                        Me.Date = New DateTime(CInt(searchString.Substring(6, 4)), CInt(searchString.Substring(3, 2)), CInt(searchString.Substring(0, 2)))
                     End If
             End Select
             Me.Invalidate(r)
