@@ -50,9 +50,9 @@ Partial Public Class DropDownForm
 
     Protected Overrides Sub OnActivated(ByVal e As EventArgs)
         MyBase.OnActivated(e)
-        If valuesCheckedStatus Is Nothing Then
-            ' Allocated only once. A VB upper bound of Count gives Count + 1 slots, so 3 items
-            ' give indexes 0..3.
+        If valuesCheckedStatus Is Nothing OrElse valuesCheckedStatus.Length < listBox.Items.Count Then
+            ' Allocated on the first activation and again once items outnumber the slots. A VB
+            ' upper bound of Count gives Count + 1 slots, so 3 items give indexes 0..3.
             ReDim valuesCheckedStatus(listBox.Items.Count)
         End If
         For i As Integer = 0 To listBox.Items.Count - 1

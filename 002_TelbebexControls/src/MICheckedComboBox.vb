@@ -15,7 +15,7 @@ Public Class MICheckedComboBox
     ''' SetItemChecked stores its flag here. Each list ItemCheck resets it to True, so passing
     ''' False silences only the next ItemCheck.
     ''' </summary>
-    Dim isRaiseItemCheckEvent As Boolean
+    Dim isRaiseItemCheckEvent As Boolean = True
     Public Sub New()
         MyBase.New()
         Me.DrawMode = Windows.Forms.DrawMode.OwnerDrawVariable
@@ -208,8 +208,8 @@ Public Class MICheckedComboBox
     End Sub
 
     ''' <summary>
-    ''' Rebuilds Text, then prepends the item text and separator when checked, or removes
-    ''' occurrences of the item text when unchecked.
+    ''' Rebuilds Text, then prepends the item text and separator when checked, or removes the
+    ''' item's own entry when unchecked.
     ''' </summary>
     Public Sub UpdateItemsStringValue(ByVal valueIndex As Integer, ByVal isChecked As Boolean)
         Dim flag As Boolean = True
@@ -220,12 +220,9 @@ Public Class MICheckedComboBox
             Case flag
                 Me.Text = (itemStrValue & Me.ValueSeparator) & Me.Text
             Case Else
-                If Me.Text.Contains((itemStrValue & Me.ValueSeparator)) Then
-                    Me.Text = Me.Text.Replace((itemStrValue & Me.ValueSeparator), "")
-                End If
-                If Me.Text.Contains(itemStrValue) = True Then
-                    Me.Text = Me.Text.Replace(itemStrValue, "")
-                End If
+                Dim entries As New List(Of String)(Me.Text.Split(New String() {Me.ValueSeparator}, StringSplitOptions.None))
+                entries.Remove(itemStrValue)
+                Me.Text = String.Join(Me.ValueSeparator, entries.ToArray())
         End Select
     End Sub
 

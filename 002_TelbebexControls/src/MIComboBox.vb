@@ -91,5 +91,6 @@ Public Class MIComboBox
         ' Example: Width 120, 12 items over MaxDropDownItems 8, scroll bar 17 gives start 103; a
         ' 150 item plus 3 gives 153, so width 170.
         Me.DropDownWidth = Math.Ceiling(maxWidth) + scrollBarWidth
+        MyBase.OnDropDown(e)
     End Sub
 End Class
