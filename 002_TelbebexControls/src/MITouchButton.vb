@@ -266,29 +266,29 @@ Partial Public Class MITouchButton
         With field
             Select Case .Gravity
                 Case TGravity.HCenter_VTop
-                    .StringFormat.Alignment = StringAlignment.Near
+                    .StringFormat.Alignment = StringAlignment.Center
                     .Rectangle = r
                 Case TGravity.HCenter_VCenter
                     .StringFormat.Alignment = StringAlignment.Center
-                    .Rectangle = r
-                Case TGravity.HCenter_VBottom
-                    .StringFormat.Alignment = StringAlignment.Far
-                    .Rectangle = r
-                Case TGravity.HCenter_VTop_GUTTER
-                    .StringFormat.Alignment = StringAlignment.Near
                     .Rectangle = rTop
+                Case TGravity.HCenter_VBottom
+                    .StringFormat.Alignment = StringAlignment.Center
+                    .Rectangle = rBottom
+                Case TGravity.HCenter_VTop_GUTTER
+                    .StringFormat.Alignment = StringAlignment.Center
+                    .Rectangle = r
                 Case TGravity.HCenter_VCenter_GUTTER
                     .StringFormat.Alignment = StringAlignment.Center
                     .Rectangle = rTop
                 Case TGravity.HCenter_VBottom_GUTTER
-                    .StringFormat.Alignment = StringAlignment.Far
-                    .Rectangle = rTop
-                Case TGravity.HReduced_VTop
-                    .StringFormat.Alignment = StringAlignment.Near
-                    .Rectangle = rBottom
-                Case TGravity.HReduced_VCenter
                     .StringFormat.Alignment = StringAlignment.Center
                     .Rectangle = rBottom
+                Case TGravity.HReduced_VTop
+                    .StringFormat.Alignment = StringAlignment.Near
+                    .Rectangle = r
+                Case TGravity.HReduced_VCenter
+                    .StringFormat.Alignment = StringAlignment.Center
+                    .Rectangle = rTop
                 Case TGravity.HReduced_VBottom
                     .StringFormat.Alignment = StringAlignment.Far
                     .Rectangle = rBottom
@@ -321,7 +321,7 @@ Partial Public Class MITouchButton
         Else
 
             If ComboBoxRenderer.IsSupported Then
-                Dim r1 As New Rectangle(New Point(e.ClipRectangle.Right - 20, 1), New Size(21, 21))
+                Dim r1 As New Rectangle(New Point(Me.ClientRectangle.Right - 20, 1), New Size(21, 21))
                 Dim stateComboBox As ComboBoxState = If(Me.Enabled, ComboBoxState.Normal, ComboBoxState.Disabled)
                 Dim nameElement As VisualStyleElement = VisualStyleElement.CreateElement(className, TComboBoxElementParts.DropDownButtonRight, stateComboBox)
                 If SetRenderer(nameElement) Then
@@ -437,9 +437,9 @@ Partial Public Class MITouchButton
 
 
     ''' <summary>
-    ''' Where a text field sits: horizontally near, centred or far, on the whole button
-    ''' (HCenter_*), centred vertically (*_GUTTER) or above the bottom margin (HReduced_*).
-    ''' NONE hides the field.
+    ''' Where a text field sits: below the top margin (VTop), centred vertically (VCenter) or
+    ''' above the bottom margin (VBottom); HCenter_* centre it horizontally, while HReduced_* set
+    ''' it near, centred or far from top to bottom. NONE hides the field.
     ''' </summary>
     Public Enum TGravity
         NONE
