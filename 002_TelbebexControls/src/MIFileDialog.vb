@@ -350,10 +350,11 @@ Public Class MIFileDialog
             tbFileName.SelectAll()
             Busy(False)
         ElseIf tbFileName.Text.IndexOf("*") > -1 Or tbFileName.Text.IndexOf("?") > -1 Then
-            Dim rgxName As New Regex("^([abcdefghijklmnopqrstuvwxyzzABCDEFGHIJKLMNOPQRSTUVWXYZZ0123456789\._\s]*)$")
+            Dim rgxName As New Regex("^([abcdefghijklmnopqrstuvwxyzzABCDEFGHIJKLMNOPQRSTUVWXYZZ0123456789\._\s\*\?]*)$")
             If Not rgxName.IsMatch(tbFileName.Text) Then
                 MIMessageBox.Show(GetResource("strInvalidFileName"), GetResource("strErrorCaption"), MIMessageBox.MIMessageBoxButtons.OK, MIMessageBox.MIMessageBoxIcon.Stop)
                 tbFileName.Focus()
+                Busy(False)
                 Exit Sub
             End If
             ' upd is False so that selecting a matching type does not relist the old folder before
@@ -567,7 +568,7 @@ Public Class MIFileDialog
                 If Directory.GetCurrentDirectory.Substring(0, 2) = "\\" Then
                     ' "\\server\share\a" splits to {"server","share","a"}. The share item then
                     ' gets FullPath "\\server\share" and the text "share on server", indented five
-                    ' spaces.
+                    ' spaces; "a" gets "\\server\share\a\".
                     Dim arrPath() As String = Directory.GetCurrentDirectory.Substring(2).Split("\")
                     cbSaveIn.Items.Add(New SaveInComboItem("", "My Network Places"))
                     curFolder = New SaveInComboItem
@@ -579,7 +580,8 @@ Public Class MIFileDialog
                         curFolder = New SaveInComboItem
                         curFolder.Spaces = Space(i * 5)
                         curFolder.Text = Space(i * 5) & arrPath(i)
-                        For n = 3 To i
+                        curFolder.FullPath = "\\"
+                        For n = 0 To i
                             curFolder.FullPath &= arrPath(n) & "\"
                         Next
                         cbSaveIn.Items.Add(curFolder)
@@ -716,7 +718,7 @@ Public Class MIFileDialog
 
                 If Not iconsIndex.ContainsKey(fileItem.Extension) Then
 
-                    bmpIcon = System.Drawing.Icon.ExtractAssociatedIcon(fileItem.FullName).ToBitmap
+                    bmpIcon = System.Drawing.Icon.ExtractAssociatedIcon(fileItem.FullName)?.ToBitmap
                     If bmpIcon Is Nothing Then
                         ' we failed to load the icon from the file association
                         ' on most systems we have one or two default associations for .exe files
@@ -729,7 +731,8 @@ Public Class MIFileDialog
 
                 End If
 
-                cListItem = New ListViewItem(fileItem.Name, iconsIndex.Item(fileItem.Extension))
+                ' A file without any icon gets the dialog's own file image (index 0).
+                cListItem = New ListViewItem(fileItem.Name, If(iconsIndex.ContainsKey(fileItem.Extension), iconsIndex.Item(fileItem.Extension), 0))
                 ' Whole kilobytes rounded down, with 1024 bytes or less shown as "1 KB": 5000
                 ' bytes shows "4 KB", and an empty file shows "1 KB".
                 cListItem.SubItems.Add(If(fileItem.Length > 1024, fileItem.Length \ 1024 & " KB", "1 KB"))
@@ -1351,22 +1354,19 @@ Public Class MIFileDialog
     End Sub
 
     Private Sub lvFiles_BeforeLabelEdit(ByVal sender As Object, ByVal e As System.Windows.Forms.LabelEditEventArgs) Handles lvFiles.BeforeLabelEdit
-        If lvFiles.SelectedItems.Count > 0 Then
-            oldItemName = lvFiles.SelectedItems(0)
-        End If
+        oldItemName = lvFiles.Items(e.Item)
     End Sub
 
 
     Private Sub lvFiles_AfterLabelEdit(ByVal sender As Object, ByVal e As System.Windows.Forms.LabelEditEventArgs) Handles lvFiles.AfterLabelEdit
         Dim NewName As String
-        ' The branch is chosen by the type of the item that was selected when editing began, which
-        ' is captured in BeforeLabelEdit.
-        If lvFiles.SelectedItems.Count > 0 AndAlso oldItemName.SubItems(2).Text = "File Folder" Then
+        ' The branch is chosen by the type of the edited item, which is captured in BeforeLabelEdit.
+        If oldItemName.SubItems(2).Text = "File Folder" Then
             If CreateDirectory Then
                 ' A Nothing label means the edit was cancelled or left unchanged, so the generated
                 ' name is kept.
                 If e.Label Is Nothing Then
-                    NewName = lvFiles.SelectedItems(0).Text
+                    NewName = lvFiles.Items(e.Item).Text
                 Else
                     NewName = e.Label.ToString
                 End If
@@ -1402,7 +1402,7 @@ Public Class MIFileDialog
                     MIMessageBox.Show(GetResource("strInvalidCharacters"), GetResource("strErrorCaption"), MIMessageBox.MIMessageBoxButtons.OK, MIMessageBox.MIMessageBoxIcon.Error)
                 End Try
             End If
-        ElseIf lvFiles.SelectedItems.Count > 0 AndAlso oldItemName.SubItems(2).Text = "File" Then
+        ElseIf oldItemName.SubItems(2).Text = "File" Then
             If (e.Label Is Nothing) = False Then
                 Try
                     ' Bare names resolve against the current folder, which the list always shows.

@@ -191,12 +191,17 @@ Public Class DialogTests
                         seen.Add(Listed(f))
                         Raise(files, "OnKeyDown", New KeyEventArgs(Keys.Back))
                         seen.Add(Listed(f))
+                        ' A new folder named with nothing selected.
+                        Dim bar As ToolBar = CType(Find(f, "tlbrTopNavigation"), ToolBar)
+                        Raise(bar, "OnButtonClick", New ToolBarButtonClickEventArgs(bar.Buttons(2)))
+                        Raise(files, "OnAfterLabelEdit", New LabelEditEventArgs(files.Items.Count - 1, "Drafts"))
                     End Sub,
                     Fill("tbFileName", "notes", "btnSave"))
                 Assert.Equal(DialogResult.OK, result)
                 Assert.Equal({Dictionary.GetResource("strFileNotExists")}, m_Messages)
                 Assert.Equal({"sub a.xml", "sub notes.txt", "", "sub notes.txt"}, seen)
                 Assert.Equal(Path.Combine(folder, "notes.txt"), d.FileName)
+                Assert.True(Directory.Exists(Path.Combine(folder, "Drafts")))
             End Using
         Finally
             Directory.SetCurrentDirectory(current)
@@ -204,16 +209,32 @@ Public Class DialogTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' A typed pattern lists its files; a new folder is named while a file is selected.
+    ''' </summary>
     <Fact>
-    Public Sub FileDialogRefusesABadNameAndAsksBeforeOverwriting()
+    Public Sub FileDialogListsAPatternMakesAFolderRefusesABadNameAndAsksBeforeOverwriting()
         Dim folder As String = MakeFolder()
         Dim current As String = Directory.GetCurrentDirectory()
+        Dim seen As String = Nothing
         Try
             Using d As New MIFileDialog(MIFileDialog.WindowType.Save, "Запис", folder) With {.FileTypes = {"*.xml"}}
                 Dim result As DialogResult = Drive(Function() d.ShowDialog(),
+                    Fill("tbFileName", "*.txt", "btnSave"),
+                    Sub(f)
+                        Dim files As ListView = CType(Find(f, "lvFiles"), ListView)
+                        Dim bar As ToolBar = CType(Find(f, "tlbrTopNavigation"), ToolBar)
+                        seen = Listed(f)
+                        files.Items(1).Selected = True
+                        Raise(bar, "OnButtonClick", New ToolBarButtonClickEventArgs(bar.Buttons(2)))
+                        Raise(files, "OnAfterLabelEdit", New LabelEditEventArgs(files.Items.Count - 1, "Reports"))
+                    End Sub,
                     Fill("tbFileName", "a" & Path.DirectorySeparatorChar & "b", "btnSave"), AddressOf Answer,
                     Fill("tbFileName", "a", "btnSave"), AddressOf Answer)
                 Assert.Equal(DialogResult.OK, result)
+                Assert.Equal("sub notes.txt", seen)
+                Assert.True(Directory.Exists(Path.Combine(folder, "Reports")))
+                Assert.True(File.Exists(Path.Combine(folder, "notes.txt")))
                 Assert.Equal(Dictionary.GetResource("strInvalidCharactersFile"), m_Messages(0))
                 Assert.EndsWith(Dictionary.GetResource("strFileExist2"), m_Messages(1))
                 Assert.Equal(Path.Combine(folder, "a.xml"), d.FileName)
