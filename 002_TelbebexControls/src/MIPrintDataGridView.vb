@@ -25,6 +25,7 @@ Public Class MIPrintDataGridView
     Private printFont As Font
     Private headerFont As Font
     Private m_Datagrid As DataGridView
+    Private m_DatagridFirst As DataGridView
     Private m_DatagridSec As DataGridView
     Private m_Datatable As DataTable
     Private m_DataView As DataView
@@ -65,6 +66,7 @@ Public Class MIPrintDataGridView
     Public Sub New(ByVal dgPrint1 As DataGridView, ByVal dgPrint2 As DataGridView, ByVal CM As CurrencyManager, ByVal docCaption As String)
         MyBase.New()
         Init(dgPrint1)
+        m_DatagridFirst = dgPrint1
         m_DatagridSec = dgPrint2
         m_CM = CM
         m_Caption = docCaption
@@ -142,6 +144,8 @@ Public Class MIPrintDataGridView
 
     Protected Overrides Sub OnBeginPrint(ByVal ev As PrintEventArgs)
         MyBase.OnBeginPrint(ev)
+        ' A document printed again (after its preview, say) starts over from the first grid.
+        If SecondPrint Then Init(m_DatagridFirst) : SecondPrint = False
 
         ' When printing is cancelled, the column order and fonts are not set up, and OnPrintPage
         ' draws nothing.
@@ -276,9 +280,9 @@ Public Class MIPrintDataGridView
                 Dim CurCellHeight As Integer = 0
                 rowHeigth = 0
                 For i = CurCol To columnsByDisplayIndex.Count - 1
-                    If StrX + columnsByDisplayIndex(i).Width >= ev.PageBounds.Right - 50 And i <> CurCol Then Exit For
+                    If columnsByDisplayIndex(i).Visible AndAlso StrX + columnsByDisplayIndex(i).Width >= ev.PageBounds.Right - 50 And i <> CurCol Then Exit For
 
-                    If columnsByDisplayIndex(i).Width > 15 Then
+                    If columnsByDisplayIndex(i).Visible AndAlso columnsByDisplayIndex(i).Width > 15 Then
                         StrX += columnsByDisplayIndex(i).Width
 
                         Dim DataPropertyName As String = columnsByDisplayIndex(i).DataPropertyName
@@ -380,7 +384,8 @@ Public Class MIPrintDataGridView
                 CurCol = 0
                 NextFirstCol = 0
 
-                ' Fonts are rebuilt from the second grid's header font.
+                ' Columns and fonts are rebuilt from the second grid.
+                columnsByDisplayIndex = m_Datagrid.Columns.Cast(Of DataGridViewColumn)().OrderBy(Function(c) c.DisplayIndex).ToList()
                 headerFont = New Font(m_Datagrid.ColumnHeadersDefaultCellStyle.Font, FontStyle.Bold)
                 printFont = System.Windows.Forms.Control.DefaultFont
                 SecondPrint = True

@@ -121,6 +121,26 @@ Public Class GridTests
     ''' are drawn as a preview does it: BeginPrint, then PrintPage onto a page bitmap while more
     ''' pages follow.
     ''' </summary>
+    Private Shared Function PrintPages(ByVal doc As PrintDocument) As List(Of Bitmap)
+        PrintPages = New List(Of Bitmap)
+        Raise(doc, "OnBeginPrint", New PrintEventArgs)
+        Dim more As Boolean = True
+        While more AndAlso PrintPages.Count < 5
+            Dim page As New Bitmap(850, 1100)
+            Using gr As Graphics = Graphics.FromImage(page)
+                gr.Clear(Color.White)
+                Dim ev As New PrintPageEventArgs(gr, New Rectangle(50, 50, 750, 1000), New Rectangle(0, 0, 850, 1100), doc.DefaultPageSettings)
+                Raise(doc, "OnPrintPage", ev)
+                more = ev.HasMorePages
+            End Using
+            PrintPages.Add(page)
+        End While
+    End Function
+
+    ''' <summary>
+    ''' The second grid of the document follows on its own page, with its own columns, each time
+    ''' the document is printed.
+    ''' </summary>
     <Fact>
     Public Sub PrintedPagesHaveTitleHeaderRowsInDisplayOrderTotalsAndASecondColumnBlock()
         Using f As New Form
@@ -131,36 +151,34 @@ Public Class GridTests
                 g.Columns.Add(New DataGridViewTextBoxColumn With {.Name = name, .DataPropertyName = name, .HeaderText = name, .Width = widths(g.Columns.Count)})
             Next
             g.Columns.Add(New DataGridViewTextBoxColumn With {.DataPropertyName = "IsTotal", .Visible = False})
+            g.Columns.Insert(1, New DataGridViewCheckBoxColumn With {.Name = "Pick", .Width = 500, .Visible = False})
             Dim t As New DataTable("Report")
             For Each name As String In {"A", "B", "C", "D"}
                 t.Columns.Add(name, GetType(String))
             Next
             t.Columns.Add("IsTotal", GetType(Integer))
-            t.Rows.Add("a", "b", "c", "d", 0)
+            t.Rows.Add(String.Join(" ", Enumerable.Repeat("aaaa", 12)), "b", "c", "d", 0)
             t.Rows.Add("ta", "tb", "tc", "td", 1)
             g.DataSource = t.DefaultView
+            Dim cash As New DataTable("Cash")
+            cash.Columns.Add("E", GetType(String))
+            cash.Rows.Add("e")
+            Dim g2 As New DataGridView With {.AutoGenerateColumns = False}
+            g2.Columns.Add(New DataGridViewTextBoxColumn With {.DataPropertyName = "E", .HeaderText = "E"})
+            f.Controls.Add(g2)
+            g2.DataSource = cash.DefaultView
             f.Show()
             Pump()
 
-            Dim pages As New List(Of Bitmap)
-            Using doc As New MIPrintDataGridView(g, Nothing, "Stock")
-                Raise(doc, "OnBeginPrint", New PrintEventArgs)
-                Dim more As Boolean = True
-                While more AndAlso pages.Count < 5
-                    Dim page As New Bitmap(850, 1100)
-                    Using gr As Graphics = Graphics.FromImage(page)
-                        gr.Clear(Color.White)
-                        Dim ev As New PrintPageEventArgs(gr, New Rectangle(50, 50, 750, 1000), New Rectangle(0, 0, 850, 1100), doc.DefaultPageSettings)
-                        Raise(doc, "OnPrintPage", ev)
-                        more = ev.HasMorePages
-                    End Using
-                    pages.Add(page)
-                End While
+            Dim pages As List(Of Bitmap)
+            Using doc As New MIPrintDataGridView(g, g2, Nothing, "Stock")
+                pages = PrintPages(doc)
+                Assert.Equal(3, PrintPages(doc).Count)
             End Using
 
             ' B (300) and A (200) fit from x 50 to 550; C would reach 800 and starts the second
-            ' block, with D after it.
-            Assert.Equal(2, pages.Count)
+            ' block, with D after it. The hidden column between B and A takes no room.
+            Assert.Equal(3, pages.Count)
             Dim headerY As Integer = -1
             For y As Integer = 60 To 200
                 If pages(0).GetPixel(51, y).ToArgb = Color.Black.ToArgb Then headerY = y : Exit For
@@ -173,9 +191,12 @@ Public Class GridTests
             Assert.NotEqual(Color.Black.ToArgb, pages(0).GetPixel(600, rowY).ToArgb)
             Assert.Equal(Color.Black.ToArgb, pages(1).GetPixel(300, rowY).ToArgb)
             Assert.Equal(Color.Black.ToArgb, pages(1).GetPixel(450, rowY).ToArgb)
-            For Each page As Bitmap In pages
+            For Each page As Bitmap In pages.Take(2)
                 Assert.True(HasColor(page, Color.Gainsboro), "no total row")
             Next
+            ' The first row is as high as A's two lines: its top, its bottom and the total row's.
+            Dim lines() As Integer = Enumerable.Range(headerY + 1, 300).Where(Function(y) pages(0).GetPixel(100, y).ToArgb = Color.Black.ToArgb).Take(3).ToArray
+            Assert.True(lines(1) - lines(0) > (lines(2) - lines(1)) * 3 \ 2, "the first row is one line high")
         End Using
     End Sub
 
