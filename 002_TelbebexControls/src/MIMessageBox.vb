@@ -285,8 +285,8 @@ Public Class MIMessageBox
         Dim LastIndex As Integer
         Dim MesCount As Integer
         For i = 0 To Text.Length - 1
-            If Text(i) = Char.Parse(vbCr) Or i = Text.Length - 1 Then
-                If Text(i) = Char.Parse(vbCr) Then 'ако има символна линия ='\r'
+            If Text(i) = Char.Parse(vbLf) Or i = Text.Length - 1 Then
+                If Text(i) = Char.Parse(vbLf) Then 'ако има символна линия ='\n'
                     TempStr = Text.Substring(LastIndex, i + 1 - LastIndex)
                 Else
                     TempStr = Text.Substring(LastIndex, i - LastIndex + 1)

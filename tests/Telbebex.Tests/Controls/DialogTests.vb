@@ -61,8 +61,12 @@ Public Class DialogTests
 
     <Fact>
     Public Sub MessageBoxTellsTheCheckBoxAfterClosing()
-        Dim answer As Result = Drive(Function() MIMessageBox.Show("Изтриване?", "", Buttons.YesNo, Icons.Question, MIMessageBox.MessageBoxDefaultButtonEx.Button2, "Не питай повече", False),
+        Dim answer As Result = Drive(Function() MIMessageBox.Show("Изтриване?" & vbLf & "Файлът не може да се възстанови.", "", Buttons.YesNo, Icons.Question, MIMessageBox.MessageBoxDefaultButtonEx.Button2, "Не питай повече", False),
                                      Sub(box)
+                                         ' The label is two lines high, and the check box sits below it.
+                                         Dim label As Control = Find(box, "lblMessage")
+                                         Assert.True(label.Height >= 2 * label.Font.Height, "one line high")
+                                         Assert.True(Find(box, "chbMessage").Top >= label.Bottom)
                                          CType(Find(box, "chbMessage"), CheckBox).Checked = True
                                          Click(box, "btnYes")
                                      End Sub)
