@@ -247,11 +247,12 @@ Public Class MIDateFilter
     End Sub
 
     ''' <summary>
-    ''' Runs on every handle creation, so a recreated handle adds the six presets again.
+    ''' Runs on every handle creation; the six presets are added only the first time.
     ''' </summary>
     Protected Overrides Sub OnHandleCreated(ByVal e As System.EventArgs)
+        MyBase.OnHandleCreated(e)
         LocalizeControls()
-        FillFilterPresets()
+        If cmbPeriod.Items.Count = 0 Then FillFilterPresets()
     End Sub
 
     Private Sub cmbPeriod_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmbPeriod.SelectedIndexChanged

@@ -119,9 +119,17 @@ Public Class DialogTests
 
     <Fact>
     Public Sub DateFilterPresetsSetTheRangeAndTellTheHost()
-        Using f As New Form, filter As New MIDateFilter
+        Using f As New Form, filter As New MIDateFilter, mdi As New Form With {.IsMdiContainer = True}
+            Dim created As Integer
+            AddHandler filter.HandleCreated, Sub() created += 1
             f.Controls.Add(filter)
             f.Show()
+            ' Made an MDI child, the form and the filter get new handles.
+            mdi.Show()
+            f.MdiParent = mdi
+            Pump()
+            Assert.Equal(2, created)
+            Assert.Equal(6, filter.MyCmbPeriod.Items.Count)
             Dim told As Integer
             AddHandler filter.DateFilterChanged, Sub() told += 1
             filter.DateRangeSelectedIndex = Telbebex.Common.CommonModule.DateFilterRange.MonthAgo
