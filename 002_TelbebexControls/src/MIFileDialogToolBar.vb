@@ -287,6 +287,7 @@ Public Class MIFileDialogToolBar
                 End If
                 g.DrawImage(im, d2, h)
               End If
+              im.Dispose()
             End If
 
 
