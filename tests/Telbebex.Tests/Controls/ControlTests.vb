@@ -113,6 +113,7 @@ Public Class ControlTests
             button.Field2 = New MITouchButton.TextField With {.Text = "№ 12", .Font = button.Font, .Gravity = MITouchButton.TGravity.HReduced_VBottom, .Visible = True}
             button.Refresh()
             Assert.Equal(button.Margin.Top, button.Field1.Rectangle.Top)
+            Assert.Equal(StringAlignment.Center, button.Field1.StringFormat.Alignment)
             Assert.Equal(button.Height - button.Margin.Bottom, button.Field2.Rectangle.Bottom)
             Assert.Equal(StringAlignment.Far, button.Field2.StringFormat.Alignment)
         End Using

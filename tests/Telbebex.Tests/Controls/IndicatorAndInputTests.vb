@@ -5,7 +5,7 @@ Imports System.Threading
 Imports Telbebex.Controls
 
 ''' <summary>
-''' The bars that show progress and status, and the boxes, lists, buttons and calendar that take
+''' The bars that show progress and status, and the boxes, lists and calendar that take
 ''' the user's input, each on a shown form.
 ''' </summary>
 Public Class IndicatorAndInputTests
@@ -159,17 +159,6 @@ Public Class IndicatorAndInputTests
             Finally
                 list.Close()
             End Try
-        End Using
-    End Sub
-
-    <Fact>
-    Public Sub TouchButtonPlacesAFieldAsItsGravitySays()
-        Using f As New Form, button As New MITouchButton With {.Size = New Size(140, 80), .Text = "Чай"}
-            f.Controls.Add(button)
-            f.Show()
-            button.Field1 = New MITouchButton.TextField With {.Text = "1.20", .Font = button.Font, .Gravity = MITouchButton.TGravity.HCenter_VBottom, .Visible = True}
-            Assert.Equal(StringAlignment.Center, button.Field1.StringFormat.Alignment)
-            Assert.Equal(button.Height - button.Margin.Bottom, button.Field1.Rectangle.Bottom)
         End Using
     End Sub
 
