@@ -64,12 +64,12 @@ namespace Telbebex.Hardware
 			{
 				serverHandle = Wtsapi32.WTSOpenServer(ServerName);
 				int enumerateResult = Wtsapi32.WTSEnumerateSessions(serverHandle, 0, 1, ref sessionBuffer, ref sessionCount);
-				int sessionPointer = (int)sessionBuffer;
+				long sessionPointer = (long)sessionBuffer;
 				Wtsapi32.WTSQuerySessionInformation(serverHandle, -1, WTS_INFO_CLASS.WTSSessionId, out processBuffer, out bytesReturned);
 				int currentSessionId = Marshal.ReadInt32(processBuffer);
 				Wtsapi32.WTSFreeMemory(processBuffer);
 				bool processesEnumerated = Wtsapi32.WTSEnumerateProcesses(serverHandle, 0, 1, ref processBuffer, ref processCount);
-				int processPointer = (int)processBuffer;
+				long processPointer = (long)processBuffer;
 				int sessionInfoSize = Marshal.SizeOf(typeof(WTS_SESSION_INFO));
 				int processInfoSize = Marshal.SizeOf(typeof(WTS_PROCESS_INFO));
 				StringBuilder stringBuilder = new StringBuilder();
