@@ -61,8 +61,8 @@ Public Class MIServerDialog
     ''' </summary>        
     Public WriteOnly Property ServerNameToDisplay() As String
         Set(ByVal value As String)
-            ' Replaces the whole label text, including the designer's prefix.
-            lblDatabases.Text = value
+            ' The server name follows the label's own prefix.
+            lblDatabases.Text = lblDatabases.Text.TrimEnd() & " " & value
         End Set
     End Property
 
