@@ -239,7 +239,7 @@ Public Class MILocalizableForm
 
                     configRightToLeft = rightToLeftValue
                 End If
-                Return (configRightToLeft = "True")
+                Return (configRightToLeft = rightToLeftValue)
             Else
                 Return True
             End If
@@ -384,13 +384,13 @@ Class MICodeDomSerializer
             ' runs after the designer's own assignments. The type is named in full.
             Dim thisRef As New CodeSnippetExpression("Me")
             Dim classRef As New CodeTypeReferenceExpression("Telbebex.Resources.Dictionary")
-            Dim statement1 As _
+            Dim applyResourcesCall As _
                 New CodeMethodInvokeExpression(classRef, _
                 "ApplyResources", thisRef)
 
-            Dim statement11 As New _
-                 CodeExpressionStatement(statement1)
-            collection.Add(statement11)
+            Dim applyResourcesStatement As New _
+                 CodeExpressionStatement(applyResourcesCall)
+            collection.Add(applyResourcesStatement)
         End If
 
         ' This uses SaveCulture, not Culture, so texts go to the file of the language they
