@@ -761,7 +761,7 @@ Public Module CommonModule
       For Each sourceRowMain As DataRow In tbl.Rows
         value.Clear()
         For j As Integer = 0 To groupCols.GetLength(0) - 1
-          value.Add(sourceRowMain.Item(CStr(groupCols(j))))
+          value.Add(sourceRowMain.Item(groupCols(j)))
         Next
         keyValues = value.ToArray()
         If destTableNew.Rows.Contains(keyValues) = False Then
@@ -1565,89 +1565,89 @@ Public Module CommonModule
   Public Function GetDeviceManagerCountryID(ByVal country As TCountry) As Integer
     Select Case country
       Case TCountry.Bulgaria
-        Return CType(0, Short)
+        Return 0
       Case TCountry.Russia
-        Return CType(1, Short)
+        Return 1
       Case TCountry.Romania
-        Return CType(2, Short)
+        Return 2
       Case TCountry.Kenya
-        Return CType(3, Short)
+        Return 3
       Case TCountry.Malta
-        Return CType(4, Short)
+        Return 4
       Case TCountry.Greece
-        Return CType(5, Short)
+        Return 5
       Case TCountry.Cyprus
-        Return CType(6, Short)
+        Return 6
       Case TCountry.Moldova
-        Return CType(7, Short)
+        Return 7
       Case TCountry.Kazakhstan
-        Return CType(8, Short)
+        Return 8
       Case TCountry.USA
-        Return CType(9, Short)
+        Return 9
       Case TCountry.Canada
-        Return CType(10, Short)
+        Return 10
       Case TCountry.Belarus
-        Return CType(11, Short)
+        Return 11
       Case TCountry.Armenia
-        Return CType(12, Short)
+        Return 12
       Case TCountry.Germany
-        Return CType(13, Short)
+        Return 13
       Case TCountry.Spain
-        Return CType(14, Short)
+        Return 14
       Case TCountry.Mexico
-        Return CType(15, Short)
+        Return 15
       Case TCountry.Turkey
-        Return CType(16, Short)
+        Return 16
       Case TCountry.Austria
-        Return CType(17, Short)
+        Return 17
       Case TCountry.Ukraine
-        Return CType(18, Short)
+        Return 18
       Case TCountry.Tanzania
-        Return CType(19, Short)
+        Return 19
       Case TCountry.SouthAfrica
-        Return CType(20, Short)
+        Return 20
       Case TCountry.Azerbaijan
-        Return CType(21, Short)
+        Return 21
       Case TCountry.Poland
-        Return CType(22, Short)
+        Return 22
       Case TCountry.Rwanda
-        Return CType(23, Short)
+        Return 23
       Case TCountry.UAE
-        Return CType(24, Short)
+        Return 24
       Case TCountry.Cuba
-        Return CType(25, Short)
+        Return 25
       Case TCountry.Zambia
-        Return CType(26, Short)
+        Return 26
       Case TCountry.UnitedKingdom
-        Return CType(27, Short)
+        Return 27
       Case TCountry.Latvia
-        Return CType(28, Short)
+        Return 28
       Case TCountry.Oman
-        Return CType(29, Short)
+        Return 29
       Case TCountry.Kyrgyzstan
-        Return CType(30, Short)
+        Return 30
       Case TCountry.Finland
-        Return CType(31, Short)
+        Return 31
       Case TCountry.SaudiArabia
-        Return CType(32, Short)
+        Return 32
       Case TCountry.Turkmenistan
-        Return CType(33, Short)
+        Return 33
       Case TCountry.Georgia
-        Return CType(34, Short)
+        Return 34
       Case TCountry.Kuwait
-        Return CType(35, Short)
+        Return 35
       Case TCountry.Bahrain
-        Return CType(36, Short)
+        Return 36
       Case TCountry.Nigeria
-        Return CType(37, Short)
+        Return 37
       Case TCountry.Uzbekistan
-        Return CType(38, Short)
+        Return 38
       Case TCountry.Uganda
-        Return CType(39, Short)
+        Return 39
       Case TCountry.Malawi
-        Return CType(40, Short)
+        Return 40
       Case TCountry.Universal
-        Return CType(99, Short)
+        Return 99
     End Select
   End Function
 
