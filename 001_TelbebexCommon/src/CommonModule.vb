@@ -572,7 +572,7 @@ Public Module CommonModule
   ''' <returns>Връща True в случай, че е засечен баркод, иначе връща False</returns>
   ''' <remarks></remarks>
   Public Function IsBarcodeDetected(ByVal keyCode As Integer, ByRef barCode As String) As Boolean
-    Dim detected As String = CStr(False)
+    Dim detected As Boolean = False
     Dim surCode As Char = Chr(keyCode)
     Static lastTime As Integer
     Static conectStr As String
@@ -584,13 +584,13 @@ Public Module CommonModule
       If keyCode = Keys.Enter Then    'End
         keyCode = Keys.Back
         lastTime = 0
-        detected = CStr(True)
+        detected = True
         barCode = conectStr.Replace(Chr(16), "")
       Else        'No end
         conectStr &= surCode
       End If
     End If
-    Return CBool(detected)
+    Return detected
   End Function
 
   ''' <summary>
