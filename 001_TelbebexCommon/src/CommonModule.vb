@@ -347,7 +347,6 @@ Public Module CommonModule
     Dim sf As New StringFormat
     Dim rg As Region()
     Dim rf As New RectangleF(0, 0, 1000, 1000)
-    Dim cr As CharacterRange()
     Dim i As Integer = 1
     If addOffset Then
       i = 8
@@ -489,8 +488,7 @@ Public Module CommonModule
   Public Function Base64Encode(ByVal SorceString As String) As String
     Dim Code As System.Text.Encoding = System.Text.Encoding.ASCII
     Dim Bytes As Byte() = Code.GetBytes(SorceString)
-    Dim Str As String = Convert.ToBase64String(Bytes)
-    Return Str
+    Return Convert.ToBase64String(Bytes)
   End Function
 
   ''' <summary>
@@ -1118,7 +1116,6 @@ Public Module CommonModule
     Dim TmpSQL As String
     Dim tmpPtr As Integer
     Dim TmpPtr2 As Integer
-    Dim RetSQL As String
 
     If SQL = "" Or Clause = "" Then Return ""
 
@@ -1169,20 +1166,16 @@ Public Module CommonModule
     End If
 
     TmpSQL = SQL.Substring(TmpPtr2, SQL.Length - TmpPtr2)
-    RetSQL = SQL.Substring(0, tmpPtr) & " " & ReplStr & " " & TmpSQL
 
-    Return RetSQL
+    Return SQL.Substring(0, tmpPtr) & " " & ReplStr & " " & TmpSQL
   End Function
 
   Public Function SystemDTFI() As DateTimeFormatInfo
-    Dim dtfi As DateTimeFormatInfo
-
     ' to get the current system's DateTimeFormatInfo, I could
     ' use the current thread's and do CurrentCulture sort of thing
     ' or just CultureInfo.CurrentCulture.DateTimeFormat,
     ' instead I just query the current thread.
-    dtfi = System.Threading.Thread.CurrentThread.CurrentUICulture.DateTimeFormat
-    Return dtfi
+    Return System.Threading.Thread.CurrentThread.CurrentUICulture.DateTimeFormat
   End Function
 
   Public Function Xlat(ByVal s As String) As String
@@ -2216,13 +2209,11 @@ out:
   End Function
 
   Public Function MillimetresToPixels(ByVal size As SizeF) As SizeF
-    Dim result As New SizeF(MillimetresToPixels(CDbl(size.Width)), MillimetresToPixels(CDbl(size.Height)))
-    Return result
+    Return New SizeF(MillimetresToPixels(CDbl(size.Width)), MillimetresToPixels(CDbl(size.Height)))
   End Function
 
   Public Function MillimetresToPixels(ByVal size As Size) As Size
-    Dim result As New Size(MillimetresToPixels(CDbl(size.Width)), MillimetresToPixels(CDbl(size.Height)))
-    Return result
+    Return New Size(MillimetresToPixels(CDbl(size.Width)), MillimetresToPixels(CDbl(size.Height)))
   End Function
 
   Public Function MillimetresToPoints(ByVal mm As Double) As Single
