@@ -347,9 +347,9 @@ Public Module CommonModule
     Dim sf As New StringFormat
     Dim rg As Region()
     Dim rf As New RectangleF(0, 0, 1000, 1000)
-    Dim i As Integer = 1
+    Dim offset As Integer = 1
     If addOffset Then
-      i = 8
+      offset = 8
     End If
     sf.SetMeasurableCharacterRanges(New CharacterRange(0) _
      {New CharacterRange(0, txt.Length)})
@@ -357,7 +357,7 @@ Public Module CommonModule
     If txt <> String.Empty Then
       rg = g.MeasureCharacterRanges(txt, fnt, rf, sf)
       rf = rg(0).GetBounds(g)
-      Return rf.Right + i
+      Return rf.Right + offset
     Else
       Return 0
     End If
@@ -738,30 +738,30 @@ Public Module CommonModule
   Public Function GetGroupedTable(ByRef tbl As DataTable, _
                                    ByVal groupCols() As String, _
                                    ByVal SumCol As DataColumn) As DataTable
-    Dim value As ArrayList
-    Dim result As ArrayList
+    Dim keyValueList As ArrayList
+    Dim keyColumns As ArrayList
     Dim col As String
     Dim keyValues As Object()
     Dim destRowMain As DataRow
     Dim destTableNew As DataTable
 
-    value = New ArrayList
-    result = New ArrayList
+    keyValueList = New ArrayList
+    keyColumns = New ArrayList
     destTableNew = tbl.Clone
     Try
       destTableNew.Clear()
 
       For Each col In groupCols
-        result.Add(destTableNew.Columns(col))
+        keyColumns.Add(destTableNew.Columns(col))
       Next
-      destTableNew.PrimaryKey = CType(result.ToArray(GetType(System.Data.DataColumn)), _
+      destTableNew.PrimaryKey = CType(keyColumns.ToArray(GetType(System.Data.DataColumn)), _
                                        System.Data.DataColumn())
       For Each sourceRowMain As DataRow In tbl.Rows
-        value.Clear()
+        keyValueList.Clear()
         For j As Integer = 0 To groupCols.GetLength(0) - 1
-          value.Add(sourceRowMain.Item(groupCols(j)))
+          keyValueList.Add(sourceRowMain.Item(groupCols(j)))
         Next
-        keyValues = value.ToArray()
+        keyValues = keyValueList.ToArray()
         If destTableNew.Rows.Contains(keyValues) = False Then
           destRowMain = destTableNew.NewRow
           For j As Integer = 0 To tbl.Columns.Count - 1
