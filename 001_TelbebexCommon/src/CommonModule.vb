@@ -347,10 +347,9 @@ Public Module CommonModule
     Dim sf As New StringFormat
     Dim rg As Region()
     Dim rf As New RectangleF(0, 0, 1000, 1000)
-    Dim cr As CharacterRange()
-    Dim i As Integer = 1
+    Dim offset As Integer = 1
     If addOffset Then
-      i = 8
+      offset = 8
     End If
     sf.SetMeasurableCharacterRanges(New CharacterRange(0) _
      {New CharacterRange(0, txt.Length)})
@@ -358,7 +357,7 @@ Public Module CommonModule
     If txt <> String.Empty Then
       rg = g.MeasureCharacterRanges(txt, fnt, rf, sf)
       rf = rg(0).GetBounds(g)
-      Return rf.Right + i
+      Return rf.Right + offset
     Else
       Return 0
     End If
@@ -489,8 +488,7 @@ Public Module CommonModule
   Public Function Base64Encode(ByVal SorceString As String) As String
     Dim Code As System.Text.Encoding = System.Text.Encoding.ASCII
     Dim Bytes As Byte() = Code.GetBytes(SorceString)
-    Dim Str As String = Convert.ToBase64String(Bytes)
-    Return Str
+    Return Convert.ToBase64String(Bytes)
   End Function
 
   ''' <summary>
@@ -572,7 +570,7 @@ Public Module CommonModule
   ''' <returns>Връща True в случай, че е засечен баркод, иначе връща False</returns>
   ''' <remarks></remarks>
   Public Function IsBarcodeDetected(ByVal keyCode As Integer, ByRef barCode As String) As Boolean
-    Dim detected As String = CStr(False)
+    Dim detected As Boolean = False
     Dim surCode As Char = Chr(keyCode)
     Static lastTime As Integer
     Static conectStr As String
@@ -584,13 +582,13 @@ Public Module CommonModule
       If keyCode = Keys.Enter Then    'End
         keyCode = Keys.Back
         lastTime = 0
-        detected = CStr(True)
+        detected = True
         barCode = conectStr.Replace(Chr(16), "")
       Else        'No end
         conectStr &= surCode
       End If
     End If
-    Return CBool(detected)
+    Return detected
   End Function
 
   ''' <summary>
@@ -740,30 +738,30 @@ Public Module CommonModule
   Public Function GetGroupedTable(ByRef tbl As DataTable, _
                                    ByVal groupCols() As String, _
                                    ByVal SumCol As DataColumn) As DataTable
-    Dim value As ArrayList
-    Dim result As ArrayList
+    Dim keyValueList As ArrayList
+    Dim keyColumns As ArrayList
     Dim col As String
     Dim keyValues As Object()
     Dim destRowMain As DataRow
     Dim destTableNew As DataTable
 
-    value = New ArrayList
-    result = New ArrayList
+    keyValueList = New ArrayList
+    keyColumns = New ArrayList
     destTableNew = tbl.Clone
     Try
       destTableNew.Clear()
 
       For Each col In groupCols
-        result.Add(destTableNew.Columns(col))
+        keyColumns.Add(destTableNew.Columns(col))
       Next
-      destTableNew.PrimaryKey = CType(result.ToArray(GetType(System.Data.DataColumn)), _
+      destTableNew.PrimaryKey = CType(keyColumns.ToArray(GetType(System.Data.DataColumn)), _
                                        System.Data.DataColumn())
       For Each sourceRowMain As DataRow In tbl.Rows
-        value.Clear()
+        keyValueList.Clear()
         For j As Integer = 0 To groupCols.GetLength(0) - 1
-          value.Add(sourceRowMain.Item(CStr(groupCols(j))))
+          keyValueList.Add(sourceRowMain.Item(groupCols(j)))
         Next
-        keyValues = value.ToArray()
+        keyValues = keyValueList.ToArray()
         If destTableNew.Rows.Contains(keyValues) = False Then
           destRowMain = destTableNew.NewRow
           For j As Integer = 0 To tbl.Columns.Count - 1
@@ -1118,7 +1116,6 @@ Public Module CommonModule
     Dim TmpSQL As String
     Dim tmpPtr As Integer
     Dim TmpPtr2 As Integer
-    Dim RetSQL As String
 
     If SQL = "" Or Clause = "" Then Return ""
 
@@ -1169,20 +1166,16 @@ Public Module CommonModule
     End If
 
     TmpSQL = SQL.Substring(TmpPtr2, SQL.Length - TmpPtr2)
-    RetSQL = SQL.Substring(0, tmpPtr) & " " & ReplStr & " " & TmpSQL
 
-    Return RetSQL
+    Return SQL.Substring(0, tmpPtr) & " " & ReplStr & " " & TmpSQL
   End Function
 
   Public Function SystemDTFI() As DateTimeFormatInfo
-    Dim dtfi As DateTimeFormatInfo
-
     ' to get the current system's DateTimeFormatInfo, I could
     ' use the current thread's and do CurrentCulture sort of thing
     ' or just CultureInfo.CurrentCulture.DateTimeFormat,
     ' instead I just query the current thread.
-    dtfi = System.Threading.Thread.CurrentThread.CurrentUICulture.DateTimeFormat
-    Return dtfi
+    Return System.Threading.Thread.CurrentThread.CurrentUICulture.DateTimeFormat
   End Function
 
   Public Function Xlat(ByVal s As String) As String
@@ -1565,89 +1558,89 @@ Public Module CommonModule
   Public Function GetDeviceManagerCountryID(ByVal country As TCountry) As Integer
     Select Case country
       Case TCountry.Bulgaria
-        Return CType(0, Short)
+        Return 0
       Case TCountry.Russia
-        Return CType(1, Short)
+        Return 1
       Case TCountry.Romania
-        Return CType(2, Short)
+        Return 2
       Case TCountry.Kenya
-        Return CType(3, Short)
+        Return 3
       Case TCountry.Malta
-        Return CType(4, Short)
+        Return 4
       Case TCountry.Greece
-        Return CType(5, Short)
+        Return 5
       Case TCountry.Cyprus
-        Return CType(6, Short)
+        Return 6
       Case TCountry.Moldova
-        Return CType(7, Short)
+        Return 7
       Case TCountry.Kazakhstan
-        Return CType(8, Short)
+        Return 8
       Case TCountry.USA
-        Return CType(9, Short)
+        Return 9
       Case TCountry.Canada
-        Return CType(10, Short)
+        Return 10
       Case TCountry.Belarus
-        Return CType(11, Short)
+        Return 11
       Case TCountry.Armenia
-        Return CType(12, Short)
+        Return 12
       Case TCountry.Germany
-        Return CType(13, Short)
+        Return 13
       Case TCountry.Spain
-        Return CType(14, Short)
+        Return 14
       Case TCountry.Mexico
-        Return CType(15, Short)
+        Return 15
       Case TCountry.Turkey
-        Return CType(16, Short)
+        Return 16
       Case TCountry.Austria
-        Return CType(17, Short)
+        Return 17
       Case TCountry.Ukraine
-        Return CType(18, Short)
+        Return 18
       Case TCountry.Tanzania
-        Return CType(19, Short)
+        Return 19
       Case TCountry.SouthAfrica
-        Return CType(20, Short)
+        Return 20
       Case TCountry.Azerbaijan
-        Return CType(21, Short)
+        Return 21
       Case TCountry.Poland
-        Return CType(22, Short)
+        Return 22
       Case TCountry.Rwanda
-        Return CType(23, Short)
+        Return 23
       Case TCountry.UAE
-        Return CType(24, Short)
+        Return 24
       Case TCountry.Cuba
-        Return CType(25, Short)
+        Return 25
       Case TCountry.Zambia
-        Return CType(26, Short)
+        Return 26
       Case TCountry.UnitedKingdom
-        Return CType(27, Short)
+        Return 27
       Case TCountry.Latvia
-        Return CType(28, Short)
+        Return 28
       Case TCountry.Oman
-        Return CType(29, Short)
+        Return 29
       Case TCountry.Kyrgyzstan
-        Return CType(30, Short)
+        Return 30
       Case TCountry.Finland
-        Return CType(31, Short)
+        Return 31
       Case TCountry.SaudiArabia
-        Return CType(32, Short)
+        Return 32
       Case TCountry.Turkmenistan
-        Return CType(33, Short)
+        Return 33
       Case TCountry.Georgia
-        Return CType(34, Short)
+        Return 34
       Case TCountry.Kuwait
-        Return CType(35, Short)
+        Return 35
       Case TCountry.Bahrain
-        Return CType(36, Short)
+        Return 36
       Case TCountry.Nigeria
-        Return CType(37, Short)
+        Return 37
       Case TCountry.Uzbekistan
-        Return CType(38, Short)
+        Return 38
       Case TCountry.Uganda
-        Return CType(39, Short)
+        Return 39
       Case TCountry.Malawi
-        Return CType(40, Short)
+        Return 40
       Case TCountry.Universal
-        Return CType(99, Short)
+        Return 99
     End Select
   End Function
 
@@ -2216,13 +2209,11 @@ out:
   End Function
 
   Public Function MillimetresToPixels(ByVal size As SizeF) As SizeF
-    Dim result As New SizeF(MillimetresToPixels(CDbl(size.Width)), MillimetresToPixels(CDbl(size.Height)))
-    Return result
+    Return New SizeF(MillimetresToPixels(CDbl(size.Width)), MillimetresToPixels(CDbl(size.Height)))
   End Function
 
   Public Function MillimetresToPixels(ByVal size As Size) As Size
-    Dim result As New Size(MillimetresToPixels(CDbl(size.Width)), MillimetresToPixels(CDbl(size.Height)))
-    Return result
+    Return New Size(MillimetresToPixels(CDbl(size.Width)), MillimetresToPixels(CDbl(size.Height)))
   End Function
 
   Public Function MillimetresToPoints(ByVal mm As Double) As Single
