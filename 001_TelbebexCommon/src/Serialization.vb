@@ -173,25 +173,25 @@ Public Class Serialization
             ElseIf TypeOf objTmp Is Control Then
                 Select Case objTmp.GetType().Name
                     Case "MIComboBox"
-                        clsArr.arrInt(intInt) = CObj(objTmp).GetSelectedIndex
+                        clsArr.arrInt(intInt) = objTmp.GetSelectedIndex
                         intInt = intInt + 1
 
                     Case "MIDockableToolBar"
-                        clsArr.arrSze(intSze) = CObj(objTmp).GetDockSize
+                        clsArr.arrSze(intSze) = objTmp.GetDockSize
                         intSze = intSze + 1
-                        clsArr.arrSze(intSze) = CObj(objTmp).Size
+                        clsArr.arrSze(intSze) = objTmp.Size
                         intSze = intSze + 1
-                        clsArr.arrLct(intLct) = CObj(objTmp).Location
+                        clsArr.arrLct(intLct) = objTmp.Location
                         intLct = intLct + 1
-                        clsArr.arrLst(intLst) = CObj(objTmp).Tag
+                        clsArr.arrLst(intLst) = objTmp.Tag
                         intLst = intLst + 1
                         clsArr.arrInt(intInt) = CInt(objTmp.Dock)
                         intInt = intInt + 1
                     Case "MIDataGridViewer"
-                        clsArr.arrLst(intLst) = CObj(objTmp).Tag
+                        clsArr.arrLst(intLst) = objTmp.Tag
                         intLst = intLst + 1
                     Case "MITaskPane"
-                        clsArr.arrLst(intLst) = CObj(objTmp).Tag
+                        clsArr.arrLst(intLst) = objTmp.Tag
                         intLst = intLst + 1
                         clsArr.arrInt(intInt) = CInt(objTmp.Visible)
                         intInt = intInt + 1
@@ -202,55 +202,55 @@ Public Class Serialization
                                 clsArr.arrStr(intStr) = objTmp.Tag
                                 intStr = intStr + 1
                             Case "ComboBox"
-                                clsArr.arrInt(intInt) = CObj(objTmp).GetSelectedIndex
+                                clsArr.arrInt(intInt) = objTmp.GetSelectedIndex
                                 intInt = intInt + 1
                                 clsArr.arrStr(intStr) = objTmp.Tag
                                 intStr = intStr + 1
                             Case "PictureComboBox"
                                 Continue For
                             Case "ToolBar"
-                                clsArr.arrSze(intSze) = CObj(objTmp).DefaultFloatingSize
+                                clsArr.arrSze(intSze) = objTmp.DefaultFloatingSize
                                 intSze = intSze + 1
-                                clsArr.arrLct(intLct) = CObj(objTmp).Location
+                                clsArr.arrLct(intLct) = objTmp.Location
                                 intLct = intLct + 1
-                                clsArr.arrLst(intLst) = CObj(objTmp).Tag
+                                clsArr.arrLst(intLst) = objTmp.Tag
                                 intLst = intLst + 1
                                 clsArr.arrInt(intInt) = CInt(objTmp.Dock)
                                 intInt = intInt + 1
                             Case "ReportComboBox", "ReportUniversalComboBox"
-                                clsArr.arrInt(intInt) = CObj(objTmp).GetIndex
+                                clsArr.arrInt(intInt) = objTmp.GetIndex
                                 intInt = intInt + 1
-                                clsArr.arrBln(intBln) = CObj(objTmp).GetIncludeInSELECT
+                                clsArr.arrBln(intBln) = objTmp.GetIncludeInSELECT
                                 intBln = intBln + 1
                             Case "ReportComparedTextBox"
-                                clsArr.arrInt(intInt) = CObj(objTmp).GetIndex
+                                clsArr.arrInt(intInt) = objTmp.GetIndex
                                 intInt = intInt + 1
-                                clsArr.arrStr(intStr) = CObj(objTmp).GetFilterText
+                                clsArr.arrStr(intStr) = objTmp.GetFilterText
                                 intStr = intStr + 1
-                                clsArr.arrBln(intBln) = CObj(objTmp).GetIncludeInSELECT
+                                clsArr.arrBln(intBln) = objTmp.GetIncludeInSELECT
                                 intBln = intBln + 1
                             Case "ReportDateTextBox"
-                                clsArr.arrStr(intStr) = CObj(objTmp).GetDateControlFrom.Text
+                                clsArr.arrStr(intStr) = objTmp.GetDateControlFrom.Text
                                 intStr = intStr + 1
-                                clsArr.arrStr(intStr) = CObj(objTmp).GetDateControlFrom.Tag
+                                clsArr.arrStr(intStr) = objTmp.GetDateControlFrom.Tag
                                 intStr = intStr + 1
-                                clsArr.arrStr(intStr) = CObj(objTmp).GetDateControlTo.Text
+                                clsArr.arrStr(intStr) = objTmp.GetDateControlTo.Text
                                 intStr = intStr + 1
-                                clsArr.arrStr(intStr) = CObj(objTmp).GetDateControlTo.Tag
+                                clsArr.arrStr(intStr) = objTmp.GetDateControlTo.Tag
                                 intStr = intStr + 1
-                                clsArr.arrBln(intBln) = CObj(objTmp).GetIncludeInSELECT
+                                clsArr.arrBln(intBln) = objTmp.GetIncludeInSELECT
                                 intBln = intBln + 1
                             Case "ReportDocumentNumberTextBox"
-                                clsArr.arrStr(intStr) = CObj(objTmp).GetDocumentNumberFrom
+                                clsArr.arrStr(intStr) = objTmp.GetDocumentNumberFrom
                                 intStr = intStr + 1
-                                clsArr.arrStr(intStr) = CObj(objTmp).GetDocumentNumberTo
+                                clsArr.arrStr(intStr) = objTmp.GetDocumentNumberTo
                                 intStr = intStr + 1
-                                clsArr.arrBln(intBln) = CObj(objTmp).GetIncludeInSELECT
+                                clsArr.arrBln(intBln) = objTmp.GetIncludeInSELECT
                                 intBln = intBln + 1
                             Case "ReportTextBox"
-                                clsArr.arrStr(intStr) = CObj(objTmp).GetFilterText
+                                clsArr.arrStr(intStr) = objTmp.GetFilterText
                                 intStr = intStr + 1
-                                clsArr.arrBln(intBln) = CObj(objTmp).GetIncludeInSELECT
+                                clsArr.arrBln(intBln) = objTmp.GetIncludeInSELECT
                                 intBln = intBln + 1
                         End Select 'Принадлежие към RepGenerator
                 End Select
@@ -441,52 +441,52 @@ Public Class Serialization
                 Select Case objTmp.GetType().Name
                     Case "MIComboBox"
                         Try
-                            If CObj(objTmp).ItemsCount - 1 >= clsArr.arrInt(intInt) Then CObj(objTmp).SetSelectedIndex(clsArr.arrInt(intInt))
+                            If objTmp.ItemsCount - 1 >= clsArr.arrInt(intInt) Then objTmp.SetSelectedIndex(clsArr.arrInt(intInt))
                         Catch ex As ArgumentOutOfRangeException
                             WriteError(ex, "CommonClasses.Serialization.Restore")
                         End Try
                         intInt = intInt + 1
                     Case "MIDockableToolBar"
-                        CObj(objTmp).Tag = clsArr.arrLst(intLst)
+                        objTmp.Tag = clsArr.arrLst(intLst)
                         intLst = intLst + 1
                         Try
-                            CObj(objTmp).Dock = CInt(clsArr.arrInt(intInt))
+                            objTmp.Dock = CInt(clsArr.arrInt(intInt))
                             intInt = intInt + 1
                         Catch ex As InvalidCastException
-                            CObj(objTmp).Dock = 0
+                            objTmp.Dock = 0
                         End Try
-                        CObj(objTmp).Location = clsArr.arrLct(intLct)
+                        objTmp.Location = clsArr.arrLct(intLct)
                         intLct = intLct + 1
 
-                        CObj(objTmp).SetDockSize(clsArr.arrSze(intSze))
+                        objTmp.SetDockSize(clsArr.arrSze(intSze))
                         intSze = intSze + 1
-                        CObj(objTmp).Size = clsArr.arrSze(intSze)
+                        objTmp.Size = clsArr.arrSze(intSze)
                         intSze = intSze + 1
 
                         scrMainScreen = Screen.PrimaryScreen
 
                         'Left
-                        If CObj(objTmp).Location.X < 0 Then CObj(objTmp).Location = New Point(0, CObj(objTmp).Location.Y)
+                        If objTmp.Location.X < 0 Then objTmp.Location = New Point(0, objTmp.Location.Y)
                         'Top
-                        If CObj(objTmp).Location.Y < 0 Then CObj(objTmp).Location = New Point(CObj(objTmp).Location.X, 0)
+                        If objTmp.Location.Y < 0 Then objTmp.Location = New Point(objTmp.Location.X, 0)
                         'Width
-                        If CObj(objTmp).Location.X + CObj(objTmp).Width > scrMainScreen.Bounds.Width Then
-                            If scrMainScreen.Bounds.Width < CObj(objTmp).Width Then CObj(objTmp).Width = scrMainScreen.Bounds.Width
-                            CObj(objTmp).Location = New Point(scrMainScreen.Bounds.Width - CObj(objTmp).Width, CObj(objTmp).Location.Y)
+                        If objTmp.Location.X + objTmp.Width > scrMainScreen.Bounds.Width Then
+                            If scrMainScreen.Bounds.Width < objTmp.Width Then objTmp.Width = scrMainScreen.Bounds.Width
+                            objTmp.Location = New Point(scrMainScreen.Bounds.Width - objTmp.Width, objTmp.Location.Y)
                         End If
                         'Height
-                        If CObj(objTmp).Location.Y + CObj(objTmp).Height > scrMainScreen.Bounds.Height Then
-                            If scrMainScreen.Bounds.Height < CObj(objTmp).Height Then CObj(objTmp).Height = scrMainScreen.Bounds.Height
-                            CObj(objTmp).Location = New Point(CObj(objTmp).Location.X, scrMainScreen.Bounds.Height - CObj(objTmp).Height)
+                        If objTmp.Location.Y + objTmp.Height > scrMainScreen.Bounds.Height Then
+                            If scrMainScreen.Bounds.Height < objTmp.Height Then objTmp.Height = scrMainScreen.Bounds.Height
+                            objTmp.Location = New Point(objTmp.Location.X, scrMainScreen.Bounds.Height - objTmp.Height)
                         End If
 
                     Case "MIDataGridViewer"
-                        CObj(objTmp).Tag = clsArr.arrLst(intLst)
+                        objTmp.Tag = clsArr.arrLst(intLst)
                         intLst = intLst + 1
                     Case "MITaskPane"
-                        CObj(objTmp).Tag = clsArr.arrLst(intLst)
+                        objTmp.Tag = clsArr.arrLst(intLst)
                         intLst = intLst + 1
-                        CObj(objTmp).Visible = CBool(clsArr.arrInt(intInt))
+                        objTmp.Visible = CBool(clsArr.arrInt(intInt))
                         intInt = intInt + 1
                     Case Else
                         'принадлежие на RepGenerator
@@ -496,7 +496,7 @@ Public Class Serialization
                                 intStr = intStr + 1
                             Case "ComboBox"
                                 Try
-                                    If CObj(objTmp).ItemsCount - 1 >= clsArr.arrInt(intInt) Then CObj(objTmp).SetSelectedIndex(clsArr.arrInt(intInt))
+                                    If objTmp.ItemsCount - 1 >= clsArr.arrInt(intInt) Then objTmp.SetSelectedIndex(clsArr.arrInt(intInt))
                                 Catch ex As ArgumentOutOfRangeException
                                     WriteError(ex, "CommonClasses.Serialization.Restore")
                                 End Try
@@ -506,74 +506,74 @@ Public Class Serialization
                             Case "PictureComboBox"
                                 Continue For
                             Case "ToolBar"
-                                CObj(objTmp).Tag = clsArr.arrLst(intLst)
+                                objTmp.Tag = clsArr.arrLst(intLst)
                                 intLst = intLst + 1
-                                CObj(objTmp).Location = clsArr.arrLct(intLct)
+                                objTmp.Location = clsArr.arrLct(intLct)
                                 intLct = intLct + 1
-                                CObj(objTmp).Size = clsArr.arrSze(intSze)
+                                objTmp.Size = clsArr.arrSze(intSze)
                                 intSze = intSze + 1
 
                                 scrMainScreen = Screen.PrimaryScreen
 
                                 'Left
-                                If CObj(objTmp).Location.X < 0 Then CObj(objTmp).Location = New Point(0, CObj(objTmp).Location.Y)
+                                If objTmp.Location.X < 0 Then objTmp.Location = New Point(0, objTmp.Location.Y)
                                 'Top
-                                If CObj(objTmp).Location.Y < 0 Then CObj(objTmp).Location = New Point(CObj(objTmp).Location.X, 0)
+                                If objTmp.Location.Y < 0 Then objTmp.Location = New Point(objTmp.Location.X, 0)
                                 'Width
-                                If CObj(objTmp).Location.X + CObj(objTmp).Width > scrMainScreen.Bounds.Width Then
-                                    If scrMainScreen.Bounds.Width < CObj(objTmp).Width Then CObj(objTmp).Width = scrMainScreen.Bounds.Width
-                                    CObj(objTmp).Location = New Point(scrMainScreen.Bounds.Width - CObj(objTmp).Width, CObj(objTmp).Location.Y)
+                                If objTmp.Location.X + objTmp.Width > scrMainScreen.Bounds.Width Then
+                                    If scrMainScreen.Bounds.Width < objTmp.Width Then objTmp.Width = scrMainScreen.Bounds.Width
+                                    objTmp.Location = New Point(scrMainScreen.Bounds.Width - objTmp.Width, objTmp.Location.Y)
                                 End If
                                 'Height
-                                If CObj(objTmp).Location.Y + CObj(objTmp).Height > scrMainScreen.Bounds.Height Then
-                                    If scrMainScreen.Bounds.Height < CObj(objTmp).Height Then CObj(objTmp).Height = scrMainScreen.Bounds.Height
-                                    CObj(objTmp).Location = New Point(CObj(objTmp).Location.X, scrMainScreen.Bounds.Height - CObj(objTmp).Height)
+                                If objTmp.Location.Y + objTmp.Height > scrMainScreen.Bounds.Height Then
+                                    If scrMainScreen.Bounds.Height < objTmp.Height Then objTmp.Height = scrMainScreen.Bounds.Height
+                                    objTmp.Location = New Point(objTmp.Location.X, scrMainScreen.Bounds.Height - objTmp.Height)
                                 End If
 
                                 Try
-                                    CObj(objTmp).Dock = CInt(clsArr.arrInt(intInt))
+                                    objTmp.Dock = CInt(clsArr.arrInt(intInt))
                                     intInt = intInt + 1
                                 Catch ex As InvalidCastException
-                                    CObj(objTmp).Dock = 0
+                                    objTmp.Dock = 0
                                 End Try
                             Case "ReportComboBox", "ReportUniversalComboBox"
                                 Try
-                                    CObj(objTmp).SetIndex(clsArr.arrInt(intInt))
+                                    objTmp.SetIndex(clsArr.arrInt(intInt))
                                 Catch ex As ArgumentOutOfRangeException
                                     WriteError(ex, "CommonClasses.Serialization.Restore")
                                 End Try
                                 intInt = intInt + 1
-                                CObj(objTmp).SetIncludeInSELECT = clsArr.arrBln(intBln)
+                                objTmp.SetIncludeInSELECT = clsArr.arrBln(intBln)
                                 intBln = intBln + 1
                             Case "ReportComparedTextBox"
-                                CObj(objTmp).SetIndex(clsArr.arrInt(intInt))
+                                objTmp.SetIndex(clsArr.arrInt(intInt))
                                 intInt = intInt + 1
-                                CObj(objTmp).SetFilterText(clsArr.arrStr(intStr))
+                                objTmp.SetFilterText(clsArr.arrStr(intStr))
                                 intStr = intStr + 1
-                                CObj(objTmp).SetIncludeInSELECT(clsArr.arrBln(intBln))
+                                objTmp.SetIncludeInSELECT(clsArr.arrBln(intBln))
                                 intBln = intBln + 1
                             Case "ReportDateTextBox"
-                                CObj(objTmp).GetDateControlFrom.Text = clsArr.arrStr(intStr)
+                                objTmp.GetDateControlFrom.Text = clsArr.arrStr(intStr)
                                 intStr = intStr + 1
-                                CObj(objTmp).GetDateControlFrom.Tag = clsArr.arrStr(intStr)
+                                objTmp.GetDateControlFrom.Tag = clsArr.arrStr(intStr)
                                 intStr = intStr + 1
-                                CObj(objTmp).GetDateControlTo.Text = clsArr.arrStr(intStr)
+                                objTmp.GetDateControlTo.Text = clsArr.arrStr(intStr)
                                 intStr = intStr + 1
-                                CObj(objTmp).GetDateControlTo.Tag = clsArr.arrStr(intStr)
+                                objTmp.GetDateControlTo.Tag = clsArr.arrStr(intStr)
                                 intStr = intStr + 1
-                                CObj(objTmp).SetIncludeInSELECT(clsArr.arrBln(intBln))
+                                objTmp.SetIncludeInSELECT(clsArr.arrBln(intBln))
                                 intBln = intBln + 1
                             Case "ReportDocumentNumberTextBox"
-                                CObj(objTmp).SetDocumentNumberFrom(clsArr.arrStr(intStr))
+                                objTmp.SetDocumentNumberFrom(clsArr.arrStr(intStr))
                                 intStr = intStr + 1
-                                CObj(objTmp).SetDocumentNumberTo(clsArr.arrStr(intStr))
+                                objTmp.SetDocumentNumberTo(clsArr.arrStr(intStr))
                                 intStr = intStr + 1
-                                CObj(objTmp).SetIncludeInSELECT(clsArr.arrBln(intBln))
+                                objTmp.SetIncludeInSELECT(clsArr.arrBln(intBln))
                                 intBln = intBln + 1
                             Case "ReportTextBox"
-                                CObj(objTmp).SetFilterText(clsArr.arrStr(intStr))
+                                objTmp.SetFilterText(clsArr.arrStr(intStr))
                                 intStr = intStr + 1
-                                CObj(objTmp).SetIncludeInSELECT(clsArr.arrBln(intBln))
+                                objTmp.SetIncludeInSELECT(clsArr.arrBln(intBln))
                                 intBln = intBln + 1
                         End Select 'Принадлежие на RepGenerator
                 End Select
