@@ -310,8 +310,7 @@ Public Class Serialization
         Try
             Dim strFolder As String = SerializationFolder()
             Dim strDBName As String = DatabaseName()
-            Dim intIndex As Integer = SerializationIndex()
-            Dim strSerIndex As String = intIndex.ToString
+            Dim strSerIndex As String = SerializationIndex().ToString()
             Dim strRoot As String = strFolder
             If Not String.IsNullOrEmpty(strDBName) Then
                 strRoot = System.IO.Path.Combine(strFolder, strDBName)
