@@ -127,25 +127,25 @@ Public Class ElementStatePersistency
 			Dim element As New Element()
 			element.UId = uid
 
-			Dim property_Renamed As New [Property]()
-			property_Renamed.Name = propName
-			property_Renamed.Value = CStr(value)
+			Dim prop As New [Property]()
+			prop.Name = propName
+			prop.Value = CStr(value)
 
-			element.Properties.Add(property_Renamed)
+			element.Properties.Add(prop)
 			_state.Elements.Add(element)
 			_elementDictionary.Add(element.UId, element)
 		Else
 			Dim element As Element = _elementDictionary(uid)
 
 			If Not Contains(element, propName) Then
-				Dim property_Renamed As New [Property]()
-				property_Renamed.Name = propName
-				property_Renamed.Value = CStr(value)
+				Dim prop As New [Property]()
+				prop.Name = propName
+				prop.Value = CStr(value)
 
-				element.Properties.Add(property_Renamed)
+				element.Properties.Add(prop)
 			Else
-				Dim property_Renamed As [Property] = GetProperty(element, propName)
-				property_Renamed.Value = CStr(value)
+				Dim prop As [Property] = GetProperty(element, propName)
+				prop.Value = CStr(value)
 			End If
 		End If
 	End Sub
@@ -162,31 +162,31 @@ Public Class ElementStatePersistency
 
 			If TypeOf objInstance Is Form Then
 				Dim form As Form = DirectCast(objInstance, Form)
-				Dim property_Renamed As New [Property]()
-				property_Renamed.Name = "Width"
-				property_Renamed.Value = CStr(form.Width)
-				element.Properties.Add(property_Renamed)
+				Dim prop As New [Property]()
+				prop.Name = "Width"
+				prop.Value = CStr(form.Width)
+				element.Properties.Add(prop)
 
-				property_Renamed = New [Property]()
-				property_Renamed.Name = "Height"
-				property_Renamed.Value = CStr(form.Height)
-				element.Properties.Add(property_Renamed)
+				prop = New [Property]()
+				prop.Name = "Height"
+				prop.Value = CStr(form.Height)
+				element.Properties.Add(prop)
 
-				property_Renamed = New [Property]()
-				property_Renamed.Name = "Left"
-				property_Renamed.Value = CStr(form.Left)
-				element.Properties.Add(property_Renamed)
+				prop = New [Property]()
+				prop.Name = "Left"
+				prop.Value = CStr(form.Left)
+				element.Properties.Add(prop)
 
-				property_Renamed = New [Property]()
-				property_Renamed.Name = "Top"
-				property_Renamed.Value = CStr(form.Top)
-				element.Properties.Add(property_Renamed)
+				prop = New [Property]()
+				prop.Name = "Top"
+				prop.Value = CStr(form.Top)
+				element.Properties.Add(prop)
 
-				property_Renamed = New [Property]()
-				property_Renamed.Name = "WindowState"
+				prop = New [Property]()
+				prop.Name = "WindowState"
 				' CStr on an enum gives its number, so Maximized is stored as "2".
-				property_Renamed.Value = CStr(form.WindowState)
-				element.Properties.Add(property_Renamed)
+				prop.Value = CStr(form.WindowState)
+				element.Properties.Add(prop)
 			End If
 
 			_state.Elements.Add(element)
@@ -195,7 +195,7 @@ Public Class ElementStatePersistency
 			Dim element As Element = _elementDictionary(uid)
 			If TypeOf objInstance Is Form Then
 				Dim form As Form = DirectCast(objInstance, Form)
-				Dim property_Renamed As [Property]
+				Dim existingProp As [Property]
 
 				' These names must match the ones ReadTypeProperties looks up.
 				If Not Contains(element, "Width") Then
@@ -204,8 +204,8 @@ Public Class ElementStatePersistency
 					prop.Value = CStr(form.Width)
 					element.Properties.Add(prop)
 				Else
-					property_Renamed = GetProperty(element, "Width")
-					property_Renamed.Value = CStr(form.Width)
+					existingProp = GetProperty(element, "Width")
+					existingProp.Value = CStr(form.Width)
 				End If
 
 				If Not Contains(element, "Height") Then
@@ -214,8 +214,8 @@ Public Class ElementStatePersistency
 					prop.Value = CStr(form.Height)
 					element.Properties.Add(prop)
 				Else
-					property_Renamed = GetProperty(element, "Height")
-					property_Renamed.Value = CStr(form.Height)
+					existingProp = GetProperty(element, "Height")
+					existingProp.Value = CStr(form.Height)
 				End If
 
 				If Not Contains(element, "Left") Then
@@ -224,8 +224,8 @@ Public Class ElementStatePersistency
 					prop.Value = CStr(form.Left)
 					element.Properties.Add(prop)
 				Else
-					property_Renamed = GetProperty(element, "Left")
-					property_Renamed.Value = CStr(form.Left)
+					existingProp = GetProperty(element, "Left")
+					existingProp.Value = CStr(form.Left)
 				End If
 
 				If Not Contains(element, "Top") Then
@@ -234,8 +234,8 @@ Public Class ElementStatePersistency
 					prop.Value = CStr(form.Top)
 					element.Properties.Add(prop)
 				Else
-					property_Renamed = GetProperty(element, "Top")
-					property_Renamed.Value = CStr(form.Top)
+					existingProp = GetProperty(element, "Top")
+					existingProp.Value = CStr(form.Top)
 				End If
 
 				If Not Contains(element, "WindowState") Then
@@ -244,8 +244,8 @@ Public Class ElementStatePersistency
 					prop.Value = CStr(form.WindowState)
 					element.Properties.Add(prop)
 				Else
-					property_Renamed = GetProperty(element, "WindowState")
-					property_Renamed.Value = CStr(form.WindowState)
+					existingProp = GetProperty(element, "WindowState")
+					existingProp.Value = CStr(form.WindowState)
 				End If
 			End If
 		End If
@@ -338,11 +338,11 @@ Public Class ElementStatePersistency
 	Private Shared Function Contains(ByVal element As Element, ByVal propertyName As String) As Boolean
 		' Returns on the first match, so if a name repeats in a loaded file only its first
 		' entry is used.
-		For Each property_Renamed As [Property] In element.Properties
-			If property_Renamed.Name = propertyName Then
+		For Each prop As [Property] In element.Properties
+			If prop.Name = propertyName Then
 				Return True
 			End If
-		Next property_Renamed
+		Next prop
 
 		Return False
 	End Function
@@ -360,11 +360,11 @@ Public Class ElementStatePersistency
 	''' The property object for a specified property name.
 	''' </returns>
 	Private Shared Function GetProperty(ByVal element As Element, ByVal propertyName As String) As [Property]
-		For Each property_Renamed As [Property] In element.Properties
-			If property_Renamed.Name = propertyName Then
-				Return property_Renamed
+		For Each prop As [Property] In element.Properties
+			If prop.Name = propertyName Then
+				Return prop
 			End If
-		Next property_Renamed
+		Next prop
 
 		Return Nothing
 	End Function
@@ -386,11 +386,11 @@ Public Class ElementStatePersistency
 	''' </returns>
 	Private Shared Function GetValue(ByVal element As Element, ByVal propertyName As String, ByVal defaultValue As Object) As Object
 		' Returns the stored string as is, with no conversion to the default's type.
-		For Each property_Renamed As [Property] In element.Properties
-			If property_Renamed.Name = propertyName Then
-				Return property_Renamed.Value
+		For Each prop As [Property] In element.Properties
+			If prop.Name = propertyName Then
+				Return prop.Value
 			End If
-		Next property_Renamed
+		Next prop
 
 		Return defaultValue
 	End Function
