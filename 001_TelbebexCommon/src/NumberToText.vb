@@ -1111,7 +1111,7 @@ Public Class NumberToText
         While lNumber <= 9
             Select Case lNumber
                 Case 0
-                    _cursor = Telbebex.Resources.Dictionary.GetResource("IDS_Ones") ' "IDS_Ones"
+                    _cursor = Telbebex.Resources.Dictionary.GetResource("IDS_Ones")
                     onesText = _cursor.Split(New Char() {","c}, 10)
                     Exit Select
 
@@ -1121,7 +1121,7 @@ Public Class NumberToText
                     Exit Select
 
                 Case 2
-                    _cursor = Telbebex.Resources.Dictionary.GetResource("IDS_OnesCountFem") ' "IDS_OnesCountFem"
+                    _cursor = Telbebex.Resources.Dictionary.GetResource("IDS_OnesCountFem")
                     onesCntFemText = _cursor.Split(New Char() {","c}, 3)
                     Exit Select
 
@@ -1131,12 +1131,12 @@ Public Class NumberToText
                     Exit Select
 
                 Case 5
-                    _cursor = Telbebex.Resources.Dictionary.GetResource("IDS_Tens") ' "IDS_Tens"
+                    _cursor = Telbebex.Resources.Dictionary.GetResource("IDS_Tens")
                     tensText = _cursor.Split(New Char() {","c}, 9)
                     Exit Select
 
                 Case 6
-                    _cursor = Telbebex.Resources.Dictionary.GetResource("IDS_Hundrets") ' "IDS_Hundrets"
+                    _cursor = Telbebex.Resources.Dictionary.GetResource("IDS_Hundrets")
                     hundretsText = _cursor.Split(New Char() {","c}, 10)
                     Exit Select
 
@@ -1151,9 +1151,9 @@ Public Class NumberToText
                     Exit Select
 
                 Case 9
-                    g_sCurrency = Telbebex.Resources.Dictionary.GetResource("IDS_Currency") ' "IDS_Currency"
-                    g_sCents = Telbebex.Resources.Dictionary.GetResource("IDS_CurrencyCents") ' "IDS_CurrencyCents"
-                    and_string = Telbebex.Resources.Dictionary.GetResource("IDS_AndString") ' "IDS_AndString"
+                    g_sCurrency = Telbebex.Resources.Dictionary.GetResource("IDS_Currency")
+                    g_sCents = Telbebex.Resources.Dictionary.GetResource("IDS_CurrencyCents")
+                    and_string = Telbebex.Resources.Dictionary.GetResource("IDS_AndString")
                     Exit Select
             End Select
 
