@@ -1091,17 +1091,17 @@ Public Class NumberToText
         Dim thousandsText() As String = New String(6) {}
         Dim thouCntText() As String = New String(6) {}
         Dim lIndex As Integer
-        Dim _cursor As String
+        Dim wordList As String
         Dim aten As Byte
         Dim aone As Byte
         Dim hundret As Byte
         Dim tysiac As Byte
         Dim gl As Integer
         Dim two_three As Boolean
-        Dim _2Or3 As Byte
-        Dim CCCor1, CCCor2 As String
+        Dim lastTwo As Byte
+        Dim result, wholeText As String
         Dim and_list() As Byte = New Byte(6) {30, 40, 50, 60, 70, 80, 90}
-        CCCor2 = ""
+        wholeText = ""
         and_string = ""
         g_sCurrency = ""
         g_sCents = ""
@@ -1111,43 +1111,43 @@ Public Class NumberToText
         While lNumber <= 9
             Select Case lNumber
                 Case 0
-                    _cursor = Telbebex.Resources.Dictionary.GetResource("IDS_Ones")
-                    onesText = _cursor.Split(New Char() {","c}, 10)
+                    wordList = Telbebex.Resources.Dictionary.GetResource("IDS_Ones")
+                    onesText = wordList.Split(New Char() {","c}, 10)
                     Exit Select
 
                 Case 1
-                    _cursor = Telbebex.Resources.Dictionary.GetResource("IDS_OnesCount")
-                    onesCountText = _cursor.Split(New Char() {","c}, 3)
+                    wordList = Telbebex.Resources.Dictionary.GetResource("IDS_OnesCount")
+                    onesCountText = wordList.Split(New Char() {","c}, 3)
                     Exit Select
 
                 Case 2
-                    _cursor = Telbebex.Resources.Dictionary.GetResource("IDS_OnesCountFem")
-                    onesCntFemText = _cursor.Split(New Char() {","c}, 3)
+                    wordList = Telbebex.Resources.Dictionary.GetResource("IDS_OnesCountFem")
+                    onesCntFemText = wordList.Split(New Char() {","c}, 3)
                     Exit Select
 
                 Case 4
-                    _cursor = Telbebex.Resources.Dictionary.GetResource("IDS_Teens")
-                    teensText = _cursor.Split(New Char() {","c}, 10)
+                    wordList = Telbebex.Resources.Dictionary.GetResource("IDS_Teens")
+                    teensText = wordList.Split(New Char() {","c}, 10)
                     Exit Select
 
                 Case 5
-                    _cursor = Telbebex.Resources.Dictionary.GetResource("IDS_Tens")
-                    tensText = _cursor.Split(New Char() {","c}, 9)
+                    wordList = Telbebex.Resources.Dictionary.GetResource("IDS_Tens")
+                    tensText = wordList.Split(New Char() {","c}, 9)
                     Exit Select
 
                 Case 6
-                    _cursor = Telbebex.Resources.Dictionary.GetResource("IDS_Hundrets")
-                    hundretsText = _cursor.Split(New Char() {","c}, 10)
+                    wordList = Telbebex.Resources.Dictionary.GetResource("IDS_Hundrets")
+                    hundretsText = wordList.Split(New Char() {","c}, 10)
                     Exit Select
 
                 Case 7
-                    _cursor = Telbebex.Resources.Dictionary.GetResource("IDS_Thousands")
-                    thousandsText = _cursor.Split(New Char() {","c}, 7)
+                    wordList = Telbebex.Resources.Dictionary.GetResource("IDS_Thousands")
+                    thousandsText = wordList.Split(New Char() {","c}, 7)
                     Exit Select
 
                 Case 8
-                    _cursor = Telbebex.Resources.Dictionary.GetResource("IDS_ThousandsCount")
-                    thouCntText = _cursor.Split(New Char() {","c}, 7)
+                    wordList = Telbebex.Resources.Dictionary.GetResource("IDS_ThousandsCount")
+                    thouCntText = wordList.Split(New Char() {","c}, 7)
                     Exit Select
 
                 Case 9
@@ -1184,38 +1184,38 @@ Public Class NumberToText
             hundret = CByte(lIndex \ 100)
             aten = CByte(System.Convert.ToInt32((lIndex Mod 100) \ 10))
             aone = CByte(System.Convert.ToInt32(lIndex Mod 10))
-            _2Or3 = CByte(System.Convert.ToInt32(lIndex Mod 100))
+            lastTwo = CByte(System.Convert.ToInt32(lIndex Mod 100))
             two_three = True
             ' gl counts groups from 5 for trillions down to 1 for units. thousandsText and
             ' thouCntText are indexed by gl - 1.
             gl = 6 - lNumber
             ' When a higher group has been written and the units group is a round hundred, the
             ' conjunction goes before the hundreds word, as in 2300.
-            If (gl = 1) And g_sFirstThousant And (hundret > 0) And (_2Or3 = 0) Then CCCor2 = CCCor2 & " " & and_string
-            CCCor2 = CCCor2 & hundretsText(hundret)
+            If (gl = 1) And g_sFirstThousant And (hundret > 0) And (lastTwo = 0) Then wholeText = wholeText & " " & and_string
+            wholeText = wholeText & hundretsText(hundret)
             ' Otherwise the conjunction goes before the last word of a group whose last two
             ' digits are 1 to 20 or a round ten. This happens only when hundreds or a higher
             ' group come before it.
-            If (((_2Or3 >= 1) And (_2Or3 <= 20)) Or (Array.IndexOf(and_list, _2Or3) <> -1)) And ((hundret <> 0) Or g_sFirstThousant) Then CCCor2 = CCCor2 & " " & and_string
+            If (((lastTwo >= 1) And (lastTwo <= 20)) Or (Array.IndexOf(and_list, lastTwo) <> -1)) And ((hundret <> 0) Or g_sFirstThousant) Then wholeText = wholeText & " " & and_string
             If aten > 1 Then
-                CCCor2 = CCCor2 & tensText(aten - 1)
-                If aone > 0 Then CCCor2 = CCCor2 & " " & and_string
+                wholeText = wholeText & tensText(aten - 1)
+                If aone > 0 Then wholeText = wholeText & " " & and_string
             ElseIf aten = 1 Then
                 two_three = False
-                CCCor2 = CCCor2 & teensText(_2Or3 - 10)
+                wholeText = wholeText & teensText(lastTwo - 10)
             End If
 
-            If ((aone >= 3) And (aone <= 9)) And two_three Then CCCor2 = CCCor2 & onesText(aone)
+            If ((aone >= 3) And (aone <= 9)) And two_three Then wholeText = wholeText & onesText(aone)
             ' A thousands group of exactly 1 gets no ones word, so 1000 is just the singular
             ' thousand word.
-            If ((aone = 1) And two_three) AndAlso ((gl <> 2) Or (lIndex > 1)) Then CCCor2 = CCCor2 & onesCountText(aone)
+            If ((aone = 1) And two_three) AndAlso ((gl <> 2) Or (lIndex > 1)) Then wholeText = wholeText & onesCountText(aone)
             ' A final 2 takes the onesCountText form in the thousands group and the
             ' onesCntFemText form everywhere else.
             If aone = 2 And two_three Then
                 If gl = 2 Then
-                    CCCor2 = CCCor2 & onesCountText(aone)
+                    wholeText = wholeText & onesCountText(aone)
                 Else
-                    CCCor2 = CCCor2 & onesCntFemText(aone)
+                    wholeText = wholeText & onesCntFemText(aone)
                 End If
             End If
             If gl > 1 And lIndex > 0 Then
@@ -1223,34 +1223,34 @@ Public Class NumberToText
                 ' one takes the plural scale word.
                 g_sFirstThousant = True
                 If lIndex > 1 Then
-                    CCCor2 = CCCor2 & thouCntText(gl - 1)
+                    wholeText = wholeText & thouCntText(gl - 1)
                 Else
-                    CCCor2 = CCCor2 & thousandsText(gl - 1)
+                    wholeText = wholeText & thousandsText(gl - 1)
                 End If
             End If
         Next lNumber
 
-        CCCor2 = CCCor2.Trim()
+        wholeText = wholeText.Trim()
         ' An amount below one is written with onesText(0).
-        If CCCor2 = "" Then CCCor2 = onesText(0).Trim()
+        If wholeText = "" Then wholeText = onesText(0).Trim()
 
         ' Directly before the plural thousand word, the counting form of two is replaced by
         ' the feminine form.
-        CCCor2 = CCCor2.Replace((onesCountText(2).Trim() & " " & thouCntText(1).Trim()), (onesCntFemText(2).Trim() & " " & thouCntText(1).Trim()))
+        wholeText = wholeText.Replace((onesCountText(2).Trim() & " " & thouCntText(1).Trim()), (onesCntFemText(2).Trim() & " " & thouCntText(1).Trim()))
         If iByte > 0 Then
-            CCCor1 = CCCor2.Substring(0, 1).ToUpperInvariant & CCCor2.Substring(1) & " " & g_sCurrency & " " & and_string & " " & iByte.ToString() & " " & g_sCents
+            result = wholeText.Substring(0, 1).ToUpperInvariant & wholeText.Substring(1) & " " & g_sCurrency & " " & and_string & " " & iByte.ToString() & " " & g_sCents
         Else
-            CCCor1 = CCCor2.Substring(0, 1).ToUpperInvariant() & CCCor2.Substring(1) & " " & g_sCurrency
+            result = wholeText.Substring(0, 1).ToUpperInvariant() & wholeText.Substring(1) & " " & g_sCurrency
         End If
         ' When onesText(2) stands directly before the currency, it is swapped for the
         ' onesCountText(2) form. The two lines cover the capitalised and the lowercase
         ' spelling.
-        CCCor1 = CCCor1.Replace((onesText(2).Trim.Substring(0, 1).ToUpperInvariant & onesText(2).Trim.Substring(1)) & " " & g_sCurrency, (onesCountText(2).Trim.Substring(0, 1).ToUpperInvariant & onesCountText(2).Trim.Substring(1)) & " " & g_sCurrency)
-        CCCor1 = CCCor1.Replace((onesText(2).Trim.Substring(0, 1) & onesText(2).Trim.Substring(1)) & " " & g_sCurrency, (onesCountText(2).Trim.Substring(0, 1).ToUpperInvariant & onesCountText(2).Trim.Substring(1)) & " " & g_sCurrency)
+        result = result.Replace((onesText(2).Trim.Substring(0, 1).ToUpperInvariant & onesText(2).Trim.Substring(1)) & " " & g_sCurrency, (onesCountText(2).Trim.Substring(0, 1).ToUpperInvariant & onesCountText(2).Trim.Substring(1)) & " " & g_sCurrency)
+        result = result.Replace((onesText(2).Trim.Substring(0, 1) & onesText(2).Trim.Substring(1)) & " " & g_sCurrency, (onesCountText(2).Trim.Substring(0, 1).ToUpperInvariant & onesCountText(2).Trim.Substring(1)) & " " & g_sCurrency)
         ' Everything after the first letter is lowercased, including the currency and cent
         ' words from the resources.
-        CCCor1 = CCCor1.Substring(0, 1) + CCCor1.Substring(1).ToLower()
-        NumberToTextBG = CCCor1
+        result = result.Substring(0, 1) + result.Substring(1).ToLower()
+        NumberToTextBG = result
 
     End Function
 
