@@ -773,8 +773,8 @@ Public Class NumberToText
         Dim intcents As Integer = 0
         Dim gend As TGender = TGender.Male
         Dim CurrentSumma As Double = ParamSumma
-        Dim TmpStr As String
-        Dim ModStr As Integer = 0
+        Dim Result As String
+        Dim formIndex As Integer = 0
         Dim TmpCents As Double = 0
         ' The hryvnia is feminine; the other currencies are counted in the masculine.
         gend = IIf(currency = Conv_Currency.UAH, TGender.Female, TGender.Male)
@@ -783,7 +783,7 @@ Public Class NumberToText
         ' and many. The cents entry needs a fourth field, which is used alone when there are
         ' no cents and CutOffZero is set. A currency without a case returns an empty string,
         ' and indexing the split result then fails.
-        Dim c() As String = Split(GetCurrencyInWord(currency, m_Language, False), ",")
+        Dim CurrencySuffix() As String = Split(GetCurrencyInWord(currency, m_Language, False), ",")
         Dim CentsSuffix() As String = Split(GetCurrencyInWord(currency, m_Language, True), ",")
 
         CurrentSumma = ParamSumma
@@ -814,41 +814,41 @@ Public Class NumberToText
             ' rounding above.
             intcents = intcents * 10
         End If
-        TmpStr = Russian_num2str(intsumma, gend)
+        Result = Russian_num2str(intsumma, gend)
         If m_Language = Conv_Language.English And intsumma > 1 Then
-            ModStr = 3
+            formIndex = 3
         Else
-            ' ModStr chooses the form from the comma list. It is 1 for a final 1, 2 for a
+            ' formIndex chooses the form from the comma list. It is 1 for a final 1, 2 for a
             ' final 2 to 4, and 3 for everything else. English uses the third form for any
             ' whole part above one.
-            ModStr = ExtractLastDigit(intsumma)
-            ModStr = IIf(ModStr = 1, ModStr, IIf(ModStr > 1 And ModStr < 5, 2, 3))
+            formIndex = ExtractLastDigit(intsumma)
+            formIndex = IIf(formIndex = 1, formIndex, IIf(formIndex > 1 And formIndex < 5, 2, 3))
         End If
-        TmpStr = TmpStr & " " & c(ModStr - 1).Replace("  ", " ")
+        Result = Result & " " & CurrencySuffix(formIndex - 1).Replace("  ", " ")
 
         If intcents > 0 Then
-            ModStr = ExtractLastDigit(intcents)
-            ModStr = IIf(ModStr = 1, ModStr, IIf(ModStr > 1 And ModStr < 5, 2, 3))
+            formIndex = ExtractLastDigit(intcents)
+            formIndex = IIf(formIndex = 1, formIndex, IIf(formIndex > 1 And formIndex < 5, 2, 3))
             If m_OddMoneyInWords Then
                 ' Rouble and hryvnia cents are spelled with the feminine forms. They are
                 ' lowercased because Russian_num2str capitalises its first letter.
-                TmpStr = TmpStr & " " & LCase(Russian_num2str(intcents, CInt(IIf(currency = Conv_Currency.RUB Or currency = Conv_Currency.UAH, TGender.Female, TGender.Male)))) & " " & CentsSuffix(ModStr - 1)
+                Result = Result & " " & LCase(Russian_num2str(intcents, CInt(IIf(currency = Conv_Currency.RUB Or currency = Conv_Currency.UAH, TGender.Female, TGender.Male)))) & " " & CentsSuffix(formIndex - 1)
             Else
-                TmpStr = TmpStr & " " & Trim(intcents) & " " & CentsSuffix(ModStr - 1)
+                Result = Result & " " & Trim(intcents) & " " & CentsSuffix(formIndex - 1)
             End If
         Else
             ' When CutOffZero is set, a zero-cent amount ends with the fourth field alone: 12
             ' USD in English gives "Twelve dollars only". When it is not set, the result is
             ' "Twelve dollars 00 cents".
             If (m_CutOffZero) Then
-                ModStr = 4
-                TmpStr = TmpStr & " " & CentsSuffix(ModStr - 1)
+                formIndex = 4
+                Result = Result & " " & CentsSuffix(formIndex - 1)
             Else
-                ModStr = 3
-                TmpStr = TmpStr & " 00 " & CentsSuffix(ModStr - 1)
+                formIndex = 3
+                Result = Result & " 00 " & CentsSuffix(formIndex - 1)
             End If
         End If
-        Return TmpStr
+        Return Result
     End Function
 
     Private Shared Function Russian_num2str(inNumber As Double, gender As TGender) As String
