@@ -132,7 +132,7 @@ Public Class MIFileDialog
         ' PopulateListView reads both. upd is still False here, so that handler does not list yet.
         PopulateFileTypeCombo()
 
-        ' Lets the combo rebuild at 454 navigate normally.
+        ' Lets the combo rebuild navigate normally.
         upd = True
         PopulateSaveInCombo()
 
@@ -619,7 +619,7 @@ Public Class MIFileDialog
                                 ' Make the ~n level subfolder the selected folder in the combo
                                 If n = SplittedDirs(Directory.GetCurrentDirectory).GetUpperBound(0) Then
                                     ' upd is False so that selecting the item does not trigger a
-                                    ' second navigation. The list is filled explicitly at 896.
+                                    ' second navigation. The list is filled explicitly below.
                                     upd = False
                                     cbSaveIn.SelectedItem = curFolder
                                 End If
@@ -1108,8 +1108,7 @@ Public Class MIFileDialog
                             End If
                         End If
                     End If
-                    ' Remembers the typed part without the completion, for the growth test at
-                    ' 1285.
+                    ' Remembers the typed part without the completion, for the growth test above.
                     strOldText = strTextData.Substring(0, iStrPatternLen + intScrap)
                 Catch ex As Exception
 
