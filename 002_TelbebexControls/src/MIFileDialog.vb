@@ -52,7 +52,7 @@ Public Class MIFileDialog
     Private m_SortType As SortType
     Private ilCombo As ImageList
     Private drvCount As Integer
-    Private oldItemName As ListViewItem
+    Private editedItem As ListViewItem
     Private OldName As String
     Private FoldersCount, FilesCount As Integer
     Private CreateDirectory As Boolean
@@ -415,10 +415,10 @@ Public Class MIFileDialog
             ' Between them, the two arrays reject both invalid path characters and invalid name
             ' characters, including folder separators. A save name therefore always refers to the
             ' current folder.
-            Dim directorySeparators() As Char = System.IO.Path.GetInvalidPathChars
-            Dim invalidPathChars() As Char = System.IO.Path.GetInvalidFileNameChars
+            Dim invalidPathChars() As Char = System.IO.Path.GetInvalidPathChars
+            Dim invalidFileNameChars() As Char = System.IO.Path.GetInvalidFileNameChars
 
-            If enteredName.IndexOfAny(invalidPathChars) > -1 OrElse enteredName.IndexOfAny(directorySeparators) > -1 Then
+            If enteredName.IndexOfAny(invalidFileNameChars) > -1 OrElse enteredName.IndexOfAny(invalidPathChars) > -1 Then
                 MIMessageBox.Show( _
                     GetResource("strInvalidCharactersFile"), _
                     GetResource("strErrorCaption"), _
@@ -1155,18 +1155,18 @@ Public Class MIFileDialog
     End Sub
 
     Private Sub cbSaveIn_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cbSaveIn.SelectedIndexChanged
-        Dim iPrevFolder As SaveInComboItem = CType(cbSaveIn.SelectedItem, SaveInComboItem)
+        Dim selectedFolder As SaveInComboItem = CType(cbSaveIn.SelectedItem, SaveInComboItem)
         If upd Then
             chk = False
 
             Try
                 Dim previusPath As String = System.IO.Path.GetDirectoryName(System.IO.Directory.GetCurrentDirectory())
-                Dim newPath As String = System.IO.Path.GetDirectoryName(iPrevFolder.FullPath)
+                Dim newPath As String = System.IO.Path.GetDirectoryName(selectedFolder.FullPath)
                 If IsNothing(previusPath) Then
                     previusPath = System.IO.Directory.GetCurrentDirectory
                 End If
                 If IsNothing(newPath) Then
-                    newPath = iPrevFolder.FullPath
+                    newPath = selectedFolder.FullPath
                 End If
 
                 ' Navigates only when the chosen item differs from the current folder.
@@ -1174,8 +1174,8 @@ Public Class MIFileDialog
                 ' equals current "C:\Data", so nothing happens.
                 If Path.Combine(previusPath, IO.Path.GetFileName(System.IO.Directory.GetCurrentDirectory)) <> newPath Then
                     HistoryStack.Push(Directory.GetCurrentDirectory)
-                    If iPrevFolder.FullPath <> "" Then
-                        Directory.SetCurrentDirectory(iPrevFolder.FullPath)
+                    If selectedFolder.FullPath <> "" Then
+                        Directory.SetCurrentDirectory(selectedFolder.FullPath)
                     End If
                     PopulateSaveInCombo()
                 End If
@@ -1353,14 +1353,14 @@ Public Class MIFileDialog
     End Sub
 
     Private Sub lvFiles_BeforeLabelEdit(ByVal sender As Object, ByVal e As System.Windows.Forms.LabelEditEventArgs) Handles lvFiles.BeforeLabelEdit
-        oldItemName = lvFiles.Items(e.Item)
+        editedItem = lvFiles.Items(e.Item)
     End Sub
 
 
     Private Sub lvFiles_AfterLabelEdit(ByVal sender As Object, ByVal e As System.Windows.Forms.LabelEditEventArgs) Handles lvFiles.AfterLabelEdit
         Dim NewName As String
         ' The branch is chosen by the type of the edited item, which is captured in BeforeLabelEdit.
-        If oldItemName.SubItems(2).Text = "File Folder" Then
+        If editedItem.SubItems(2).Text = "File Folder" Then
             If CreateDirectory Then
                 ' A Nothing label means the edit was cancelled or left unchanged, so the generated
                 ' name is kept.
@@ -1392,7 +1392,7 @@ Public Class MIFileDialog
             Else
                 Try
                     If (e.Label Is Nothing) = False Then
-                        Directory.Move(Path.Combine(Directory.GetCurrentDirectory, oldItemName.Text), Path.Combine(Directory.GetCurrentDirectory, e.Label.ToString))
+                        Directory.Move(Path.Combine(Directory.GetCurrentDirectory, editedItem.Text), Path.Combine(Directory.GetCurrentDirectory, e.Label.ToString))
                     End If
                 Catch ex As IO.IOException
                     e.CancelEdit = True
@@ -1401,11 +1401,11 @@ Public Class MIFileDialog
                     MIMessageBox.Show(GetResource("strInvalidCharacters"), GetResource("strErrorCaption"), MIMessageBox.MIMessageBoxButtons.OK, MIMessageBox.MIMessageBoxIcon.Error)
                 End Try
             End If
-        ElseIf oldItemName.SubItems(2).Text = "File" Then
+        ElseIf editedItem.SubItems(2).Text = "File" Then
             If (e.Label Is Nothing) = False Then
                 Try
                     ' Bare names resolve against the current folder, which the list always shows.
-                    File.Move(oldItemName.Text, e.Label.ToString)
+                    File.Move(editedItem.Text, e.Label.ToString)
                 Catch ex As Exception
                     e.CancelEdit = True
                 End Try
