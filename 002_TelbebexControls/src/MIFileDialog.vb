@@ -526,21 +526,17 @@ Public Class MIFileDialog
 
         ' Items 0 to 2 are always these three folders. The quick bar and DrawItem address them by
         ' index.
-        Dim cSaveInComboItem1 As New SaveInComboItem(Environment.GetFolderPath(Environment.SpecialFolder.Recent), "My Recent Documents")
-        cbSaveIn.Items.Add(cSaveInComboItem1)
+        cbSaveIn.Items.Add(New SaveInComboItem(Environment.GetFolderPath(Environment.SpecialFolder.Recent), "My Recent Documents"))
 
-        Dim cSaveInComboItem2 As New SaveInComboItem(Environment.GetFolderPath(Environment.SpecialFolder.Desktop), "Desktop")
-        cbSaveIn.Items.Add(cSaveInComboItem2)
+        cbSaveIn.Items.Add(New SaveInComboItem(Environment.GetFolderPath(Environment.SpecialFolder.Desktop), "Desktop"))
 
-        Dim cSaveInComboItem3 As New SaveInComboItem(Environment.GetFolderPath(Environment.SpecialFolder.Personal), "My Documents")
-        cbSaveIn.Items.Add(cSaveInComboItem3)
+        cbSaveIn.Items.Add(New SaveInComboItem(Environment.GetFolderPath(Environment.SpecialFolder.Personal), "My Documents"))
 
         ' Drives follow at index 3 onward; each item's text is the root path, such as "C:\".
         Dim drv As IEnumerator = Directory.GetLogicalDrives.GetEnumerator
         While drv.MoveNext
             drvCount += 1
-            Dim curDrv As New SaveInComboItem(CType(drv.Current, String), CType(drv.Current, String))
-            cbSaveIn.Items.Add(curDrv)
+            cbSaveIn.Items.Add(New SaveInComboItem(CType(drv.Current, String), CType(drv.Current, String)))
         End While
         Dim curFolder As New SaveInComboItem
 
@@ -799,8 +795,7 @@ Public Class MIFileDialog
         If m_Types Is Nothing Then Exit Sub
         Dim i As Integer
         For i = 0 To m_Types.GetLength(0) - 1
-            Dim strType = m_Types(i)
-            Select Case strType
+            Select Case m_Types(i)
                 Case "*.txt" : m_Types(i) = "Text Files (*.txt)"
                 Case "*.doc" : m_Types(i) = "Microsoft Word Documents (*.doc)"
                 Case "*.xls" : m_Types(i) = "Microsoft Excel 97-2003 Worksheet (*.xls)"
@@ -1118,7 +1113,6 @@ Public Class MIFileDialog
     End Sub
 
     Private Function QualifyUNCPath(ByVal inputPath As String) As String
-        Dim UsePath As String = ""
         Dim TempPath As String = ""
         Dim DirText As String
         Dim i As Integer
@@ -1133,8 +1127,7 @@ Public Class MIFileDialog
             End If
             TempPath &= DirText
         Next
-        UsePath = TempPath.TrimStart()
-        Return UsePath
+        Return TempPath.TrimStart()
     End Function
 
     Private Sub tbFileName_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles tbFileName.KeyPress
