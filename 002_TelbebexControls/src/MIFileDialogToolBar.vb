@@ -137,13 +137,13 @@ Public Class MIFileDialogToolBar
           brush.Blend = blend
           g.FillRectangle(brush, rcButton)
           brush.Dispose()
-          Dim d2 As Integer
+          Dim x As Integer
 
           If tbb.Style = ToolBarButtonStyle.Separator Then
             ' The separator line sits at the middle column, for example X=40 and Width=8 gives
             ' x=43.
-            d2 = rcButton.X + (rcButton.Width - 1) \ 2
-            g.DrawLine(SystemPens.ControlDark, d2, rcButton.Y + 1, d2, rcButton.Bottom - 3)
+            x = rcButton.X + (rcButton.Width - 1) \ 2
+            g.DrawLine(SystemPens.ControlDark, x, rcButton.Y + 1, x, rcButton.Bottom - 3)
           Else
             Dim blnShowDropDownArrow As Boolean = _
               tbb.Style = ToolBarButtonStyle.DropDownButton _
@@ -166,13 +166,13 @@ Public Class MIFileDialogToolBar
             ' the sunken frame once and then cleared, so the next paint draws it normally.
             If mbtnDropDown Is tbb Then
               'ddbutton = NotChecked at the next Paint 
-              d2 = rcButton.Right - 1
+              x = rcButton.Right - 1
               g.DrawLines(SystemPens.ControlDark, _
               New Point() {rcButton.Location, _
                            New Point(rcButton.X, rcButton.Bottom), _
                            rcButton.Location, _
-                           New Point(d2, rcButton.Y), _
-                           New Point(d2, rcButton.Bottom)})
+                           New Point(x, rcButton.Y), _
+                           New Point(x, rcButton.Bottom)})
               mbtnDropDown = Nothing
 
             ElseIf blnHighLight OrElse blnPushed Then
@@ -212,15 +212,15 @@ Public Class MIFileDialogToolBar
 
             End If
 
-            Dim w, h As Integer
+            Dim w, y As Integer
             Dim sz As SizeF
             If blnShowDropDownArrow Then
-              d2 = rcDropDown.X + 2
+              x = rcDropDown.X + 2
               ' The arrow is a triangle 8 px wide and 4 px tall. For example, a height of 22 gives
-              ' h=9 and an apex at y=13.
-              h = (rcDropDown.Height - 4) \ 2
-              Dim pts() As Point = New Point() {New Point(d2 + 2, h), New Point(d2 + 10, h), _
-                        New Point(d2 + 6, h + 4)}
+              ' y=9 and an apex at y=13.
+              y = (rcDropDown.Height - 4) \ 2
+              Dim pts() As Point = New Point() {New Point(x + 2, y), New Point(x + 10, y), _
+                        New Point(x + 6, y + 4)}
               If tbb.Enabled Then
                 g.FillPolygon(SystemBrushes.ControlDarkDark, pts)
               Else
@@ -237,19 +237,19 @@ Public Class MIFileDialogToolBar
 
               If TextAlign = ToolBarTextAlign.Right Then
 
-                d2 = rcButton.X + ImageSize.Width + _
+                x = rcButton.X + ImageSize.Width + _
                   (w - ImageSize.Width - Convert.ToInt32(sz.Width)) \ 2 + 2
-                h = rcButton.Y + (rcButton.Height - Convert.ToInt32(sz.Height)) \ 2
+                y = rcButton.Y + (rcButton.Height - Convert.ToInt32(sz.Height)) \ 2
               Else
-                d2 = rcButton.X + (w - Convert.ToInt32(sz.Width)) \ 2
-                h = rcButton.Y + ImageSize.Height + _
+                x = rcButton.X + (w - Convert.ToInt32(sz.Width)) \ 2
+                y = rcButton.Y + ImageSize.Height + _
                   (rcButton.Height - ImageSize.Height - Convert.ToInt32(sz.Height)) \ 2 + 2
               End If
 
               If tbb.Enabled Then
-                g.DrawString(tbb.Text, Font, New SolidBrush(SkinManager.EnabledColor), d2, h)
+                g.DrawString(tbb.Text, Font, New SolidBrush(SkinManager.EnabledColor), x, y)
               Else
-                g.DrawString(tbb.Text, Font, SystemBrushes.ControlDark, d2, h)
+                g.DrawString(tbb.Text, Font, SystemBrushes.ControlDark, x, y)
               End If
 
             Else
@@ -260,32 +260,32 @@ Public Class MIFileDialogToolBar
             ' and control Name.
             If tbb.ImageIndex <> -1 AndAlso ImageList IsNot Nothing AndAlso tbb.ImageIndex < ImageList.Images.Count Then
               If TextAlign = ToolBarTextAlign.Right Then
-                d2 = rcButton.X + (w - ImageSize.Width - Convert.ToInt32(sz.Width)) \ 2 + 1
+                x = rcButton.X + (w - ImageSize.Width - Convert.ToInt32(sz.Width)) \ 2 + 1
               Else
-                d2 = rcButton.X + (w - ImageSize.Width) \ 2 + 1
+                x = rcButton.X + (w - ImageSize.Width) \ 2 + 1
               End If
-              h = rcButton.Y + 2
+              y = rcButton.Y + 2
 
               Dim im As Image = New Bitmap(SkinManager.GetFileDialogQuickFromSkin(tbb.ImageIndex, Me.Name))
 
               If tbb.Enabled = False Then
                 If blnPushed Then
-                  d2 -= 1
-                  h -= 1
+                  x -= 1
+                  y -= 1
                 End If
                 ' A disabled toggle that is pushed is shifted up and left by 1 px, like the hover
                 ' state below.
-                ControlPaint.DrawImageDisabled(g, im, d2, h, Color.Transparent)
+                ControlPaint.DrawImageDisabled(g, im, x, y, Color.Transparent)
               Else
                 If blnHighLight OrElse blnPushed Then
                   ' Hover without a press lifts the image 1 px up and left. While the button is
                   ' pressed the image stays in place and looks sunken.
                   If blnLeftButton = False Then
-                    d2 -= 1
-                    h -= 1
+                    x -= 1
+                    y -= 1
                   End If
                 End If
-                g.DrawImage(im, d2, h)
+                g.DrawImage(im, x, y)
               End If
               im.Dispose()
             End If
