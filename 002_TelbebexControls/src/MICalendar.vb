@@ -933,9 +933,8 @@ Category("Calendar")> Public Property DayNameFontSize As Integer
         Me.Tag = Me.Date
     End Sub
     Public Sub GetDateFromTag()
-        Dim lDate As Object = Me.Tag
         ' An empty Tag selects the current date and time.
-        If lDate Is Nothing Then
+        If Me.Tag Is Nothing Then
             Me.Date = System.DateTime.Now
         Else
             Me.Date = Me.Tag
@@ -958,7 +957,6 @@ Category("Calendar")> Public Property DayNameFontSize As Integer
         End If
     End Sub
     Protected Overrides Sub OnMouseDown(ByVal e As MouseEventArgs)
-        Dim currentDate As Date = Me.Date
         ' ContextMenu is assigned on mouse down, so the month menu opens only when the right
         ' click lands in the header band.
         If e.Y <= m_GridTop Then
@@ -1063,7 +1061,6 @@ Category("Calendar")> Public Property DayNameFontSize As Integer
         ' separately below.
         If searchString.Length < 10 AndAlso Asc(e.KeyChar) <> 8 Then ' 8 for backspace
             'and enter (for new format) etc.
-            Dim d As New Date(Me.Date.Year, Me.Date.Month, Me.Date.Day)
             'the (e.KeyChar >='0') checks fro non-digit chars
             If AdmissibleDigitChar(e.KeyChar) Or AdmissibleSeparatorChar(e.KeyChar) Then
                 searchString += e.KeyChar
