@@ -55,7 +55,7 @@ Imports Telbebex.Resources
     Private m_ArrowsColor As Color
     Private m_FontSize As Integer
     Private WithEvents MonthsContext As New System.Windows.Forms.ContextMenu
-    Private tmp As Integer = 0
+    Private lastMonthIndex As Integer = 0
     Private SizeDate As Rectangle
     Private TodayCell(1) As Integer
     Private searchString As String = ""
@@ -537,8 +537,8 @@ Category("Calendar")> Public Property DayNameFontSize As Integer
         sf.Alignment = StringAlignment.Center
         sf.LineAlignment = StringAlignment.Center
         sf.FormatFlags = StringFormatFlags.NoClip Or StringFormatFlags.NoWrap
-        Dim b As New SolidBrush(m_WeekdayNameColor)
-        Dim b1 As New SolidBrush(m_WeekendNameColor)
+        Dim weekdayBrush As New SolidBrush(m_WeekdayNameColor)
+        Dim weekendBrush As New SolidBrush(m_WeekendNameColor)
         Dim ColorBrush As New SolidBrush(m_WeekBarColor)
         Dim day(6) As String
         Dim firstDay As Integer
@@ -575,9 +575,9 @@ Category("Calendar")> Public Property DayNameFontSize As Integer
             r = GetCellRectangle(i - 1, 0)
             CalendarGraphics.DrawLine(Pens.Black, 10, r.Top + (r.Bottom - r.Top) / 2 + 10, Width - 10, r.Top + (r.Bottom - r.Top) / 2 + 10)
             If IsWeekend(i) Then
-                CalendarGraphics.DrawString(s, New Font(FontFamily.GenericSansSerif, m_FontSize, FontStyle.Bold), b1, GetCellRectangle(i - 1, 0), sf)
+                CalendarGraphics.DrawString(s, New Font(FontFamily.GenericSansSerif, m_FontSize, FontStyle.Bold), weekendBrush, GetCellRectangle(i - 1, 0), sf)
             Else
-                CalendarGraphics.DrawString(s, New Font(FontFamily.GenericSansSerif, m_FontSize, FontStyle.Bold), b, GetCellRectangle(i - 1, 0), sf)
+                CalendarGraphics.DrawString(s, New Font(FontFamily.GenericSansSerif, m_FontSize, FontStyle.Bold), weekdayBrush, GetCellRectangle(i - 1, 0), sf)
             End If
 
         Next
@@ -619,9 +619,9 @@ Category("Calendar")> Public Property DayNameFontSize As Integer
         sf.LineAlignment = StringAlignment.Center
         sf.FormatFlags = StringFormatFlags.NoClip Or StringFormatFlags.NoWrap
 
-        Dim b As New SolidBrush(m_MonthColor)
-        Dim b1 As New SolidBrush(m_DisabledColor)
-        Dim b2 As New SolidBrush(m_BackgroundColor)
+        Dim monthBrush As New SolidBrush(m_MonthColor)
+        Dim disabledBrush As New SolidBrush(m_DisabledColor)
+        Dim backBrush As New SolidBrush(m_BackgroundColor)
 
         vDF = m_BeforeDaysCount ' default vDF = updated with the last value
         If cellRow = 2 Then
@@ -648,17 +648,17 @@ Category("Calendar")> Public Property DayNameFontSize As Integer
                     TodayCell(1) = cellRow
                     ' Alpha 158 of 255 tints today's cell while the image slice still
                     ' shows through.
-                    b2.Color = Color.FromArgb(158, m_TodayColor)
-                    CalendarGraphics.FillRectangle(b2, GetCellRectangle(cellCol - 1, cellRow - 1))
+                    backBrush.Color = Color.FromArgb(158, m_TodayColor)
+                    CalendarGraphics.FillRectangle(backBrush, GetCellRectangle(cellCol - 1, cellRow - 1))
                 End If
             Else
                 ' Without a background image, the selected day's cell is filled with
                 ' TodayColor. Today's cell gets only an outline, below.
                 If (CalculateDay(cellCol, cellRow, vDF) = Me.Date.Day) Then
-                    b2.Color = m_TodayColor
-                    CalendarGraphics.FillRectangle(b2, GetCellRectangle(cellCol - 1, cellRow - 1))
+                    backBrush.Color = m_TodayColor
+                    CalendarGraphics.FillRectangle(backBrush, GetCellRectangle(cellCol - 1, cellRow - 1))
                 Else
-                    CalendarGraphics.FillRectangle(b2, GetCellRectangle(cellCol - 1, cellRow - 1))
+                    CalendarGraphics.FillRectangle(backBrush, GetCellRectangle(cellCol - 1, cellRow - 1))
 
                 End If
                 If (CalculateDay(cellCol, cellRow, vDF) = System.DateTime.Now.Day And Me.Date.Month = System.DateTime.Now.Month And Me.Date.Year = System.DateTime.Now.Year) Then
@@ -673,15 +673,15 @@ Category("Calendar")> Public Property DayNameFontSize As Integer
                 ' A leading cell shows the previous month's length minus its distance from
                 ' day 1. Example: vDF = 2 with a 31-day previous month shows 30 in column
                 ' 1 and 31 in column 2. With ShowOtherMonthsDays off the cell stays empty.
-                If ShowOtherMonthsDays Then CalendarGraphics.DrawString(CStr(System.DateTime.DaysInMonth(vD.Year, vD.Month) - (vDF - cellCol)), New Font(FontFamily.GenericSansSerif, 10, FontStyle.Regular), b1, GetCellRectangle(cellCol - 1, cellRow - 1), sf)
+                If ShowOtherMonthsDays Then CalendarGraphics.DrawString(CStr(System.DateTime.DaysInMonth(vD.Year, vD.Month) - (vDF - cellCol)), New Font(FontFamily.GenericSansSerif, 10, FontStyle.Regular), disabledBrush, GetCellRectangle(cellCol - 1, cellRow - 1), sf)
                 vD = New Date(Me.Date.Year, Me.Date.Month, 1)
             Else
-                ' b is created per call, so the weekend color affects only this cell.
+                ' monthBrush is created per call, so the weekend color affects only this cell.
                 If Me.IsWeekend(cellCol) Then
-                    b.Color = Me.m_WeekendNameColor
+                    monthBrush.Color = Me.m_WeekendNameColor
                 End If
                 vD = New Date(Me.Date.Year, Me.Date.Month, cellCol - vDF)
-                CalendarGraphics.DrawString(vD.Day.ToString(), New Font(FontFamily.GenericSansSerif, 10, FontStyle.Regular), b, GetCellRectangle(cellCol - 1, cellRow - 1), sf)
+                CalendarGraphics.DrawString(vD.Day.ToString(), New Font(FontFamily.GenericSansSerif, 10, FontStyle.Regular), monthBrush, GetCellRectangle(cellCol - 1, cellRow - 1), sf)
             End If
 
             ' Saved for the rows drawn next and for the mouse and double-click handlers,
@@ -696,15 +696,15 @@ Category("Calendar")> Public Property DayNameFontSize As Integer
                 If (CalculateDay(cellCol, cellRow, vDF) = System.DateTime.Now.Day And Me.Date.Month = System.DateTime.Now.Month And Me.Date.Year = System.DateTime.Now.Year) Then
                     TodayCell(0) = cellCol
                     TodayCell(1) = cellRow
-                    b2.Color = Color.FromArgb(158, m_TodayColor)
-                    CalendarGraphics.FillRectangle(b2, GetCellRectangle(cellCol - 1, cellRow - 1))
+                    backBrush.Color = Color.FromArgb(158, m_TodayColor)
+                    CalendarGraphics.FillRectangle(backBrush, GetCellRectangle(cellCol - 1, cellRow - 1))
                 End If
             Else
                 If (CalculateDay(cellCol, cellRow, vDF) = Me.Date.Day) Then
-                    b2.Color = m_TodayColor
-                    CalendarGraphics.FillRectangle(b2, GetCellRectangle(cellCol - 1, cellRow - 1))
+                    backBrush.Color = m_TodayColor
+                    CalendarGraphics.FillRectangle(backBrush, GetCellRectangle(cellCol - 1, cellRow - 1))
                 Else
-                    CalendarGraphics.FillRectangle(b2, GetCellRectangle(cellCol - 1, cellRow - 1))
+                    CalendarGraphics.FillRectangle(backBrush, GetCellRectangle(cellCol - 1, cellRow - 1))
 
                 End If
                 If (CalculateDay(cellCol, cellRow, vDF) = System.DateTime.Now.Day And Me.Date.Month = System.DateTime.Now.Month And Me.Date.Year = System.DateTime.Now.Year) Then
@@ -729,19 +729,19 @@ Category("Calendar")> Public Property DayNameFontSize As Integer
                 ' A trailing cell shows its overflow past the month length. Example:
                 ' CalculateDay 33 in a 31-day month shows 2.
                 vD = New Date(Me.Date.Year, Me.Date.Month, CalculateDay(cellCol, cellRow, vDF) - System.DateTime.DaysInMonth(Me.Date.Year, Me.Date.Month))
-                CalendarGraphics.DrawString(vD.Day.ToString, New Font(FontFamily.GenericSansSerif, 10, FontStyle.Regular), b1, GetCellRectangle(cellCol - 1, cellRow - 1), sf)
+                CalendarGraphics.DrawString(vD.Day.ToString, New Font(FontFamily.GenericSansSerif, 10, FontStyle.Regular), disabledBrush, GetCellRectangle(cellCol - 1, cellRow - 1), sf)
             Else
                 vD = New Date(Me.Date.Year, Me.Date.Month, CalculateDay(cellCol, cellRow, vDF))
                 If Me.IsWeekend(cellCol) Then
-                    b.Color = Me.m_WeekendNameColor
+                    monthBrush.Color = Me.m_WeekendNameColor
                 End If
-                CalendarGraphics.DrawString(vD.Day.ToString(), New Font(FontFamily.GenericSansSerif, 10, FontStyle.Regular), b, GetCellRectangle(cellCol - 1, cellRow - 1), sf)
+                CalendarGraphics.DrawString(vD.Day.ToString(), New Font(FontFamily.GenericSansSerif, 10, FontStyle.Regular), monthBrush, GetCellRectangle(cellCol - 1, cellRow - 1), sf)
             End If
         End If
 
-        b.Dispose()
-        b1.Dispose()
-        b2.Dispose()
+        monthBrush.Dispose()
+        disabledBrush.Dispose()
+        backBrush.Dispose()
     End Sub
     ''' <summary>
     ''' Fucntion to check if day is Weekend or WeekDay
@@ -856,12 +856,12 @@ Category("Calendar")> Public Property DayNameFontSize As Integer
 
 #Region " Context menu "
     Protected Sub MonthClick(ByVal sender As Object, ByVal e As EventArgs)
-        If Not tmp = 0 Then
-            MonthsContext.MenuItems(tmp).Checked = False
+        If Not lastMonthIndex = 0 Then
+            MonthsContext.MenuItems(lastMonthIndex).Checked = False
         Else
             MonthsContext.MenuItems(Me.Date.Month - 1).Checked = False
         End If
-        tmp = CType(sender, MenuItem).Index
+        lastMonthIndex = CType(sender, MenuItem).Index
 
         ' A day past the end of the chosen month becomes its last day, as 31 May gives 30 June.
         Me.Date = New System.DateTime(Me.Date.Year, CType(sender, MenuItem).Index + 1, Math.Min(Me.Date.Day, DateTime.DaysInMonth(Me.Date.Year, CType(sender, MenuItem).Index + 1)))
