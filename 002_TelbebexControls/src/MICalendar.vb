@@ -141,11 +141,11 @@ Imports Telbebex.Resources
         ' The header is 10% of the height, the footer matches it, and seven rows share the
         ' rest. Example: 300 x 260 gives m_GridTop 26, cells 42 x 29 and size 294 x 256.
         m_GridTop = Me.Height * 10 \ 100 'the end of the first line in the grid
-        m_CellWidth = Me.Width \ 7
-        m_CellHeight = (Me.Height - m_GridTop * 2) \ 7
+        m_CellWidth = Me.Width \ CalendarGridCols
+        m_CellHeight = (Me.Height - m_GridTop * 2) \ CalendarGridRows
         'so header and footer will be equal
-        Me.Width = m_CellWidth * 7
-        Me.Height = m_GridTop * 2 + m_CellHeight * 7 + 1 'add 1 for the bottom frame
+        Me.Width = m_CellWidth * CalendarGridCols
+        Me.Height = m_GridTop * 2 + m_CellHeight * CalendarGridRows + 1 'add 1 for the bottom frame
         Refresh()
     End Sub
 #End Region
@@ -767,8 +767,8 @@ Category("Calendar")> Public Property DayNameFontSize As Integer
         Dim i As Integer
         ' Row 2 must be drawn first because it saves m_BeforeDaysCount. Cell (7, 7) must be
         ' drawn last because it sets m_AfterDaysCount.
-        For ii As Integer = 2 To 7
-            For i = 1 To 7
+        For ii As Integer = 2 To CalendarGridRows
+            For i = 1 To CalendarGridCols
                 DrawCell(CalendarGraphics, i, ii)
             Next
         Next
