@@ -161,12 +161,12 @@ Public Class MIDateFilter
     ''' matching member.
     ''' </summary>
     Private Sub FillFilterPresets()
-        cmbPeriod.Items.Add(New ComboItem(0, Dictionary.GetResource("strAll"), ""))
-        cmbPeriod.Items.Add(New ComboItem(1, Dictionary.GetResource("strToday"), ""))
-        cmbPeriod.Items.Add(New ComboItem(2, Dictionary.GetResource("strWeekAgo"), ""))
-        cmbPeriod.Items.Add(New ComboItem(3, Dictionary.GetResource("strMonthAgo"), ""))
-        cmbPeriod.Items.Add(New ComboItem(4, Dictionary.GetResource("strYearAgo"), ""))
-        cmbPeriod.Items.Add(New ComboItem(5, Dictionary.GetResource("strCustom"), ""))
+        cmbPeriod.Items.Add(New ComboItem(DateFilterRange.All, Dictionary.GetResource("strAll"), ""))
+        cmbPeriod.Items.Add(New ComboItem(DateFilterRange.Today, Dictionary.GetResource("strToday"), ""))
+        cmbPeriod.Items.Add(New ComboItem(DateFilterRange.WeekAgo, Dictionary.GetResource("strWeekAgo"), ""))
+        cmbPeriod.Items.Add(New ComboItem(DateFilterRange.MonthAgo, Dictionary.GetResource("strMonthAgo"), ""))
+        cmbPeriod.Items.Add(New ComboItem(DateFilterRange.YearAgo, Dictionary.GetResource("strYearAgo"), ""))
+        cmbPeriod.Items.Add(New ComboItem(DateFilterRange.Custom, Dictionary.GetResource("strCustom"), ""))
     End Sub
 
     Private Sub LocalizeControls()
