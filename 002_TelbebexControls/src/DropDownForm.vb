@@ -72,9 +72,9 @@ Partial Public Class DropDownForm
     ''' </summary>
     Public Function GetCheckedItemsStringValue() As String
         Dim checkedItemsStringValue As String = String.Empty
-        For i As Integer = 0 To (CInt((listBox.CheckedItems.Count - 1)))
+        For i As Integer = 0 To listBox.CheckedItems.Count - 1
             checkedItemsStringValue = (checkedItemsStringValue & listBox.GetItemText(listBox.CheckedItems(i)))
-            If (i < (CInt((listBox.CheckedItems.Count - 1)))) Then
+            If (i < (listBox.CheckedItems.Count - 1)) Then
                 checkedItemsStringValue = (checkedItemsStringValue & m_Parent.ValueSeparator)
             End If
         Next
@@ -93,7 +93,7 @@ Partial Public Class DropDownForm
                     m_Parent.Text = Me.GetCheckedItemsStringValue
                 End If
             Else
-                For i As Integer = 0 To (CInt((listBox.Items.Count - 1)))
+                For i As Integer = 0 To listBox.Items.Count - 1
 
                     listBox.SetItemChecked(i, valuesCheckedStatus(i))
                 Next
@@ -130,7 +130,7 @@ Partial Public Class DropDownForm
                 e.Handled = True
                 Return
             Case Keys.Delete
-                For i As Integer = 0 To (CInt((listBox.Items.Count - 1)))
+                For i As Integer = 0 To listBox.Items.Count - 1
                     listBox.SetItemChecked(i, False)
                 Next
                 e.Handled = True
