@@ -52,7 +52,7 @@ Public Class MIFileDialog
     Private m_SortType As SortType
     Private ilCombo As ImageList
     Private drvCount As Integer
-    Private oldItemName As ListViewItem
+    Private editedItem As ListViewItem
     Private OldName As String
     Private FoldersCount, FilesCount As Integer
     Private CreateDirectory As Boolean
@@ -132,7 +132,7 @@ Public Class MIFileDialog
         ' PopulateListView reads both. upd is still False here, so that handler does not list yet.
         PopulateFileTypeCombo()
 
-        ' Lets the combo rebuild at 454 navigate normally.
+        ' Lets the combo rebuild navigate normally.
         upd = True
         PopulateSaveInCombo()
 
@@ -415,10 +415,10 @@ Public Class MIFileDialog
             ' Between them, the two arrays reject both invalid path characters and invalid name
             ' characters, including folder separators. A save name therefore always refers to the
             ' current folder.
-            Dim directorySeparators() As Char = System.IO.Path.GetInvalidPathChars
-            Dim invalidPathChars() As Char = System.IO.Path.GetInvalidFileNameChars
+            Dim invalidPathChars() As Char = System.IO.Path.GetInvalidPathChars
+            Dim invalidFileNameChars() As Char = System.IO.Path.GetInvalidFileNameChars
 
-            If enteredName.IndexOfAny(invalidPathChars) > -1 OrElse enteredName.IndexOfAny(directorySeparators) > -1 Then
+            If enteredName.IndexOfAny(invalidFileNameChars) > -1 OrElse enteredName.IndexOfAny(invalidPathChars) > -1 Then
                 MIMessageBox.Show( _
                     GetResource("strInvalidCharactersFile"), _
                     GetResource("strErrorCaption"), _
@@ -526,21 +526,17 @@ Public Class MIFileDialog
 
         ' Items 0 to 2 are always these three folders. The quick bar and DrawItem address them by
         ' index.
-        Dim cSaveInComboItem1 As New SaveInComboItem(Environment.GetFolderPath(Environment.SpecialFolder.Recent), "My Recent Documents")
-        cbSaveIn.Items.Add(cSaveInComboItem1)
+        cbSaveIn.Items.Add(New SaveInComboItem(Environment.GetFolderPath(Environment.SpecialFolder.Recent), "My Recent Documents"))
 
-        Dim cSaveInComboItem2 As New SaveInComboItem(Environment.GetFolderPath(Environment.SpecialFolder.Desktop), "Desktop")
-        cbSaveIn.Items.Add(cSaveInComboItem2)
+        cbSaveIn.Items.Add(New SaveInComboItem(Environment.GetFolderPath(Environment.SpecialFolder.Desktop), "Desktop"))
 
-        Dim cSaveInComboItem3 As New SaveInComboItem(Environment.GetFolderPath(Environment.SpecialFolder.Personal), "My Documents")
-        cbSaveIn.Items.Add(cSaveInComboItem3)
+        cbSaveIn.Items.Add(New SaveInComboItem(Environment.GetFolderPath(Environment.SpecialFolder.Personal), "My Documents"))
 
         ' Drives follow at index 3 onward; each item's text is the root path, such as "C:\".
         Dim drv As IEnumerator = Directory.GetLogicalDrives.GetEnumerator
         While drv.MoveNext
             drvCount += 1
-            Dim curDrv As New SaveInComboItem(CType(drv.Current, String), CType(drv.Current, String))
-            cbSaveIn.Items.Add(curDrv)
+            cbSaveIn.Items.Add(New SaveInComboItem(CType(drv.Current, String), CType(drv.Current, String)))
         End While
         Dim curFolder As New SaveInComboItem
 
@@ -619,7 +615,7 @@ Public Class MIFileDialog
                                 ' Make the ~n level subfolder the selected folder in the combo
                                 If n = SplittedDirs(Directory.GetCurrentDirectory).GetUpperBound(0) Then
                                     ' upd is False so that selecting the item does not trigger a
-                                    ' second navigation. The list is filled explicitly at 896.
+                                    ' second navigation. The list is filled explicitly below.
                                     upd = False
                                     cbSaveIn.SelectedItem = curFolder
                                 End If
@@ -799,8 +795,7 @@ Public Class MIFileDialog
         If m_Types Is Nothing Then Exit Sub
         Dim i As Integer
         For i = 0 To m_Types.GetLength(0) - 1
-            Dim strType = m_Types(i)
-            Select Case strType
+            Select Case m_Types(i)
                 Case "*.txt" : m_Types(i) = "Text Files (*.txt)"
                 Case "*.doc" : m_Types(i) = "Microsoft Word Documents (*.doc)"
                 Case "*.xls" : m_Types(i) = "Microsoft Excel 97-2003 Worksheet (*.xls)"
@@ -1108,8 +1103,7 @@ Public Class MIFileDialog
                             End If
                         End If
                     End If
-                    ' Remembers the typed part without the completion, for the growth test at
-                    ' 1285.
+                    ' Remembers the typed part without the completion, for the growth test above.
                     strOldText = strTextData.Substring(0, iStrPatternLen + intScrap)
                 Catch ex As Exception
 
@@ -1119,7 +1113,6 @@ Public Class MIFileDialog
     End Sub
 
     Private Function QualifyUNCPath(ByVal inputPath As String) As String
-        Dim UsePath As String = ""
         Dim TempPath As String = ""
         Dim DirText As String
         Dim i As Integer
@@ -1134,8 +1127,7 @@ Public Class MIFileDialog
             End If
             TempPath &= DirText
         Next
-        UsePath = TempPath.TrimStart()
-        Return UsePath
+        Return TempPath.TrimStart()
     End Function
 
     Private Sub tbFileName_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles tbFileName.KeyPress
@@ -1156,18 +1148,18 @@ Public Class MIFileDialog
     End Sub
 
     Private Sub cbSaveIn_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cbSaveIn.SelectedIndexChanged
-        Dim iPrevFolder As SaveInComboItem = CType(cbSaveIn.SelectedItem, SaveInComboItem)
+        Dim selectedFolder As SaveInComboItem = CType(cbSaveIn.SelectedItem, SaveInComboItem)
         If upd Then
             chk = False
 
             Try
                 Dim previusPath As String = System.IO.Path.GetDirectoryName(System.IO.Directory.GetCurrentDirectory())
-                Dim newPath As String = System.IO.Path.GetDirectoryName(iPrevFolder.FullPath)
+                Dim newPath As String = System.IO.Path.GetDirectoryName(selectedFolder.FullPath)
                 If IsNothing(previusPath) Then
                     previusPath = System.IO.Directory.GetCurrentDirectory
                 End If
                 If IsNothing(newPath) Then
-                    newPath = iPrevFolder.FullPath
+                    newPath = selectedFolder.FullPath
                 End If
 
                 ' Navigates only when the chosen item differs from the current folder.
@@ -1175,8 +1167,8 @@ Public Class MIFileDialog
                 ' equals current "C:\Data", so nothing happens.
                 If Path.Combine(previusPath, IO.Path.GetFileName(System.IO.Directory.GetCurrentDirectory)) <> newPath Then
                     HistoryStack.Push(Directory.GetCurrentDirectory)
-                    If iPrevFolder.FullPath <> "" Then
-                        Directory.SetCurrentDirectory(iPrevFolder.FullPath)
+                    If selectedFolder.FullPath <> "" Then
+                        Directory.SetCurrentDirectory(selectedFolder.FullPath)
                     End If
                     PopulateSaveInCombo()
                 End If
@@ -1354,14 +1346,14 @@ Public Class MIFileDialog
     End Sub
 
     Private Sub lvFiles_BeforeLabelEdit(ByVal sender As Object, ByVal e As System.Windows.Forms.LabelEditEventArgs) Handles lvFiles.BeforeLabelEdit
-        oldItemName = lvFiles.Items(e.Item)
+        editedItem = lvFiles.Items(e.Item)
     End Sub
 
 
     Private Sub lvFiles_AfterLabelEdit(ByVal sender As Object, ByVal e As System.Windows.Forms.LabelEditEventArgs) Handles lvFiles.AfterLabelEdit
         Dim NewName As String
         ' The branch is chosen by the type of the edited item, which is captured in BeforeLabelEdit.
-        If oldItemName.SubItems(2).Text = "File Folder" Then
+        If editedItem.SubItems(2).Text = "File Folder" Then
             If CreateDirectory Then
                 ' A Nothing label means the edit was cancelled or left unchanged, so the generated
                 ' name is kept.
@@ -1393,7 +1385,7 @@ Public Class MIFileDialog
             Else
                 Try
                     If (e.Label Is Nothing) = False Then
-                        Directory.Move(Path.Combine(Directory.GetCurrentDirectory, oldItemName.Text), Path.Combine(Directory.GetCurrentDirectory, e.Label.ToString))
+                        Directory.Move(Path.Combine(Directory.GetCurrentDirectory, editedItem.Text), Path.Combine(Directory.GetCurrentDirectory, e.Label.ToString))
                     End If
                 Catch ex As IO.IOException
                     e.CancelEdit = True
@@ -1402,11 +1394,11 @@ Public Class MIFileDialog
                     MIMessageBox.Show(GetResource("strInvalidCharacters"), GetResource("strErrorCaption"), MIMessageBox.MIMessageBoxButtons.OK, MIMessageBox.MIMessageBoxIcon.Error)
                 End Try
             End If
-        ElseIf oldItemName.SubItems(2).Text = "File" Then
+        ElseIf editedItem.SubItems(2).Text = "File" Then
             If (e.Label Is Nothing) = False Then
                 Try
                     ' Bare names resolve against the current folder, which the list always shows.
-                    File.Move(oldItemName.Text, e.Label.ToString)
+                    File.Move(editedItem.Text, e.Label.ToString)
                 Catch ex As Exception
                     e.CancelEdit = True
                 End Try
