@@ -811,9 +811,7 @@ Partial Public Class MIDockingControl
     ''' title bar and however deep the parent is nested.
     ''' </summary>
     Private Function GetClientMouseCoordinates() As Point
-        Dim point As Point = Parent.PointToClient(Control.MousePosition)
-
-        Return point
+        Return Parent.PointToClient(Control.MousePosition)
     End Function
 
     ''' <summary>
