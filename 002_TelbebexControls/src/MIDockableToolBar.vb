@@ -1,4 +1,4 @@
-Imports Telbebex.CommonLibrary
+Imports Telbebex.Common
 Imports System.ComponentModel
 
 Public Class MIDockableToolBar
