@@ -1,4 +1,4 @@
-Imports Telbebex.Controls.TaskPane.Controls
+Imports Telbebex.Controls.TaskPane
 Imports Microsoft.VisualBasic
 
 Imports System.ComponentModel
