@@ -1,6 +1,5 @@
 Imports Telbebex.Common.CommonModule
 Imports Telbebex.Common
-Imports Telbebex.Common.VisualBasicExtensions
 Imports System.ComponentModel.Design
 
 ''' <summary>Preview grid report</summary>
