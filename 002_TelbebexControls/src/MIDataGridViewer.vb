@@ -121,7 +121,6 @@ Partial Public Class MIDataGridViewer
     ''' </summary>
     Private Sub dgView_CellFormatting(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellFormattingEventArgs) Handles dgView.CellFormatting
         Dim dtr As DataRowView
-        Dim cellValue As String
         If e.RowIndex > -1 Then
             ' Assumes the grid is bound to a DataView or DataTable. Rows whose IsTotal column
             ' holds 1 are painted slate gray with white text.
@@ -138,8 +137,7 @@ Partial Public Class MIDataGridViewer
                 If IsDBNull(e.Value) OrElse e.Value Is Nothing Then
                     e.Value = String.Empty
                 Else
-                    cellValue = e.Value.ToString
-                    If cellValue = "0" Then
+                    If e.Value.ToString = "0" Then
                         e.Value = String.Empty
                     End If
                 End If
@@ -160,10 +158,8 @@ Partial Public Class MIDataGridViewer
 
     Private Sub ViewerToolbar_ButtonClick(ByVal sender As System.Object, ByVal e As System.Windows.Forms.ToolBarButtonClickEventArgs) Handles m_toolBar.ButtonClick
         Busy(True)
-        Dim i As Integer
-        i = m_toolBar.Buttons.IndexOf(e.Button)
         ' These indexes must match the order in which InitToolBar adds the buttons.
-        Select Case i
+        Select Case m_toolBar.Buttons.IndexOf(e.Button)
             Case 0 'Изход
                 RaiseEvent m_Close()
             Case 1 'Печат
