@@ -221,7 +221,7 @@ Partial Public Class MIDataGridViewer
     Private Sub mnuItemPDF_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuItemPDF.Click
         RaiseEvent Export_Click("PDF")
     End Sub
-    Private Sub MenuItem2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuItemXML.Click
+    Private Sub mnuItemXML_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuItemXML.Click
         RaiseEvent Export_Click("XML")
     End Sub
     Private Sub mnuItemHTML_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuItemHTML.Click
@@ -237,11 +237,11 @@ Partial Public Class MIDataGridViewer
     Private visibleColumnsFrozen As New List(Of DataGridViewColumn)
 
     Private Sub InitializeHeaderContextMenu(ByRef dgColumn As DataGridViewColumn)
-        Dim strArray As Dictionary(Of String, String)
+        Dim itemTexts As Dictionary(Of String, String)
         Try
-            strArray = New Dictionary(Of String, String)
-            strArray.Add("Freeze", GetResourceString("strFreeze"))
-            For Each item As KeyValuePair(Of String, String) In strArray
+            itemTexts = New Dictionary(Of String, String)
+            itemTexts.Add("Freeze", GetResourceString("strFreeze"))
+            For Each item As KeyValuePair(Of String, String) In itemTexts
                 ' The dictionary key becomes the item Name, and mnuColumns_Click finds the item by
                 ' the name "Freeze".
                 AddMenuItem(dgColumn.HeaderCell.ContextMenuStrip, item.Key, Font, item.Value, AddressOf mnuColumns_Click, dgColumn, True, dgColumn.Frozen)
