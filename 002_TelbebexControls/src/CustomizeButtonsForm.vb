@@ -83,22 +83,19 @@ Public Class CustomizeButtonsForm
 
     Private Sub chbShowToolBar_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chbShowToolBar.CheckedChanged
         If initialSetFlag = False Then
-            Dim newVisible As New MIVisibleChangedEventArgs(chbShowToolBar.Checked)
-            RaiseEvent VisibleChangedFromCustomize(sender, newVisible)
+            RaiseEvent VisibleChangedFromCustomize(sender, New MIVisibleChangedEventArgs(chbShowToolBar.Checked))
         End If
     End Sub
 
     Private Sub chbSmallIcons_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chbSmallIcons.CheckedChanged
         If initialSetFlag = False Then
-            Dim newSize As New MIToolBarSizeEventArgs(chbSmallIcons.Checked)
-            RaiseEvent SizeChangedFromCustomize(sender, newSize)
+            RaiseEvent SizeChangedFromCustomize(sender, New MIToolBarSizeEventArgs(chbSmallIcons.Checked))
         End If
     End Sub
 
     Private Sub chbShowTooltips_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chbShowTooltips.CheckedChanged
         If initialSetFlag = False Then
-            Dim newTooltip As New MITooltipEnabledChangedEventArgs(chbShowTooltips.Checked)
-            RaiseEvent TooltipEnableChangedFromCustomize(sender, newTooltip)
+            RaiseEvent TooltipEnableChangedFromCustomize(sender, New MITooltipEnabledChangedEventArgs(chbShowTooltips.Checked))
         End If
     End Sub
 
