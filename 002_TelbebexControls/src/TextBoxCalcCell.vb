@@ -61,7 +61,7 @@ Public Class TextBoxCalcCell
         ' overridden below.
         MyBase.InitializeEditingControl(rowIndex, initialFormattedValue, dataGridViewCellStyle)
 
-        Dim calcCell As TextBox = CType(DataGridView.EditingControl, TextBox)
+        Dim editBox As TextBox = CType(DataGridView.EditingControl, TextBox)
         ' A DBNull becomes 0 for Integer cells and "" otherwise, so CStr below never sees
         ' DBNull. This writes the cell's Value, not only the editor text.
         If IsDBNull(Value) Then
@@ -71,10 +71,10 @@ Public Class TextBoxCalcCell
                 Value = ""
             End If
         End If
-        calcCell.Text = CStr(Value)
-        calcCell.BorderStyle = BorderStyle.Fixed3D
+        editBox.Text = CStr(Value)
+        editBox.BorderStyle = BorderStyle.Fixed3D
         ' Sized to the current cell so the Fixed3D border stays inside it.
-        calcCell.Size = DataGridView.CurrentCell.Size
+        editBox.Size = DataGridView.CurrentCell.Size
     End Sub
 End Class
 
