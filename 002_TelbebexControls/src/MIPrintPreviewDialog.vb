@@ -113,7 +113,7 @@ Partial Public Class MIPrintPreviewDialog
         ' printer settings stay unchanged.
         Dim frmPrinter As New ChoosePrinterForm
         If frmPrinter.ShowDialog = Windows.Forms.DialogResult.OK Then
-            Me.PrintPreviewControl.Document.PrinterSettings.PrinterName = CStr(frmPrinter.SelectedPrinter)
+            Me.PrintPreviewControl.Document.PrinterSettings.PrinterName = frmPrinter.SelectedPrinter
             ' Mono's preview leaves its preview controller on the document, which would only draw
             ' the preview again: the document then prints through a standard controller and gets
             ' its own back afterwards.
