@@ -57,11 +57,11 @@ Partial Public Class MIPrintPreviewDialog
             ' Reads the base class's non-public toolbar field through reflection. The public
             ' Controls collection does not expose the toolbar's items here.
             Dim fldStrip As Reflection.FieldInfo = GetType(PrintPreviewDialog).GetField("toolStrip1", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.NonPublic)
-            Dim strct As New ToolStrip
+            Dim strip As New ToolStrip
             ' Under Mono there is no such field; its ToolBar's buttons stand in the same order up to
             ' the second separator and get the same texts.
             If fldStrip IsNot Nothing Then
-                strct = CType(fldStrip.GetValue(Me), ToolStrip)
+                strip = CType(fldStrip.GetValue(Me), ToolStrip)
             ElseIf tlbPrint IsNot Nothing Then
                 For b As Integer = 0 To tlbPrint.Buttons.Count - 1
                     If tlbPrint.Buttons(b).Style <> ToolBarButtonStyle.Separator Then
@@ -71,22 +71,22 @@ Partial Public Class MIPrintPreviewDialog
             End If
             Dim i As Integer
             'Добавяне на ToolTips към бутоните от toolbar-а
-            For i = 0 To strct.Items.Count - 1
-                If strct.Items(i).Name <> "" Then
-                    If strct.Items(i).Name.Substring(0, 9) <> "separator" Then
+            For i = 0 To strip.Items.Count - 1
+                If strip.Items(i).Name <> "" Then
+                    If strip.Items(i).Name.Substring(0, 9) <> "separator" Then
                         ' The resource key uses the item's position in the toolbar. Separators are
                         ' skipped but still count, so item 3 reads "strBtnToolBar3". Reordering
                         ' the toolbar shifts every tooltip.
-                        strct.Items(i).ToolTipText = Resources.Dictionary.GetResource("strBtnToolBar" & i.ToString)
-                        If strct.Items(i).Name = "closeToolStripButton" Or strct.Items(i).Name = "pageToolStripLabel" Then
+                        strip.Items(i).ToolTipText = Resources.Dictionary.GetResource("strBtnToolBar" & i.ToString)
+                        If strip.Items(i).Name = "closeToolStripButton" Or strip.Items(i).Name = "pageToolStripLabel" Then
                             ' The leading "&" makes the translated text a keyboard mnemonic for
                             ' the close button and the page label.
-                            strct.Items(i).Text = "&" & Resources.Dictionary.GetResource("strBtnToolBar" & i.ToString)
+                            strip.Items(i).Text = "&" & Resources.Dictionary.GetResource("strBtnToolBar" & i.ToString)
                         End If
-                        If strct.Items(i).Name = "zoomToolStripSplitButton" Then
+                        If strip.Items(i).Name = "zoomToolStripSplitButton" Then
                             ' The first drop-down entry of the zoom button is its automatic-zoom
                             ' choice.
-                            CType(strct.Items(i), ToolStripSplitButton).DropDownItems(0).Text = Resources.Dictionary.GetResource("strZoomAuto")
+                            CType(strip.Items(i), ToolStripSplitButton).DropDownItems(0).Text = Resources.Dictionary.GetResource("strZoomAuto")
                         End If
 
                     End If
