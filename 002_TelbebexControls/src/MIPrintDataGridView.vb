@@ -455,8 +455,7 @@ Public Class MIPrintDataGridView
     End Sub
 
     Private Function GetColumnWidth(ByVal gcStyle As System.Windows.Forms.GridColumnStylesCollection, ByVal xCol As Integer, ByVal xEv As System.Drawing.Printing.PrintPageEventArgs) As Integer
-        Dim w As Integer = gcStyle.Item(xCol).Width()
-        Return w
+        Return gcStyle.Item(xCol).Width()
     End Function
 
     ''' <summary>
