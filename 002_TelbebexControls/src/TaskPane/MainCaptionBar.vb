@@ -30,13 +30,7 @@ Public Class MainCaptionBar
     Me.Width = Me.Parent.Width
     m_hovering = False
 
-    Dim c1 As Color
-    Dim c2 As Color
-
-    c1 = Color.White
-    c2 = SystemColors.Control
-
-    m_captionBlend = New BlendFill(BlendStyle.Horizontal, c1, c2)
+    m_captionBlend = New BlendFill(BlendStyle.Horizontal, Color.White, SystemColors.Control)
 
     Me.Anchor = AnchorStyles.Top Or AnchorStyles.Left Or AnchorStyles.Right
 
