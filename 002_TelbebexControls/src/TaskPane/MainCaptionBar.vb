@@ -166,11 +166,11 @@ Public Class MainCaptionBar
   End Sub
 
 
-  Private Function inXRegion(ByVal locX As Point) As Boolean
+  Private Function inXRegion(ByVal in_location As Point) As Boolean
 
     ' The hit box is a 9-pixel square, inclusive, 3 pixels in from the right and bottom edges. At
     ' width 200 that is x 188 to 197.
-    If locX.X >= Me.Width - 3 - 9 And locX.X <= Me.Width - 3 And locX.Y >= Me.Height - 3 - 9 And locX.Y <= Me.Height - 3 Then
+    If in_location.X >= Me.Width - 3 - 9 And in_location.X <= Me.Width - 3 And in_location.Y >= Me.Height - 3 - 9 And in_location.Y <= Me.Height - 3 Then
       Return True
     Else
       Return False
