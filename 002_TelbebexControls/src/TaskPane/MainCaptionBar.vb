@@ -170,7 +170,7 @@ Public Class MainCaptionBar
 
     ' The hit box is a 9-pixel square, inclusive, 3 pixels in from the right and bottom edges. At
     ' width 200 that is x 188 to 197.
-    If in_location.X >= Me.Width - 3 - 9 And in_location.X <= Me.Width - 3 And in_location.Y >= Me.Height - 3 - 9 And in_location.Y <= Me.Height - 3 Then
+    If in_location.X >= Me.Width - 3 - XBUTTON And in_location.X <= Me.Width - 3 And in_location.Y >= Me.Height - 3 - XBUTTON And in_location.Y <= Me.Height - 3 Then
       Return True
     Else
       Return False
