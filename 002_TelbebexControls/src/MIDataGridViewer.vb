@@ -1,6 +1,5 @@
 Imports Telbebex.Common.CommonModule
 Imports Telbebex.Common
-Imports Telbebex.Common.VisualBasicExtensions
 Imports System.ComponentModel.Design
 
 ''' <summary>Preview grid report</summary>
@@ -122,7 +121,6 @@ Partial Public Class MIDataGridViewer
     ''' </summary>
     Private Sub dgView_CellFormatting(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellFormattingEventArgs) Handles dgView.CellFormatting
         Dim dtr As DataRowView
-        Dim cellValue As String
         If e.RowIndex > -1 Then
             ' Assumes the grid is bound to a DataView or DataTable. Rows whose IsTotal column
             ' holds 1 are painted slate gray with white text.
@@ -139,8 +137,7 @@ Partial Public Class MIDataGridViewer
                 If IsDBNull(e.Value) OrElse e.Value Is Nothing Then
                     e.Value = String.Empty
                 Else
-                    cellValue = e.Value.ToString
-                    If cellValue = "0" Then
+                    If e.Value.ToString = "0" Then
                         e.Value = String.Empty
                     End If
                 End If
@@ -161,10 +158,8 @@ Partial Public Class MIDataGridViewer
 
     Private Sub ViewerToolbar_ButtonClick(ByVal sender As System.Object, ByVal e As System.Windows.Forms.ToolBarButtonClickEventArgs) Handles m_toolBar.ButtonClick
         Busy(True)
-        Dim i As Integer
-        i = m_toolBar.Buttons.IndexOf(e.Button)
         ' These indexes must match the order in which InitToolBar adds the buttons.
-        Select Case i
+        Select Case m_toolBar.Buttons.IndexOf(e.Button)
             Case 0 'Изход
                 RaiseEvent m_Close()
             Case 1 'Печат
@@ -226,7 +221,7 @@ Partial Public Class MIDataGridViewer
     Private Sub mnuItemPDF_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuItemPDF.Click
         RaiseEvent Export_Click("PDF")
     End Sub
-    Private Sub MenuItem2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuItemXML.Click
+    Private Sub mnuItemXML_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuItemXML.Click
         RaiseEvent Export_Click("XML")
     End Sub
     Private Sub mnuItemHTML_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuItemHTML.Click
@@ -242,11 +237,11 @@ Partial Public Class MIDataGridViewer
     Private visibleColumnsFrozen As New List(Of DataGridViewColumn)
 
     Private Sub InitializeHeaderContextMenu(ByRef dgColumn As DataGridViewColumn)
-        Dim strArray As Dictionary(Of String, String)
+        Dim itemTexts As Dictionary(Of String, String)
         Try
-            strArray = New Dictionary(Of String, String)
-            strArray.Add("Freeze", GetResourceString("strFreeze"))
-            For Each item As KeyValuePair(Of String, String) In strArray
+            itemTexts = New Dictionary(Of String, String)
+            itemTexts.Add("Freeze", GetResourceString("strFreeze"))
+            For Each item As KeyValuePair(Of String, String) In itemTexts
                 ' The dictionary key becomes the item Name, and mnuColumns_Click finds the item by
                 ' the name "Freeze".
                 AddMenuItem(dgColumn.HeaderCell.ContextMenuStrip, item.Key, Font, item.Value, AddressOf mnuColumns_Click, dgColumn, True, dgColumn.Frozen)

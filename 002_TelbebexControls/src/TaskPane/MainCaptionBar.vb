@@ -30,13 +30,7 @@ Public Class MainCaptionBar
     Me.Width = Me.Parent.Width
     m_hovering = False
 
-    Dim c1 As Color
-    Dim c2 As Color
-
-    c1 = Color.White
-    c2 = SystemColors.Control
-
-    m_captionBlend = New BlendFill(BlendStyle.Horizontal, c1, c2)
+    m_captionBlend = New BlendFill(BlendStyle.Horizontal, Color.White, SystemColors.Control)
 
     Me.Anchor = AnchorStyles.Top Or AnchorStyles.Left Or AnchorStyles.Right
 
@@ -172,11 +166,11 @@ Public Class MainCaptionBar
   End Sub
 
 
-  Private Function inXRegion(ByVal locX As Point) As Boolean
+  Private Function inXRegion(ByVal in_location As Point) As Boolean
 
     ' The hit box is a 9-pixel square, inclusive, 3 pixels in from the right and bottom edges. At
     ' width 200 that is x 188 to 197.
-    If locX.X >= Me.Width - 3 - 9 And locX.X <= Me.Width - 3 And locX.Y >= Me.Height - 3 - 9 And locX.Y <= Me.Height - 3 Then
+    If in_location.X >= Me.Width - 3 - XBUTTON And in_location.X <= Me.Width - 3 And in_location.Y >= Me.Height - 3 - XBUTTON And in_location.Y <= Me.Height - 3 Then
       Return True
     Else
       Return False
