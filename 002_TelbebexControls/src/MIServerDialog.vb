@@ -201,8 +201,7 @@ Public Class MIServerDialog
     Private Function ContainsDatabase(ByVal DatabaseName As String) As Boolean
         Dim result As Boolean = False
         For Each dbname As Object In lbDatabases.Items
-            Dim r As Integer = String.Compare(CStr(dbname), DatabaseName, True)
-            If r = 0 Then
+            If String.Compare(CStr(dbname), DatabaseName, True) = 0 Then
                 result = True
                 Exit For
             End If
