@@ -272,7 +272,7 @@ Public Class MIProgressBar
                     ' 60-pixel fill gets 60 \ 8 = 7 lines at x = 8, 16, … 56.
                     Dim GridSpaceInterval As Integer = CInt(Height * 0.67)
                     Dim iterator As Integer
-                    Dim Intervals As Integer = CInt(iWidth \ GridSpaceInterval)
+                    Dim Intervals As Integer = iWidth \ GridSpaceInterval
                     Dim LeftColor As Color = ControlPaint.LightLight(m_BarColor)
                     If m_FillStyle = FillStyles.Dashed Then
                         For iterator = 1 To Intervals
@@ -311,7 +311,7 @@ Public Class MIProgressBar
             MyBrush.Dispose()
             Dim GridSpaceInterval As Integer = CInt(Height * 0.67)
             Dim iterator As Integer
-            Dim Intervals As Integer = CInt(iWidth \ GridSpaceInterval)
+            Dim Intervals As Integer = iWidth \ GridSpaceInterval
             Dim LeftColor As Color = ControlPaint.LightLight(m_BarColor)
             If m_FillStyle = FillStyles.Dashed Then
                 For iterator = 1 To Intervals
