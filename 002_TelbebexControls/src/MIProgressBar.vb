@@ -343,51 +343,51 @@ Public Class MIProgressBar
         ' "Loading 40 %"; with no status bar the caption starts with a space.
         Dim capt As String = status & " " & m_Value.ToString & " %"
         Dim rect As RectangleF
-        Dim gr As Rectangle
+        Dim area As Rectangle
         Dim fmt As New StringFormat
-        Dim bmp As New Bitmap(Width, Height, g)
-        Dim bmp2 As New Bitmap(Width, Height, g)
-        Dim gr1 As Graphics = Graphics.FromImage(bmp)
-        Dim gr2 As Graphics = Graphics.FromImage(bmp2)
+        Dim filledBitmap As New Bitmap(Width, Height, g)
+        Dim normalBitmap As New Bitmap(Width, Height, g)
+        Dim filledGraphics As Graphics = Graphics.FromImage(filledBitmap)
+        Dim normalGraphics As Graphics = Graphics.FromImage(normalBitmap)
         'Задаване на стойности за формата и размерите на текста
         fmt.Alignment = StringAlignment.Near
         fmt.FormatFlags = StringFormatFlags.MeasureTrailingSpaces
         'Задаване на размери и положение на caption-а
-        gr.Height = Height
-        gr.Width = Width
-        gr.Y = CInt(((Height - GraphicsHelper.MeasureString(capt, Me.Font, Width, fmt).Height) / 2))
+        area.Height = Height
+        area.Width = Width
+        area.Y = CInt(((Height - GraphicsHelper.MeasureString(capt, Me.Font, Width, fmt).Height) / 2))
         ' Centers the caption. For example, Width 150 and a measured text width of 50 give X = 50.
-        gr.X = CInt(((Width - GraphicsHelper.MeasureString(capt, Me.Font, Width, fmt).Width) / 2))
-        rect.Height = gr.Height
-        rect.Width = gr.Width
-        rect.Y = gr.Y
-        rect.X = gr.X
-        gr2.TextRenderingHint = System.Drawing.Text.TextRenderingHint.AntiAliasGridFit
-        gr1.TextRenderingHint = System.Drawing.Text.TextRenderingHint.AntiAliasGridFit
+        area.X = CInt(((Width - GraphicsHelper.MeasureString(capt, Me.Font, Width, fmt).Width) / 2))
+        rect.Height = area.Height
+        rect.Width = area.Width
+        rect.Y = area.Y
+        rect.X = area.X
+        normalGraphics.TextRenderingHint = System.Drawing.Text.TextRenderingHint.AntiAliasGridFit
+        filledGraphics.TextRenderingHint = System.Drawing.Text.TextRenderingHint.AntiAliasGridFit
         If SkinManager.ApplySkin Then
-            gr2.DrawString(capt, Font, New SolidBrush(SkinManager.ProgressBarNormalTextColor), rect, fmt)
-            gr1.DrawString(capt, Font, New SolidBrush(SkinManager.ProgressBarFilledTextColor), rect, fmt)
+            normalGraphics.DrawString(capt, Font, New SolidBrush(SkinManager.ProgressBarNormalTextColor), rect, fmt)
+            filledGraphics.DrawString(capt, Font, New SolidBrush(SkinManager.ProgressBarFilledTextColor), rect, fmt)
         Else
-            gr2.DrawString(capt, Font, New SolidBrush(System.Drawing.Color.Black), rect, fmt)
-            gr1.DrawString(capt, Font, New SolidBrush(System.Drawing.Color.White), rect, fmt)
+            normalGraphics.DrawString(capt, Font, New SolidBrush(System.Drawing.Color.Black), rect, fmt)
+            filledGraphics.DrawString(capt, Font, New SolidBrush(System.Drawing.Color.White), rect, fmt)
         End If
         'Caption for filled bar
-        gr.X = fillWidth
+        area.X = fillWidth
         ' The unfilled part, from the fill edge to the right, shows the copy in the normal text
         ' color.
-        g.Clip = New Region(gr)
-        g.DrawImageUnscaled(bmp2, 0, 0)
+        g.Clip = New Region(area)
+        g.DrawImageUnscaled(normalBitmap, 0, 0)
         'Caption for normal bar
-        gr.X = 0
-        gr.Width = fillWidth
+        area.X = 0
+        area.Width = fillWidth
         ' The filled part, from 0 to the fill edge, shows the copy in the filled text color.
-        g.Clip = New Region(gr)
-        g.DrawImageUnscaled(bmp, 0, 0)
+        g.Clip = New Region(area)
+        g.DrawImageUnscaled(filledBitmap, 0, 0)
         'Cleanup
-        bmp.Dispose()
-        bmp2.Dispose()
-        gr1.Dispose()
-        gr2.Dispose()
+        filledBitmap.Dispose()
+        normalBitmap.Dispose()
+        filledGraphics.Dispose()
+        normalGraphics.Dispose()
     End Sub
 #End Region
 End Class
