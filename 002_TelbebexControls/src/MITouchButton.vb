@@ -257,12 +257,12 @@ Partial Public Class MITouchButton
         r = New Rectangle(Me.Margin.Left, Me.Margin.Top, Me.Width - Me.Margin.Horizontal, Me.Height)
 
         r.Height = MeasureString(field.Text, field.Font).Height
-        Dim rTop As Rectangle = r
+        Dim rCenter As Rectangle = r
         Dim rBottom As Rectangle = r
-        ' rBottom sits above the bottom margin, and rTop is centred vertically. The rectangle sets
+        ' rBottom sits above the bottom margin, and rCenter is centred vertically. The rectangle sets
         ' the vertical position and Alignment sets the horizontal one.
         rBottom.Y = Me.Height - Me.Margin.Bottom - rBottom.Height
-        rTop.Y = (Me.Height - rTop.Height) / 2
+        rCenter.Y = (Me.Height - rCenter.Height) / 2
         With field
             Select Case .Gravity
                 Case TGravity.HCenter_VTop
@@ -270,7 +270,7 @@ Partial Public Class MITouchButton
                     .Rectangle = r
                 Case TGravity.HCenter_VCenter
                     .StringFormat.Alignment = StringAlignment.Center
-                    .Rectangle = rTop
+                    .Rectangle = rCenter
                 Case TGravity.HCenter_VBottom
                     .StringFormat.Alignment = StringAlignment.Center
                     .Rectangle = rBottom
@@ -279,7 +279,7 @@ Partial Public Class MITouchButton
                     .Rectangle = r
                 Case TGravity.HCenter_VCenter_GUTTER
                     .StringFormat.Alignment = StringAlignment.Center
-                    .Rectangle = rTop
+                    .Rectangle = rCenter
                 Case TGravity.HCenter_VBottom_GUTTER
                     .StringFormat.Alignment = StringAlignment.Center
                     .Rectangle = rBottom
@@ -288,7 +288,7 @@ Partial Public Class MITouchButton
                     .Rectangle = r
                 Case TGravity.HReduced_VCenter
                     .StringFormat.Alignment = StringAlignment.Center
-                    .Rectangle = rTop
+                    .Rectangle = rCenter
                 Case TGravity.HReduced_VBottom
                     .StringFormat.Alignment = StringAlignment.Far
                     .Rectangle = rBottom
