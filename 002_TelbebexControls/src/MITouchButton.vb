@@ -141,7 +141,7 @@ Partial Public Class MITouchButton
             ' Accept-button state is looked up only when the direct parent is an MIForm. Inside
             ' any other container it is False.
             If TypeOf Me.Parent Is MIForm Then
-                Dim currentForm As Form = CType(CType(Me.Parent, MIForm).FindForm, Form)
+                Dim currentForm As Form = CType(Me.Parent, MIForm).FindForm
                 IsAcceptButon = (currentForm.AcceptButton Is Me)
             Else
                 IsAcceptButon = False
