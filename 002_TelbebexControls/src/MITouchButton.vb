@@ -193,7 +193,7 @@ Partial Public Class MITouchButton
                 sf.Alignment = GetAlignment()
 
                 sf.LineAlignment = StringAlignment.Near
-                Sf.Trimming = m_Trimming
+                sf.Trimming = m_Trimming
                 sf.FormatFlags = StringFormatFlags.LineLimit
                 Using sf
                     Dim sizeTextRect As SizeF = MeasureString(m_Text, Me.Font, Me.Size, sf, m_Text.Length, 0)
