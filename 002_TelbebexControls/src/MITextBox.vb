@@ -46,7 +46,7 @@ Public Class MITextBox : Inherits TextBox
     Private m_BrowseButton As Boolean
     Private bFlag As Boolean
     Private WithEvents btnBrowse As MIButton
-    Private MySkin As New SkinManager(CObj(Me))
+    Private MySkin As New SkinManager(Me)
     Private m_IsOperational As Boolean = False
     Private Class NativeMethods
 
