@@ -44,7 +44,7 @@ Public Class MITextBox : Inherits TextBox
     Private m_NumbersOnly As Boolean = False
     Private m_EnableEmpty As Boolean = False
     Private m_BrowseButton As Boolean
-    Private bFlag As Boolean
+    Private inBrowseClick As Boolean
     Private WithEvents btnBrowse As MIButton
     Private MySkin As New SkinManager(Me)
     Private m_IsOperational As Boolean = False
@@ -202,20 +202,20 @@ Public Class MITextBox : Inherits TextBox
         End If
     End Sub
     Private Sub btnBrowse_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnBrowse.Click
-        ' bFlag marks a button click in progress, so the button's GotFocus hands focus back to the
-        ' box.
-        bFlag = True
+        ' inBrowseClick marks a button click in progress, so the button's GotFocus hands focus
+        ' back to the box.
+        inBrowseClick = True
         Me.Focus()
         ' The box gets F4 as if typed there: its KeyDown handlers run (SendKeys would deliver
         ' F4 as the letter S under Mono).
         Me.OnKeyDown(New KeyEventArgs(Keys.F4))
-        bFlag = False
+        inBrowseClick = False
     End Sub
 
     Private Sub btnBrowse_GotFocus(ByVal sender As Object, ByVal e As EventArgs) Handles btnBrowse.GotFocus
-        If bFlag = True Then
+        If inBrowseClick = True Then
             Me.Focus()
-            bFlag = False
+            inBrowseClick = False
         End If
     End Sub
 
