@@ -13,25 +13,25 @@ Public Class MICaptionLabel
     End Sub
 
     Protected Overrides Sub OnPaint(ByVal e As System.Windows.Forms.PaintEventArgs)
-        Dim gr As System.Drawing.Brush
-        Dim tr As System.Drawing.Brush
+        Dim behindBrush As System.Drawing.Brush
+        Dim frontBrush As System.Drawing.Brush
 
         If SkinManager.ApplySkin Then
-            gr = New SolidBrush(SkinManager.CaptionLabelBehindColor)
-            tr = New SolidBrush(SkinManager.CaptionLabelFrontColor)
+            behindBrush = New SolidBrush(SkinManager.CaptionLabelBehindColor)
+            frontBrush = New SolidBrush(SkinManager.CaptionLabelFrontColor)
         Else
-            gr = New SolidBrush(Color.Thistle)
-            tr = New SolidBrush(Color.DimGray)
+            behindBrush = New SolidBrush(Color.Thistle)
+            frontBrush = New SolidBrush(Color.DimGray)
         End If
 
         Dim style As System.Drawing.StringFormat = StringFormat.GenericDefault
         style.Alignment = System.Drawing.StringAlignment.Near
         ' The shadow pass goes first, offset 2 px right and down, so the front pass at 0,0 covers
         ' it.
-        e.Graphics.DrawString(Me.Text, Me.Font, gr, 2, 2, style)
-        e.Graphics.DrawString(Me.Text, Me.Font, tr, 0, 0, style)
+        e.Graphics.DrawString(Me.Text, Me.Font, behindBrush, 2, 2, style)
+        e.Graphics.DrawString(Me.Text, Me.Font, frontBrush, 0, 0, style)
         ' Both brushes are created on every paint, so they are released here each time.
-        gr.Dispose()
-        tr.Dispose()
+        behindBrush.Dispose()
+        frontBrush.Dispose()
     End Sub
 End Class
