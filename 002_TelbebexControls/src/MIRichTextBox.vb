@@ -142,10 +142,10 @@ Public Class MIRichTextBox
 
 
     Public Function ConvertToHtml() As String
-        Dim TmpStr As StringBuilder = New StringBuilder()
+        Dim html As StringBuilder = New StringBuilder()
         Dim index As Integer = 0
 
-        TmpStr.AppendLine("<html><body><div>")
+        html.AppendLine("<html><body><div>")
 
         Call SelectAll()
         ' The first character supplies the formatting for the opening span.
@@ -155,11 +155,11 @@ Public Class MIRichTextBox
         Dim lastColor As Color = SelectionColor
 
         ' ColorTranslator.ToHtml gives a colour name or a #RRGGBB value.
-        TmpStr.Append("<span style=""color:" + ColorTranslator.ToHtml(lastColor) + "; font-family: " + lastFont.FontFamily.Name + "; font-size: " + CStr(lastFont.SizeInPoints) + "pt;"">")
+        html.Append("<span style=""color:" + ColorTranslator.ToHtml(lastColor) + "; font-family: " + lastFont.FontFamily.Name + "; font-size: " + CStr(lastFont.SizeInPoints) + "pt;"">")
 
-        If lastFont.Bold = True Then TmpStr.Append("<b>")
-        If lastFont.Italic = True Then TmpStr.Append("<em>")
-        If lastFont.Underline = True Then TmpStr.Append("<u>")
+        If lastFont.Bold = True Then html.Append("<b>")
+        If lastFont.Italic = True Then html.Append("<em>")
+        If lastFont.Underline = True Then html.Append("<u>")
 
         Do While index < Me.TextLength
 
@@ -173,40 +173,40 @@ Public Class MIRichTextBox
 
                 If currentFont.Equals(lastFont) = False OrElse currentColor.Equals(lastColor) = False Then
 
-                    If lastFont.Underline = True Then TmpStr.Append("</u>")
-                    If lastFont.Italic = True Then TmpStr.Append("</em>")
-                    If lastFont.Bold = True Then TmpStr.Append("</b>")
+                    If lastFont.Underline = True Then html.Append("</u>")
+                    If lastFont.Italic = True Then html.Append("</em>")
+                    If lastFont.Bold = True Then html.Append("</b>")
 
-                    TmpStr.Append("</span>")
+                    html.Append("</span>")
 
-                    TmpStr.Append("<span style=""color:" + ColorTranslator.ToHtml(currentColor) + "; font-family: " + currentFont.FontFamily.Name + "; font-size: " + CStr(currentFont.SizeInPoints) + "pt;"">")
+                    html.Append("<span style=""color:" + ColorTranslator.ToHtml(currentColor) + "; font-family: " + currentFont.FontFamily.Name + "; font-size: " + CStr(currentFont.SizeInPoints) + "pt;"">")
 
-                    If currentFont.Bold = True Then TmpStr.Append("<b>")
-                    If currentFont.Italic = True Then TmpStr.Append("<em>")
-                    If currentFont.Underline = True Then TmpStr.Append("<u>")
+                    If currentFont.Bold = True Then html.Append("<b>")
+                    If currentFont.Italic = True Then html.Append("<em>")
+                    If currentFont.Underline = True Then html.Append("<u>")
 
                     lastFont = currentFont
                     lastColor = currentColor
 
                 End If
 
-                TmpStr.Append(Net.WebUtility.HtmlEncode(Text(index)))
+                html.Append(Net.WebUtility.HtmlEncode(Text(index)))
 
             Else
-                TmpStr.AppendLine("<br />")
+                html.AppendLine("<br />")
             End If
 
             index = index + 1
 
         Loop
 
-        TmpStr.Append(SetFontDecoration(lastFont, True) + "</span>") ' end last span
-        TmpStr.AppendLine("</div></body></html>")
+        html.Append(SetFontDecoration(lastFont, True) + "</span>") ' end last span
+        html.AppendLine("</div></body></html>")
 
         ' Leaves the caret at the start with nothing selected.
         Call Me.Select(0, 0)
 
-        Return TmpStr.ToString()
+        Return html.ToString()
 
     End Function
 
