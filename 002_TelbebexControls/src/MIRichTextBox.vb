@@ -76,25 +76,25 @@ Public Class MIRichTextBox
     ''' as a side effect.
     ''' </summary>
     Public Function GetHtml() As String
-        Dim line As Integer = 0
+        Dim lineStart As Integer = 0
         Dim currentFont As Font
         Dim currentColor As Color
         Dim s As String = Text
         Dim strHtml As String = "<html><head></head><body>"
         currentFont = Me.SelectionFont
-        ' line counts characters of earlier lines with their breaks, so it is both the index into s
-        ' and the selection start of the line's first character.
-        For Each _line As String In Lines
+        ' lineStart counts characters of earlier lines with their breaks, so it is both the index
+        ' into s and the selection start of the line's first character.
+        For Each lineText As String In Lines
             strHtml += "<div>"
             ' An empty line still gets a span and a <br> so its div keeps a height.
-            If _line.Length = 0 Then
-                Me.SelectionStart = line
+            If lineText.Length = 0 Then
+                Me.SelectionStart = lineStart
                 Me.SelectionLength = 1
                 currentFont = Me.SelectionFont
                 currentColor = Me.SelectionColor
                 strHtml += SetFont(currentFont, currentColor) + SetFontDecoration(currentFont, False) + "<br>"
             End If
-            For i As Integer = line To line + _line.Length - 1
+            For i As Integer = lineStart To lineStart + lineText.Length - 1
                 Me.SelectionStart = i
                 SelectionLength = 1
                 If i = 0 Then
@@ -109,14 +109,14 @@ Public Class MIRichTextBox
                     If (Not s(i) = " ") Then
                         ' At the start of a line no span is open yet, so there is nothing to
                         ' close.
-                        If (Not (i = line)) Then
+                        If (Not (i = lineStart)) Then
                             strHtml += SetFontDecoration(currentFont, True) + "</span>"
                         End If
                         currentFont = Me.SelectionFont
                         currentColor = Me.SelectionColor
                         strHtml += vbCrLf + SetFont(currentFont, currentColor) + SetFontDecoration(currentFont, False) + Net.WebUtility.HtmlEncode(s(i))
                     Else
-                        If (i = line) AndAlso (i > 0) Then
+                        If (i = lineStart) AndAlso (i > 0) Then
                             currentFont = Me.SelectionFont
                             currentColor = Me.SelectionColor
                             strHtml += vbCrLf + SetFont(currentFont, currentColor) + SetFontDecoration(currentFont, False)
@@ -124,7 +124,7 @@ Public Class MIRichTextBox
                         strHtml += Net.WebUtility.HtmlEncode(s(i))
                     End If
                 Else
-                    If (i = line) AndAlso (i > 0) Then
+                    If (i = lineStart) AndAlso (i > 0) Then
                         currentFont = Me.SelectionFont
                         currentColor = Me.SelectionColor
                         strHtml += vbCrLf + SetFont(currentFont, currentColor) + SetFontDecoration(currentFont, False)
@@ -134,8 +134,8 @@ Public Class MIRichTextBox
             Next
             ' Closes the span and tags left open by the last run of the line.
             strHtml += SetFontDecoration(currentFont, True) + "</span></div>"
-            line += _line.Length + 1
-        Next _line
+            lineStart += lineText.Length + 1
+        Next lineText
         strHtml += "</body></html>"
         Return strHtml
     End Function
