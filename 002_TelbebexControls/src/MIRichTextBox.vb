@@ -76,25 +76,25 @@ Public Class MIRichTextBox
     ''' as a side effect.
     ''' </summary>
     Public Function GetHtml() As String
-        Dim line As Integer = 0
+        Dim lineStart As Integer = 0
         Dim currentFont As Font
         Dim currentColor As Color
         Dim s As String = Text
         Dim strHtml As String = "<html><head></head><body>"
         currentFont = Me.SelectionFont
-        ' line counts characters of earlier lines with their breaks, so it is both the index into s
-        ' and the selection start of the line's first character.
-        For Each _line As String In Lines
+        ' lineStart counts characters of earlier lines with their breaks, so it is both the index
+        ' into s and the selection start of the line's first character.
+        For Each lineText As String In Lines
             strHtml += "<div>"
             ' An empty line still gets a span and a <br> so its div keeps a height.
-            If _line.Length = 0 Then
-                Me.SelectionStart = line
+            If lineText.Length = 0 Then
+                Me.SelectionStart = lineStart
                 Me.SelectionLength = 1
                 currentFont = Me.SelectionFont
                 currentColor = Me.SelectionColor
                 strHtml += SetFont(currentFont, currentColor) + SetFontDecoration(currentFont, False) + "<br>"
             End If
-            For i As Integer = line To line + _line.Length - 1
+            For i As Integer = lineStart To lineStart + lineText.Length - 1
                 Me.SelectionStart = i
                 SelectionLength = 1
                 If i = 0 Then
@@ -109,14 +109,14 @@ Public Class MIRichTextBox
                     If (Not s(i) = " ") Then
                         ' At the start of a line no span is open yet, so there is nothing to
                         ' close.
-                        If (Not (i = line)) Then
+                        If (Not (i = lineStart)) Then
                             strHtml += SetFontDecoration(currentFont, True) + "</span>"
                         End If
                         currentFont = Me.SelectionFont
                         currentColor = Me.SelectionColor
                         strHtml += vbCrLf + SetFont(currentFont, currentColor) + SetFontDecoration(currentFont, False) + Net.WebUtility.HtmlEncode(s(i))
                     Else
-                        If (i = line) AndAlso (i > 0) Then
+                        If (i = lineStart) AndAlso (i > 0) Then
                             currentFont = Me.SelectionFont
                             currentColor = Me.SelectionColor
                             strHtml += vbCrLf + SetFont(currentFont, currentColor) + SetFontDecoration(currentFont, False)
@@ -124,7 +124,7 @@ Public Class MIRichTextBox
                         strHtml += Net.WebUtility.HtmlEncode(s(i))
                     End If
                 Else
-                    If (i = line) AndAlso (i > 0) Then
+                    If (i = lineStart) AndAlso (i > 0) Then
                         currentFont = Me.SelectionFont
                         currentColor = Me.SelectionColor
                         strHtml += vbCrLf + SetFont(currentFont, currentColor) + SetFontDecoration(currentFont, False)
@@ -134,18 +134,18 @@ Public Class MIRichTextBox
             Next
             ' Closes the span and tags left open by the last run of the line.
             strHtml += SetFontDecoration(currentFont, True) + "</span></div>"
-            line += _line.Length + 1
-        Next _line
+            lineStart += lineText.Length + 1
+        Next lineText
         strHtml += "</body></html>"
         Return strHtml
     End Function
 
 
     Public Function ConvertToHtml() As String
-        Dim TmpStr As StringBuilder = New StringBuilder()
+        Dim html As StringBuilder = New StringBuilder()
         Dim index As Integer = 0
 
-        TmpStr.AppendLine("<html><body><div>")
+        html.AppendLine("<html><body><div>")
 
         Call SelectAll()
         ' The first character supplies the formatting for the opening span.
@@ -155,11 +155,11 @@ Public Class MIRichTextBox
         Dim lastColor As Color = SelectionColor
 
         ' ColorTranslator.ToHtml gives a colour name or a #RRGGBB value.
-        TmpStr.Append("<span style=""color:" + ColorTranslator.ToHtml(lastColor) + "; font-family: " + lastFont.FontFamily.Name + "; font-size: " + CStr(lastFont.SizeInPoints) + "pt;"">")
+        html.Append("<span style=""color:" + ColorTranslator.ToHtml(lastColor) + "; font-family: " + lastFont.FontFamily.Name + "; font-size: " + CStr(lastFont.SizeInPoints) + "pt;"">")
 
-        If lastFont.Bold = True Then TmpStr.Append("<b>")
-        If lastFont.Italic = True Then TmpStr.Append("<em>")
-        If lastFont.Underline = True Then TmpStr.Append("<u>")
+        If lastFont.Bold = True Then html.Append("<b>")
+        If lastFont.Italic = True Then html.Append("<em>")
+        If lastFont.Underline = True Then html.Append("<u>")
 
         Do While index < Me.TextLength
 
@@ -173,40 +173,40 @@ Public Class MIRichTextBox
 
                 If currentFont.Equals(lastFont) = False OrElse currentColor.Equals(lastColor) = False Then
 
-                    If lastFont.Underline = True Then TmpStr.Append("</u>")
-                    If lastFont.Italic = True Then TmpStr.Append("</em>")
-                    If lastFont.Bold = True Then TmpStr.Append("</b>")
+                    If lastFont.Underline = True Then html.Append("</u>")
+                    If lastFont.Italic = True Then html.Append("</em>")
+                    If lastFont.Bold = True Then html.Append("</b>")
 
-                    TmpStr.Append("</span>")
+                    html.Append("</span>")
 
-                    TmpStr.Append("<span style=""color:" + ColorTranslator.ToHtml(currentColor) + "; font-family: " + currentFont.FontFamily.Name + "; font-size: " + CStr(currentFont.SizeInPoints) + "pt;"">")
+                    html.Append("<span style=""color:" + ColorTranslator.ToHtml(currentColor) + "; font-family: " + currentFont.FontFamily.Name + "; font-size: " + CStr(currentFont.SizeInPoints) + "pt;"">")
 
-                    If currentFont.Bold = True Then TmpStr.Append("<b>")
-                    If currentFont.Italic = True Then TmpStr.Append("<em>")
-                    If currentFont.Underline = True Then TmpStr.Append("<u>")
+                    If currentFont.Bold = True Then html.Append("<b>")
+                    If currentFont.Italic = True Then html.Append("<em>")
+                    If currentFont.Underline = True Then html.Append("<u>")
 
                     lastFont = currentFont
                     lastColor = currentColor
 
                 End If
 
-                TmpStr.Append(Net.WebUtility.HtmlEncode(Text(index)))
+                html.Append(Net.WebUtility.HtmlEncode(Text(index)))
 
             Else
-                TmpStr.AppendLine("<br />")
+                html.AppendLine("<br />")
             End If
 
             index = index + 1
 
         Loop
 
-        TmpStr.Append(SetFontDecoration(lastFont, True) + "</span>") ' end last span
-        TmpStr.AppendLine("</div></body></html>")
+        html.Append(SetFontDecoration(lastFont, True) + "</span>") ' end last span
+        html.AppendLine("</div></body></html>")
 
         ' Leaves the caret at the start with nothing selected.
         Call Me.Select(0, 0)
 
-        Return TmpStr.ToString()
+        Return html.ToString()
 
     End Function
 

@@ -141,7 +141,7 @@ Partial Public Class MITouchButton
             ' Accept-button state is looked up only when the direct parent is an MIForm. Inside
             ' any other container it is False.
             If TypeOf Me.Parent Is MIForm Then
-                Dim currentForm As Form = CType(CType(Me.Parent, MIForm).FindForm, Form)
+                Dim currentForm As Form = CType(Me.Parent, MIForm).FindForm
                 IsAcceptButon = (currentForm.AcceptButton Is Me)
             Else
                 IsAcceptButon = False
@@ -193,7 +193,7 @@ Partial Public Class MITouchButton
                 sf.Alignment = GetAlignment()
 
                 sf.LineAlignment = StringAlignment.Near
-                Sf.Trimming = m_Trimming
+                sf.Trimming = m_Trimming
                 sf.FormatFlags = StringFormatFlags.LineLimit
                 Using sf
                     Dim sizeTextRect As SizeF = MeasureString(m_Text, Me.Font, Me.Size, sf, m_Text.Length, 0)
@@ -257,12 +257,12 @@ Partial Public Class MITouchButton
         r = New Rectangle(Me.Margin.Left, Me.Margin.Top, Me.Width - Me.Margin.Horizontal, Me.Height)
 
         r.Height = MeasureString(field.Text, field.Font).Height
-        Dim rTop As Rectangle = r
+        Dim rCenter As Rectangle = r
         Dim rBottom As Rectangle = r
-        ' rBottom sits above the bottom margin, and rTop is centred vertically. The rectangle sets
+        ' rBottom sits above the bottom margin, and rCenter is centred vertically. The rectangle sets
         ' the vertical position and Alignment sets the horizontal one.
         rBottom.Y = Me.Height - Me.Margin.Bottom - rBottom.Height
-        rTop.Y = (Me.Height - rTop.Height) / 2
+        rCenter.Y = (Me.Height - rCenter.Height) / 2
         With field
             Select Case .Gravity
                 Case TGravity.HCenter_VTop
@@ -270,7 +270,7 @@ Partial Public Class MITouchButton
                     .Rectangle = r
                 Case TGravity.HCenter_VCenter
                     .StringFormat.Alignment = StringAlignment.Center
-                    .Rectangle = rTop
+                    .Rectangle = rCenter
                 Case TGravity.HCenter_VBottom
                     .StringFormat.Alignment = StringAlignment.Center
                     .Rectangle = rBottom
@@ -279,7 +279,7 @@ Partial Public Class MITouchButton
                     .Rectangle = r
                 Case TGravity.HCenter_VCenter_GUTTER
                     .StringFormat.Alignment = StringAlignment.Center
-                    .Rectangle = rTop
+                    .Rectangle = rCenter
                 Case TGravity.HCenter_VBottom_GUTTER
                     .StringFormat.Alignment = StringAlignment.Center
                     .Rectangle = rBottom
@@ -288,7 +288,7 @@ Partial Public Class MITouchButton
                     .Rectangle = r
                 Case TGravity.HReduced_VCenter
                     .StringFormat.Alignment = StringAlignment.Center
-                    .Rectangle = rTop
+                    .Rectangle = rCenter
                 Case TGravity.HReduced_VBottom
                     .StringFormat.Alignment = StringAlignment.Far
                     .Rectangle = rBottom
