@@ -114,11 +114,11 @@ Partial Public Class MICrystalViewer
             ' The viewer's private "pageView" field is read by reflection. Any exception here or
             ' in Export drops to the viewer's own ExportReport in the Catch, including Export
             ' failing to find GetString or the assembly.
-            Dim pv As PageView = CType(CType(report, Object).GetType().GetField("pageView", System.Reflection.BindingFlags.NonPublic Or System.Reflection.BindingFlags.Instance).GetValue(CType(report, Object)), PageView)
+            Dim pv As PageView = CType(report.GetType().GetField("pageView", System.Reflection.BindingFlags.NonPublic Or System.Reflection.BindingFlags.Instance).GetValue(report), PageView)
 
             Dim activeDocument As ReportDocumentBase = pv.GetActiveDocument()
-            Dim tabCtl As TabControl = CType(CType(pv, Object).GetType().GetField("tabControl", System.Reflection.BindingFlags.NonPublic Or System.Reflection.BindingFlags.Instance).GetValue(CType(pv, Object)), TabControl)
-            Dim crViewer As CrystalReportViewer = CType(CType(pv, Object).GetType().GetField("crViewer", System.Reflection.BindingFlags.NonPublic Or System.Reflection.BindingFlags.Instance).GetValue(CType(pv, Object)), CrystalReportViewer)
+            Dim tabCtl As TabControl = CType(pv.GetType().GetField("tabControl", System.Reflection.BindingFlags.NonPublic Or System.Reflection.BindingFlags.Instance).GetValue(pv), TabControl)
+            Dim crViewer As CrystalReportViewer = CType(pv.GetType().GetField("crViewer", System.Reflection.BindingFlags.NonPublic Or System.Reflection.BindingFlags.Instance).GetValue(pv), CrystalReportViewer)
 
             If (Not activeDocument Is Nothing) Then
                 Me.Cursor = Cursors.WaitCursor
@@ -192,8 +192,8 @@ Partial Public Class MICrystalViewer
         Dim mainDocument As MainReportDocument = baseDocument.GetMainDocument
 
         If Not mainDocument Is Nothing Then
-            CType(fSaveDialog, SaveFileDialog).FileName = mainDocument.ReportInfo.ReportTitle
-            CType(fSaveDialog, SaveFileDialog).Title = CStr(method.Invoke(Nothing, New Object() {locManager.ProductLocale, "ID_EXPORT"}))
+            fSaveDialog.FileName = mainDocument.ReportInfo.ReportTitle
+            fSaveDialog.Title = CStr(method.Invoke(Nothing, New Object() {locManager.ProductLocale, "ID_EXPORT"}))
             Dim filterSeparator As String = "|"
 
             Dim filter As String = String.Empty
@@ -254,17 +254,17 @@ Partial Public Class MICrystalViewer
                 fEntryCount = fEntryCount + 1
             End If
 
-            CType(fSaveDialog, SaveFileDialog).Filter = filter
+            fSaveDialog.Filter = filter
 
             Dim saveResult As System.Windows.Forms.DialogResult
             ' If the initial file name (the report title) makes ShowDialog throw
             ' InvalidOperationException, the dialog is shown once more with an empty name. A
             ' second failure propagates.
             Try
-                saveResult = CType(fSaveDialog, SaveFileDialog).ShowDialog
+                saveResult = fSaveDialog.ShowDialog
             Catch x As System.InvalidOperationException
-                CType(fSaveDialog, SaveFileDialog).FileName = ""
-                saveResult = CType(fSaveDialog, SaveFileDialog).ShowDialog
+                fSaveDialog.FileName = ""
+                saveResult = fSaveDialog.ShowDialog
             End Try
 
             If saveResult = Windows.Forms.DialogResult.OK Then
@@ -274,7 +274,7 @@ Partial Public Class MICrystalViewer
                 exportOpts.ExportFormatType = ExportFormatType.CrystalReport
 
 
-                Dim index As Integer = CType(fSaveDialog, SaveFileDialog).FilterIndex - 1
+                Dim index As Integer = fSaveDialog.FilterIndex - 1
                 Dim fEntry As String = String.Empty
                 ' Guards against a FilterIndex beyond the filled entries; fEntry then stays empty
                 ' and nothing is exported.
@@ -331,7 +331,7 @@ Partial Public Class MICrystalViewer
                 If baseDocument.GetRequestContext(reqContext) Then
                     ' Do not use FileDialog.FileName() here because you might need to
                     ' append the extension
-                    Dim fileName As String = CType(fSaveDialog, SaveFileDialog).FileName
+                    Dim fileName As String = fSaveDialog.FileName
                     ' The extension is appended when the chosen name doesn't end in exactly this
                     ' one, e.g. "Sales" with PDF becomes "Sales.pdf".
                     If Path.GetExtension(fileName) <> fileExt Then
