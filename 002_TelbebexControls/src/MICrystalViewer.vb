@@ -174,11 +174,11 @@ Partial Public Class MICrystalViewer
         Dim locManager As LocaleManager = CType(baseDocument.GetType().GetProperty("LocaleManager", System.Reflection.BindingFlags.NonPublic Or System.Reflection.BindingFlags.Instance).GetValue(baseDocument, New Object() {}), LocaleManager)
 
         ' display file dialog
-        Dim fDialog As FileIOPermission = New FileIOPermission(PermissionState.Unrestricted)
+        Dim filePermission As FileIOPermission = New FileIOPermission(PermissionState.Unrestricted)
         Dim fSaveDialog As SaveFileDialog
         ' Asserts unrestricted file access so callers further up the stack need no file permission
         ' for the dialog and the export.
-        fDialog.Assert()
+        filePermission.Assert()
         fSaveDialog = New SaveFileDialog
         ' Parallel to the filter. The dialog's 1-based FilterIndex minus one selects an entry
         ' here, so the filter parts and these names must be added in the same order. Choosing the
