@@ -160,7 +160,7 @@ Public Class MICheckedComboBox
             Dim deskrop As Rectangle = My.Computer.Screen.WorkingArea
             ' Clamped to 1..MaxDropDownItems. For example, with 12 items, a limit of 5 and a
             ' control height of 21, the form is (21 + 1) * 5 = 110 pixels tall.
-            Dim maxItems As Integer = CInt(dropDownForm.List.Items.Count)
+            Dim maxItems As Integer = dropDownForm.List.Items.Count
             If (maxItems > Me.MaxDropDownItems) Then
                 maxItems = Me.MaxDropDownItems
             ElseIf maxItems = 0 Then
@@ -188,8 +188,7 @@ Public Class MICheckedComboBox
         If (index < 0) OrElse (index >= dropDownForm.List.Items.Count) Then
             Throw New IndexOutOfRangeException
         End If
-        Dim isChecked As Boolean = Me.dropDownForm.List.GetItemChecked(index)
-        Return isChecked
+        Return Me.dropDownForm.List.GetItemChecked(index)
     End Function
 
     ''' <summary>
