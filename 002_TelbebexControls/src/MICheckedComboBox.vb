@@ -211,12 +211,11 @@ Public Class MICheckedComboBox
     ''' item's own entry when unchecked.
     ''' </summary>
     Public Sub UpdateItemsStringValue(ByVal valueIndex As Integer, ByVal isChecked As Boolean)
-        Dim flag As Boolean = True
         Me.Text = dropDownForm.GetCheckedItemsStringValue()
         Dim itemStrValue As String = dropDownForm.List.GetItemText(dropDownForm.List.Items(valueIndex))
         Select Case isChecked
             ' Matches when isChecked is True.
-            Case flag
+            Case True
                 Me.Text = (itemStrValue & Me.ValueSeparator) & Me.Text
             Case Else
                 Dim entries As New List(Of String)(Me.Text.Split(New String() {Me.ValueSeparator}, StringSplitOptions.None))
