@@ -27,7 +27,7 @@ Public Class MIComboBox
         Select Case m.Msg
 
             Case WM_PAINT
-                If CInt(Me.DropDownStyle) = ComboBoxStyle.Simple OrElse Not SkinManager.ApplySkin Then Exit Select
+                If Me.DropDownStyle = ComboBoxStyle.Simple OrElse Not SkinManager.ApplySkin Then Exit Select
                 Using g As Graphics = Me.CreateGraphics()
                     mySkinManager.DrawControl(SkinManager.Style.ComboBox, g) : End Using
 
