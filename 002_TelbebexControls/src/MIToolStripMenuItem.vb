@@ -251,8 +251,7 @@ Public Class MIToolStripMenuItem
         Dim shortcutString As String = ""
         ' Empty unless shortcut display is on and a shortcut is set.
         If (Me.ShowShortcutKeys And Me.ShortcutKeys <> Keys.None) Then
-            Dim ShortcutKeys As Keys = Me.ShortcutKeys
-            shortcutString = System.ComponentModel.TypeDescriptor.GetConverter(GetType(Keys)).ConvertToString(ShortcutKeys)
+            shortcutString = System.ComponentModel.TypeDescriptor.GetConverter(GetType(Keys)).ConvertToString(Me.ShortcutKeys)
             ' Rewrites "Ctrl+D<digit>" to "Ctrl+<digit>", e.g. "Ctrl+D5" becomes "Ctrl+5". Other
             ' modifier orders are left as they are.
             shortcutString = System.Text.RegularExpressions.Regex.Replace(shortcutString, "Ctrl\+D(\d)", "Ctrl+$1")
