@@ -6,7 +6,6 @@ Imports System.Drawing.Drawing2D
 Imports System.Globalization
 Imports System.Windows.Forms
 Imports Telbebex.Common.CommonModule
-Imports Telbebex.Common.TextConst
 Imports Telbebex.Common
 Imports Telbebex.Resources
 #End Region
