@@ -87,8 +87,10 @@ Public Class MIRichTextBox
         For Each lineText As String In Lines
             strHtml += "<div>"
             ' An empty line still gets a span and a <br> so its div keeps a height.
+            ' The empty line after a final line break has no character of its own, so it takes the
+            ' break's formatting.
             If lineText.Length = 0 Then
-                Me.SelectionStart = lineStart
+                Me.SelectionStart = Math.Min(lineStart, s.Length - 1)
                 Me.SelectionLength = 1
                 currentFont = Me.SelectionFont
                 currentColor = Me.SelectionColor

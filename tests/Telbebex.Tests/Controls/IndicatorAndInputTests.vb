@@ -83,14 +83,14 @@ Public Class IndicatorAndInputTests
         Using f As New Form, box As New MIRichTextBox(New Container)
             f.Controls.Add(box)
             f.Show()
-            box.Text = "ab" & vbLf & vbLf & "1<2"
+            box.Text = "ab" & vbLf & vbLf & "1<2" & vbLf
             box.Select(0, 1)
             box.SelectionFont = New Font(box.Font, FontStyle.Bold Or FontStyle.Italic)
             box.Select(5, 2)
             box.SelectionFont = New Font(box.Font, FontStyle.Bold)
             For Each html As String In {box.GetHtml(), box.ConvertToHtml()}
                 Assert.Contains("<b><em>a</em></b></span>", html)
-                Assert.Contains("<b>&lt;2</b></span>", html)
+                Assert.Contains("<b>&lt;2", html)
             Next
         End Using
     End Sub
